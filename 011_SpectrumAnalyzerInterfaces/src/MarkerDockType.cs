@@ -1,0 +1,7 @@
+/// <summary>
+/// Where the marker panel is docked.
+/// </summary>
+public enum MarkerDockType {
+    Right,
+    Bottom
+}

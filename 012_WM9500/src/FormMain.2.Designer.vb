@@ -1,0 +1,57 @@
+Partial Class FormMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents MenuStrip As System.Windows.Forms.MenuStrip
+    Friend WithEvents MenuFile As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuConf As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuHelp As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuHelpAbout As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuFileOpenData As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SeparatorFile3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents MenuFileExit As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuConfSyst As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents LayoutTag As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents StatusStrip As System.Windows.Forms.StatusStrip
+    Friend WithEvents ButtonStart As System.Windows.Forms.Button
+    Friend WithEvents ButtonAbort As System.Windows.Forms.Button
+    Friend WithEvents TabControl As System.Windows.Forms.TabControl
+    Friend WithEvents LabelModel As System.Windows.Forms.Label
+    Friend WithEvents TextModel As System.Windows.Forms.TextBox
+    Friend WithEvents LabelLot As System.Windows.Forms.Label
+    Friend WithEvents LabelSerial As System.Windows.Forms.Label
+    Friend WithEvents TextLot As System.Windows.Forms.TextBox
+    Friend WithEvents TextSerial As System.Windows.Forms.TextBox
+    Friend WithEvents LabelComment As System.Windows.Forms.Label
+    Friend WithEvents TextComment As System.Windows.Forms.TextBox
+    Friend WithEvents LabelDate As System.Windows.Forms.Label
+    Friend WithEvents LabelOperator As System.Windows.Forms.Label
+    Friend WithEvents TextDate As System.Windows.Forms.TextBox
+    Friend WithEvents TextOperator As System.Windows.Forms.TextBox
+    Friend WithEvents LabelTemp As System.Windows.Forms.Label
+    Friend WithEvents LabelHumidity As System.Windows.Forms.Label
+    Friend WithEvents TextTemp As System.Windows.Forms.TextBox
+    Friend WithEvents TextHumidity As System.Windows.Forms.TextBox
+    Friend WithEvents StatusLabelMsg As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents StatusLabelModel As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents TimerClock As System.Windows.Forms.Timer
+    Friend WithEvents StatusLabelX As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents StatusLabelClock As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents GroupTag As System.Windows.Forms.GroupBox
+    Friend WithEvents LayoutButton As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents MenuFilePrint As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuFileImage As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuFileClipboard As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SeparatorFile4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ButtonSave As System.Windows.Forms.Button
+    Friend WithEvents SeparatorFile1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents MenuFileOpenCond As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuFileSaveCond As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuFileOpenNew As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SeparatorFile2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents MenuFileSaveHeaderData As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TextTestGrad5 As System.Windows.Forms.TextBox
+    Friend WithEvents TextTestGrad1 As System.Windows.Forms.TextBox
+    Friend WithEvents ToolTipRes As System.Windows.Forms.ToolTip
+    Friend WithEvents TabPageResult As System.Windows.Forms.TabPage
+    Friend WithEvents TabPageCond1 As TabPage
+End Class
