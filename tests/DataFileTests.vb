@@ -113,6 +113,7 @@ Public Class DataFileTests
             Click("MenuFileSaveAs")
         End Using
         Assert.Equal(Copy, Member(Main, "PathOfMeasData"))
+        Assert.True(File.Exists(Path.Combine(Copy, "System", "SystemInfo.cnf")))
         Using Answer(Copy)
             Click("MenuFileOpenData")
         End Using
@@ -214,7 +215,9 @@ Public Class DataFileTests
         Using Answer(Work)
             Click("MenuExportTrace")
         End Using
-        Assert.NotEmpty(Directory.GetFiles(Path.Combine(Work, "TraceData")))
+        ' The first sample is at the start frequency of the header, the last at its stop.
+        Dim Lines = File.ReadAllLines(Directory.GetFiles(Path.Combine(Work, "TraceData")).First())
+        Assert.Equal({CDbl(Lines(0).Split(","c)(1)), CDbl(Lines(1).Split(","c)(1))}, {CDbl(Lines(4).Split(","c)(0)), CDbl(Lines.Last().Split(","c)(0))})
         Main.Close()
     End Sub
 
@@ -279,12 +282,18 @@ Public Class DataFileTests
         Open()
         Dim Img As String = Path.Combine(Work, "Back.jpg")
         Dim Back As Bitmap = Result().Rd.CalInfo.BackgroundImage.Clone
-        Back.RotateFlip(RotateFlipType.RotateNoneFlipX)
+        Graphics.FromImage(Back).Clear(Color.Navy)
         Back.Save(Img, Imaging.ImageFormat.Jpeg)
         Using Answer(Img, "Yes")
             Click("MenuChangeBackGroundImage")
         End Using
-        Assert.Equal(File.ReadAllBytes(Img).Length, New FileInfo(Path.Combine(Data.Folder, "BackgroundImage.jpg")).Length)
+        ' It goes where the data's background is read from, and the data reopened shows it.
+        Assert.Equal(File.ReadAllBytes(Img).Length, New FileInfo(Path.Combine(Data.Folder, "System", "BackgroundImage.jpg")).Length)
+        Using Answer(Data.Folder)
+            Click("MenuFileOpenData")
+        End Using
+        Dim Shown = Result().Rd.CalInfo.BackgroundImage.GetPixel(10, 10)
+        Assert.True(Shown.B > 100 AndAlso Shown.R < 30, Shown.ToString())
         Main.Close()
     End Sub
 End Class

@@ -171,6 +171,8 @@ Public Class MeasureTests
     Public Sub RestartDataOpensAfterTheProgramStartsAgain()
         Dim Folder = Measure(M("ButtonStart"), 0, 0)
         Dim Peak = Peaks(Folder)("50,50")
+        ' A run cut off before its end leaves DataLog.csv and the point files only.
+        File.Delete(Path.Combine(Folder, "Result.csv")) : File.Delete(Path.Combine(Folder, "AllTrace.csv"))
         Main.Dispose()
         Open()
         Script(Function()

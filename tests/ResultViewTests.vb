@@ -351,6 +351,9 @@ Public Class ResultViewTests
         CType(Member(Main, "TabControl"), TabControl).SelectedTab = Member(Main, "TabPageTest")
         Auto.Checked = False
         Assert.True(Lo.Visible AndAlso Hi.Visible)
+        ' Each box's window lies in its scale label's window, where it is seen.
+        Dim Hwnd As Type = GetType(Control).Assembly.GetType("System.Windows.Forms.Hwnd"), Native = Function(C As Control) Hwnd.GetMethod("ObjectFromHandle").Invoke(Nothing, {C.Handle})
+        Assert.Same(Native(Member(Main, "LabelTestGrad1")), Hwnd.GetProperty("Parent").GetValue(Native(Lo)))
         Lo.Text = "-40" : Hi.Text = "-80" ' entered upside down
         Invoke(Main, "ManualGradientTest")
         Assert.Equal({-80.0, -40.0}, {Grad.StartValue, Grad.StopValue})

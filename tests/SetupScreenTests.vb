@@ -219,6 +219,18 @@ Public Class SetupScreenTests
         Assert.False(C(Of NumericUpDown)(Main, "NumericCondHeightUpper").Enabled)
     End Sub
 
+    ''' <summary>The Conditions picture draws the background and its grid scaled as the calibration markers are: the grid's far corner lies where their scale puts it.</summary>
+    <Fact>
+    Public Sub ConditionPictureScalesAsTheMarkers()
+        Dim P As PictureBox = C(Main, "PictureCalibImage"), Grid As Rectangle = C(C(Main, "PictCondNoise"), "NoiseMapRect")
+        Dim Mag As Double, Fit As Rectangle
+        Tools.CalculateCenterFitImageInfo(P.Image.Size, P.ClientSize, Mag, Fit)
+        Dim Shown As New Bitmap(P.Width, P.Height)
+        P.DrawToBitmap(Shown, New Rectangle(0, 0, P.Width, P.Height))
+        Dim X = CInt(Fit.X + Grid.Right * Mag), Y = CInt(Fit.Y + Grid.Bottom * Mag)
+        Assert.Contains(Enumerable.Range(-2, 5).SelectMany(Function(i) Enumerable.Range(-2, 5).Select(Function(j) Shown.GetPixel(X + i, Y + j).GetBrightness())), Function(b) b < 0.9)
+    End Sub
+
     <Fact>
     Public Sub AboutShowsTheVersion()
         Dim Version As String = ""

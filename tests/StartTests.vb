@@ -28,6 +28,12 @@ Public Class StartTests
         Assert.True(File.Exists(LastCond))
     End Sub
 
+    ''' <summary>The exception of a failed start is logged, also one that Mono gives no TargetSite.</summary>
+    <Fact>
+    Public Sub AFailedStartIsLogged()
+        Assert.Null(Record.Exception(Sub() Plugin.Logging.LogError(New OverflowException())))
+    End Sub
+
     ''' <summary>
     ''' Non-live, the arrow keys move the probe and S is the trigger.
     ''' </summary>

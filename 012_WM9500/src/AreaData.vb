@@ -786,9 +786,9 @@ Public Class AreaData
             sw.WriteLine("[{0}],[{1}]", xUnit, unit)
             Dim strUnit As String = CondInfo.SaParam.YaxisUnit
             For i As Integer = 0 To NewTrace.Count - 1
-                ' In VB, / is floating-point division, so i / Count is not truncated. For
-                ' example, with 4 samples over 0 to 100 Hz the x values are 0, 25, 50 and 75.
-                Dim x_New As Double = xStart + ((xStop - xStart) * (i / NewTrace.Count))
+                ' In VB, / is floating-point division, so i / (Count - 1) is not truncated. For
+                ' example, with 5 samples over 0 to 100 Hz the x values are 0, 25, 50, 75 and 100.
+                Dim x_New As Double = xStart + ((xStop - xStart) * (i / Math.Max(NewTrace.Count - 1, 1)))
                 ' Samples are stored in the SA's y-axis unit and converted to the requested
                 ' unit on output.
                 Dim y_New As Double = NoiseUnit.ConvertPowerUnit(NewTrace.ListTrace(i), strUnit, unit)
@@ -860,7 +860,7 @@ Public Class AreaData
             sw.WriteLine()
             sw.WriteLine("[{0}],[{1}]", xUnit, unit)
             For i As Integer = 0 To NewTrace.Count - 1
-                Dim x_New As Double = xStart + ((xStop - xStart) * (i / NewTrace.Count))
+                Dim x_New As Double = xStart + ((xStop - xStart) * (i / Math.Max(NewTrace.Count - 1, 1)))
                 ' Unlike ExportTraceCsv, values are written without unit conversion, while the
                 ' header still shows the requested unit.
                 sw.WriteLine("{0},{1}", x_New, NewTrace.ListTrace(i))

@@ -151,8 +151,12 @@ Public Class FileEx
                 strFileName = Path.GetFileName(FileNameSrc(i))
                 FileNameDst = Path.Combine(PathDst, strFileName)
                 ' File.Copy without overwrite throws when the target exists. The copy then stops,
-                ' and files already copied stay. Subfolders are not copied.
+                ' and files already copied stay.
                 File.Copy(FileNameSrc(i), FileNameDst)
+            Next
+            ' Subfolders are copied the same way.
+            For Each SubDir As String In Directory.GetDirectories(PathSrc)
+                If CopyFolder(SubDir, Path.Combine(PathDst, Path.GetFileName(SubDir)), dispErrorMessage) <> 0 Then iRet = -1
             Next
         Catch ex As Exception
             iRet = -1

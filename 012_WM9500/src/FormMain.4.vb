@@ -645,6 +645,8 @@ Partial Public Class FormMain
         '--------------------------------------------------
         ProgressTest.Value = 0
 
+        ' The scale labels get their windows first, so that the boxes' windows go into them.
+        Dim LabelHandles As IntPtr() = {LabelTestGrad1.Handle, LabelTestGrad5.Handle}
         TextTestGrad1.Parent = LabelTestGrad1 'Transparentにすると背景が黒くなる
         TextTestGrad1.Dock = DockStyle.Fill
 

@@ -718,7 +718,7 @@ Partial Public Class FormMain
         ' All trace files are loaded before the result file is parsed, and a non-zero code is
         ' returned without parsing.
         Dim ret As Integer = MeasData.ReadAllTracesData(PathData, Nothing)    '生成ツールでは開始日付指定無効とする
-        If ret <> 0 Then Return ret
+        If ret <> 0 AndAlso IO.File.Exists(IO.Path.Combine(PathData, AreaData.cALLTRACE)) Then Return ret
 
 #End Region
 

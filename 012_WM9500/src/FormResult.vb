@@ -1035,15 +1035,18 @@ Public Class FormResult
                 End If
 
                 ' The old image is kept so that answering No restores it. Answering Yes writes the
-                ' new one as BackgroundImage.jpg in PathOfData, replacing any file there.
+                ' new one as BackgroundImage.jpg where ReadCalInfo reads it: the System subfolder
+                ' of PathOfData when there is one, else PathOfData; any file there is replaced.
                 Dim WorkImage As Bitmap = CType(Me.Data.CalInfo.BackgroundImage.Clone, Bitmap)
                 Me.Data.CalInfo.BackgroundImage = BackImage
                 Dim SelectType As Integer = ComboDispType.SelectedIndex
                 UpdateMainMap(SelectType)
                 Dim ans As MsgBoxResult = MsgBox(My.Resources.ResourceCommon.MsgFormResult5, MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2)
                 If ans = MsgBoxResult.Yes Then
-                    Dim bggFileName As String = IO.Path.Combine(PathOfData, "BackgroundImage.jpg")
-                    BackImage.Save(bggFileName, Imaging.ImageFormat.Jpeg)
+                    Dim bggFolder As String = $"{PathOfData}\System"
+                    If IO.Directory.Exists(bggFolder) = False Then bggFolder = PathOfData
+                    Dim bggFileName As String = IO.Path.Combine(bggFolder, "BackgroundImage.jpg")
+                    BackImage.Save(bggFileName.Replace("\"c, IO.Path.DirectorySeparatorChar), Imaging.ImageFormat.Jpeg)
                 Else
                     Me.Data.CalInfo.BackgroundImage = WorkImage
                     UpdateMainMap(SelectType)

@@ -128,7 +128,7 @@ Public Class Logging
     ' Clears every stop bit so errors are always recorded; logging stays resumed afterwards.
     StopFlg = 0
     Write("Error Msg : " + ex.Message, Level.Errs)
-    Write("      Sub : " + ex.TargetSite.Name, Level.Errs)
+    Write("      Sub : " + ex.TargetSite?.Name, Level.Errs)
     Write("      Src : " + ex.Source, Level.Errs)
     Write("      Stk : " + ex.StackTrace, Level.Errs)
   End Sub
