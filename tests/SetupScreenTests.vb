@@ -159,15 +159,15 @@ Public Class SetupScreenTests
         Assert.Equal("Anritsu MS2830A", CType(C(Main, "PlugSa"), PluginSa).ModelName)
     End Sub
 
-    ''' <summary>Marker offset with the live stereo camera (its stand-in) saves the project under a new name.</summary>
+    ''' <summary>Marker offset with the live stereo camera (its stand-in) saves the project under a new name; loaded, it shifts the tracked position by the tip offset.</summary>
     <Fact>
     Public Sub MarkerOffsetSavesTheProject()
         Dim Trk = Tracker.Start(ConfigurationManager.AppSettings("StereoCameraAddress"))
         Dim Saved As String = Path.Combine(Path.GetTempPath(), "Offset.ttp")
         File.Delete(Saved)
-        Dim Msg As String = ""
+        Dim Msg As String = "", Cam As PluginStereoCamera = C(Main, "PlugStereoCam"), PosX, PosY, PosZ As Double
         Try
-            Assert.Equal(0, CType(C(Main, "PlugStereoCam"), PluginStereoCamera).Open("MotiveTracker32", True, Plugin.Logging.Level.Msg))
+            Assert.Equal(0, Cam.Open("MotiveTracker32", True, Plugin.Logging.Level.Msg))
             Run("menuSetOffset",
                 Dlg(Of FormSetOffset)(Sub(F)
                                           C(Of NumericUpDown)(F, "nudOffsmmY").Value = 25
@@ -185,11 +185,13 @@ Public Class SetupScreenTests
                                           Msg = C(Of Control)(F, "lResMsg").Text
                                           C(Of Button)(F, "btnQuit").PerformClick()
                                       End Sub))
+            Assert.Equal(0, Cam.LoadProject(Saved))
+            Assert.Equal(0, Cam.Measure(CalibrationInfo.BallNumType.One, PosX, PosY, PosZ))
         Finally
             Trk.Stop()
         End Try
         Assert.EndsWith("Complete!", Msg)
-        Assert.True(File.Exists(Saved))
+        Assert.Equal(50 - 25, PosY, 3)
         File.Delete(Saved)
     End Sub
 

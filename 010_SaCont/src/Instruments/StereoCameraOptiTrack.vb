@@ -5,8 +5,10 @@ Namespace Instruments
 ''' <summary>
 ''' OptiTrack stereo camera that tracks the probe (the models of SystemInfo.cnf SensorModel). In
 ''' live mode the tracker answers "POS" with the probe's position and orientation,
-''' "x y z pitch yaw roll" in metres and degrees. With LiveMode False calls only log; the program
-''' takes positions from its DummyManipulator.
+''' "x y z pitch yaw roll" in metres and degrees, or "NONE" while it sees no pose. A project (.ttp)
+''' is plain text: "#" lines are comments, "Markers x y z ..." gives the marker positions of the
+''' probe's rigid body and "Offset y z" the probe tip's offset from it (metres). With LiveMode False
+''' calls only log; the program takes positions from its DummyManipulator.
 ''' </summary>
 Public Class StereoCameraOptiTrack
     Inherits OptiTrackDriverBase
@@ -74,6 +76,7 @@ Public Class StereoCameraOptiTrack
 
     Public Function SetCameraSettings(CameraIndex As Integer, VideoType As Integer, Exposure As Integer, Threshold As Integer, Intensity As Integer) As Integer Implements IStereoCamera.SetCameraSettings
         WriteLog("SetCameraSettings", String.Format("{0},{1},{2},{3},{4}", CameraIndex, VideoType, Exposure, Threshold, Intensity))
+        If LiveMode Then Return Send(String.Format("CAMERA {0} {1} {2} {3} {4}", CameraIndex, VideoType, Exposure, Threshold, Intensity))
         Return 0
     End Function
 
@@ -81,6 +84,7 @@ Public Class StereoCameraOptiTrack
         WriteLog("LoadProject", filename)
         If Not IO.File.Exists(filename) Then Return -1
         ProjectFile = filename
+        If LiveMode Then Return Send("PROJECT " & String.Join(" ", IO.File.ReadAllLines(filename).Where(Function(l) Not l.StartsWith("#"))))
         Return 0
     End Function
 
@@ -108,18 +112,30 @@ Public Class StereoCameraOptiTrack
     End Function
 
     ''' <summary>
-    ''' Saves the loaded project as filename. The offsets are only logged: this tracker takes no
-    ''' rigid-body definition.
+    ''' Saves the loaded project as filename with the rigid body given: its comments, then the
+    ''' marker positions and the tip offset.
     ''' </summary>
     Public Function SetOffset(MakerPos() As Single, OffsmmY As Single, OffsmmZ As Single, filename As String) As Integer Implements IStereoCamera.SetOffset
         WriteLog("SetOffset", String.Format("{0} markers, Y={1}, Z={2}, {3}", MakerPos.Length \ 3, OffsmmY, OffsmmZ, filename))
         If ProjectFile = "" Then Return -1
-        If LiveMode Then IO.File.Copy(ProjectFile, filename, True)
+        If LiveMode Then IO.File.WriteAllLines(filename, IO.File.ReadAllLines(ProjectFile).Where(Function(l) l.StartsWith("#")).Concat({
+            "Markers " & String.Join(" ", MakerPos.Select(Function(v) v.ToString(Globalization.CultureInfo.InvariantCulture))),
+            String.Format(Globalization.CultureInfo.InvariantCulture, "Offset {0} {1}", OffsmmY, OffsmmZ)}))
         Return 0
     End Function
 
     Public Function Shutdown() As Integer Implements IStereoCamera.Shutdown
         Return Close()
+    End Function
+
+    ''' <summary>Hands Cmd to the tracker; 0 when it answers "OK".</summary>
+    Private Function Send(Cmd As String) As Integer
+        Try
+            Return If(Link.Query(Cmd) = "OK", 0, -1)
+        Catch ex As Exception
+            Logging.LogError(ex)
+            Return -1
+        End Try
     End Function
 
     ''' <summary>Reads "x y z pitch yaw roll" into p; 1 when the tracker gives no pose.</summary>
