@@ -6,30 +6,32 @@ Imports Plugin.Driver
 ''' The VISA libraries are the stand-ins in stubs/visa32 and stubs/IviVisaInterop.
 ''' </summary>
 Public Class LiveVisaTests
-    ' model, the instrument's point count, trace length, trace peak: the stand-in's signal peaks 20 dB
-    ' under the reference level (-10 here); the meters read it as 0.1; the scopes set no reference level
+    ' model, the instrument's point count, trace length (the points asked for), trace peak: the stand-in's
+    ' signal peaks 20 dB under the reference level (-10 here); the scopes set no reference level; the
+    ' meters read its field of 30 uT and 10 V/m: the ELT-400 as 15 % of the public limit, the NBM-520
+    ' in V/m, the THM1176 in T
     Private Shared ReadOnly Rounds As Object(,) = {
-        {"Advantest R3132", 501, 501, -30.0}, {"Anritsu MS2830A", 1001, 1001, -30.0},
+        {"Advantest R3132", 501, 1001, -30.0}, {"Anritsu MS2830A", 1001, 1001, -30.0},
         {"Anritsu MS2720T", 551, 551, -30.0}, {"BradaTec NS-30A", 500, 500, -30.0},
         {"KeySight N9320B", 461, 461, -30.0}, {"HP 8563A", 601, 601, -30.0},
         {"Agilent E4402B", 1001, 1001, -30.0}, {"Anritsu MS2661B", 501, 501, -30.0},
-        {"SL#-BASE_B", 801, 801, -30.0}, {"Narda NBM-520", 1, 1, 0.1},
-        {"Narda THM1176", 1, 40, 0.1}, {"Keysight MXR", 1001, 1001, -20.0},
+        {"SL#-BASE_B", 801, 801, -30.0}, {"Narda NBM-520", 1, 1, 10.0},
+        {"Narda THM1176", 1, 40, 0.00003}, {"Keysight MXR", 1001, 1001, -20.0},
         {"R&S RTM-2000", 1001, 1001, -20.0}, {"RSA3045", 1001, 1001, -30.0},
         {"FSV", 1183, 1183, -30.0}, {"Rohde&Schwarz FSV", 1001, 1001, -30.0},
-        {"Tektronix RSA306B", 801, 801, -30.0}, {"Narda ELT-400", 1, 1, 0.1}}
+        {"Tektronix RSA306B", 801, 801, -30.0}, {"Narda ELT-400", 1, 1, 15.0}}
 
     <Fact>
     Public Sub EachVisaDriverRunsALiveRoundAndGetsTheStandInsTrace()
         For i As Integer = 0 To Rounds.GetLength(0) - 1
             Dim model As String = Rounds(i, 0)
-            Dim trace() As Double = LiveRound(model, Rounds(i, 1))
+            Dim trace() As Double = LiveRound(model, Rounds(i, 1), Rounds(i, 2))
             Assert.True(trace.Length = Rounds(i, 2), model & ": " & trace.Length & " points")
-            Assert.True(Math.Abs(trace.Max() - Rounds(i, 3)) < If(Rounds(i, 3) > 0, 0.001, 0.2), model & ": peak " & trace.Max())
+            Assert.True(Math.Abs(trace.Max() - Rounds(i, 3)) < If(Rounds(i, 3) > 0, Rounds(i, 3) / 1000, 0.2), model & ": peak " & trace.Max())
         Next
     End Sub
 
-    Private Shared Function LiveRound(model As String, points As Integer) As Double()
+    Private Shared Function LiveRound(model As String, points As Integer, asked As Integer) As Double()
         Dim script As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "stubs", "InstrumentSim", "instrument_sim.py")
         Dim sim As Process = Process.Start(New ProcessStartInfo("python3", """" & script & """ --port 0 --points " & points) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         Try
@@ -38,7 +40,7 @@ Public Class LiveVisaTests
             Environment.SetEnvironmentVariable("VISA32_MAP", "ASRL3::INSTR=127.0.0.1:" & port)
             Dim resource As String = If(model.StartsWith("Narda"), "ASRL3::INSTR", "TCPIP0::127.0.0.1::" & port & "::SOCKET")
             Return Round(model, resource, Sub(p)
-                                              p.TracePoints = points
+                                              p.TracePoints = asked
                                               p.PreAmp = "Off"
                                           End Sub, 300, True)
         Finally
@@ -48,12 +50,14 @@ Public Class LiveVisaTests
     End Function
 
     ''' <summary>
-    ''' Open, Initialize, Setup, ReadParams, (QueryError,) Sweep, CheckSweepComplete polled up to polls
-    ''' times, GetTrace and Close through PluginSa, as the program calls them; returns the trace.
+    ''' Open, the battery check, Initialize, Setup, ReadParams, (QueryError,) Sweep, CheckSweepComplete
+    ''' polled up to polls times, GetTrace and Close through PluginSa, as the program calls them;
+    ''' returns the trace.
     ''' </summary>
     Friend Shared Function Round(model As String, resource As String, setParam As Action(Of SaParameter), polls As Integer, queryError As Boolean) As Double()
         Dim sa As New WM9500.PluginSa
         Check(model, "Open", sa.Open(model, resource, True, Plugin.Logging.Level.Silent))
+        Assert.NotEqual("---", sa.GetBatteryStatus(True)) ' Start's battery check (the EHP-50F; the others answer "")
         Dim p As New SaParameter
         p.SaModelName = model
         If sa.DefParam IsNot Nothing Then p.SetDefparam(sa.DefParam, True)

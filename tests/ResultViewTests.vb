@@ -369,6 +369,7 @@ Public Class ResultViewTests
     Public Sub NardaEHP50FResultShowsItsTraceWindow()
         Dim Main = Opened("Narda EHP-50F"), R As FormResult = Member(Main, "FormR"), Data = R.Rd, P = Shown(R)
         Dim W = Assert.IsType(Of TraceWindowNardaEHP50F)(Member(R, "TraceResult"))
+        Assert.True(W.Parent.ClientRectangle.Contains(W.Bounds), W.Bounds.ToString()) ' whole in its layout cell
         Assert.Equal(Data(P(0), P(1), P(2)).ListTrace.ToArray(), W.TraceData)
         Dim Peak As Double = Data.PeakLevel(P(0), P(1), P(2), W.ZoneIndex1, W.ZoneIndex2)
         Assert.Equal(Plugin.Common.UnitEx.RoundValueWithSubStr(Peak, 4) & " " & W.StrUnit & " ", Text(R, "LabelResLevel"))
@@ -378,8 +379,10 @@ Public Class ResultViewTests
     <Fact>
     Public Sub NardaEHP50FWaveformViewSweepsAndDraws()
         Dim Main = Measuring("Narda EHP-50F")
-        Dim Panel As Control = Member(Member(Main, "CtlSaParam"), "CtlNardaEHP50F")
-        Dim View = Answering(Sub() CType(Member(Panel, "ButtonWaveform"), Button).PerformClick(), Wait:=2000)
+        Dim Host As Control = Member(Main, "CtlSaParam"), Panel As Control = Member(Host, "CtlNardaEHP50F")
+        Dim Btn As Button = Member(Panel, "ButtonWaveform")
+        Assert.True(Host.RectangleToScreen(Host.ClientRectangle).Contains(Btn.RectangleToScreen(Btn.ClientRectangle))) ' in sight
+        Dim View = Answering(Sub() Btn.PerformClick(), Wait:=2000)
         Dim W As ITraceWindow = Member(Assert.IsType(Of FormWaveformView)(View), "TraceView")
         Assert.NotEmpty(W.TraceData)
         Leave(Main)
@@ -403,10 +406,32 @@ Public Class ResultViewTests
         Dim Main = Measuring("Narda NRA-3000RX")
         Dim Panel As CtlSaParameter = Member(Main, "CtlSaParam")
         Dim Start As Control = Member(Panel, "NumericTextFreqStart"), StopF As Control = Member(Panel, "NumericTextFreqStop")
+        Assert.False(CType(Member(Panel, "cbRefLevel"), Control).Bounds.IntersectsWith(StopF.Bounds)) ' the reference level has its own row
         CType(Start, NumericTextBox).Value = 1 : CType(Member(Panel, "ComboFreqStartUnit"), ComboBox).Text = "Hz"
         CType(StopF, NumericTextBox).Value = 100 : CType(Member(Panel, "ComboFreqStopUnit"), ComboBox).Text = "GHz"
-        CType(Member(Panel, "btnFreqCheck"), Button).PerformClick()
+        Dim Click = Sub(Name As String) CType(Member(Panel, Name), Button).PerformClick()
+        Click("btnFreqCheck")
         Assert.Equal({Color.IndianRed, Color.IndianRed}, {Start.BackColor, StopF.BackColor})
-        Leave(Main)
+        ' live against the NRA stand-in: a range it can reach fills the bandwidth lists from it, and
+        ' the bandwidths chosen from them are sent and read back
+        Dim Script As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "stubs", "NonVisaSim", "nonvisa_sim.py")
+        Dim Sim As Process = Process.Start(New ProcessStartInfo("python3", """" & Script & """ nra --port 0") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Try
+            CType(Member(Main, "AppInfo"), ApplicationInfo).LiveSa = True
+            CType(Member(Main, "SysInfo"), SystemInfo).VisaResourceSa = "TCPIP::127.0.0.1::" & Sim.StandardOutput.ReadLine().Split(" "c)(1)
+            Dim Sa As PluginSa = Member(Main, "PlugSa")
+            If Sa.IsOpen Then Sa.Close()
+            Answering(Sub() Click("ButtonInitialize"), "Yes")
+            CType(Member(Panel, "ComboFreqStartUnit"), ComboBox).Text = "MHz" : CType(Member(Panel, "ComboFreqStopUnit"), ComboBox).Text = "MHz"
+            CType(StopF, NumericTextBox).Value = 401 : CType(Member(Panel, "cbAntType"), ComboBox).Text = "3cm"
+            Click("btnFreqCheck")
+            Dim Rbw As Control = Member(Panel, "cbRbwUnit"), Vbw As Control = Member(Panel, "cbVbwUnit")
+            Rbw.Text = "1MHz" : Vbw.Text = "30kHz"
+            Click("ButtonSendSaParam")
+            Assert.Equal({"1MHz", "30kHz"}, {Rbw.Text, Vbw.Text})
+        Finally
+            Leave(Main)
+            Sim.Kill()
+        End Try
     End Sub
 End Class

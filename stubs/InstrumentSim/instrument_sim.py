@@ -28,6 +28,8 @@ IDLE = {"SWE:STAT": "1",        # sweep state: 1 = complete
         "STAT:OPER": "256",     # operation status: bit 8 = sweep complete
         "ESR2": "1",            # extended event register: bit 0 = end of sweep
         "SWP": "SWP 0"}         # sweep status with header: 0 = not sweeping
+# the field the meters read: a 50 Hz flux density (tesla) and an electric field (V/m); Z0 in ohms
+FIELD_T, FIELD_VM, Z0 = 30e-6, 10.0, 376.73
 STB_DONE = 0x80 | 0x04          # status byte bits that report "sweep complete" (bit 7 and bit 2)
 ERROR_QUERIES = {"SYST:ERR", "ERR", "ERRNO", "ERROR"}
 RESETS = {"*RST", "IP", "SYST:PRES", "SYST:DEF"}
@@ -100,8 +102,15 @@ class Instrument:
         return [self.level(i, self.points) for i in range(self.points)]
 
     def reading(self):
-        """A meter's reading: the peak of the signal, linear (0.1 at a reference level of 0)."""
-        return 10 ** ((self.ref - 20) / 20)
+        """A meter's reading of the field it stands in (FIELD_T, FIELD_VM) in what it was sent: the
+        ELT-400 by its mode (1, 2: percent of the ICNIRP 50 Hz limit for the public, for workers;
+        3, 4: tesla), the NBM-520 by its result unit, the THM1176 by its unit (T or gauss)."""
+        s = self.store
+        if "SET:MODE" in s:
+            return {"1": 100 * FIELD_T / 200e-6, "2": 100 * FIELD_T / 1e-3}.get(s["SET:MODE"].strip(), FIELD_T)
+        if "RESULT_UNIT" in s:
+            return {"A/m": FIELD_VM / Z0, "W/m^2": FIELD_VM ** 2 / Z0, "mW/cm^2": FIELD_VM ** 2 / Z0 / 10}.get(s["RESULT_UNIT"].strip(), FIELD_VM)
+        return FIELD_T * (1e4 if s.get("UNIT", "T").strip().upper().startswith("GAUS") else 1)
 
     @staticmethod
     def block(data):
@@ -129,7 +138,9 @@ class Instrument:
         elif unit is not None and k in ("CF", "FREQ:CENT"):
             half = (self.stop - self.start) / 2
             self.start, self.stop = v - half, v + half
-        elif unit is not None and k == "FREQ:SPAN":
+        elif k in ("TPS", "TPL"):                  # trace points: short (501) or long (1001)
+            self.points = 501 if k == "TPS" else 1001
+        elif unit is not None and k in ("FREQ:SPAN", "SP"):
             mid = (self.start + self.stop) / 2
             self.start, self.stop = mid - v / 2, mid + v / 2
 
@@ -138,7 +149,7 @@ class Instrument:
         text = self.store.get(k)
         if text is None:                           # the power-on state: span, points; else 0
             for keys, v in ((("FA", "FREQ:STAR", "SPEC:FREQ:STAR"), self.start), (("FB", "FREQ:STOP", "SPEC:FREQ:STOP"), self.stop),
-                            (("CF", "FREQ:CENT"), (self.start + self.stop) / 2), (("FREQ:SPAN",), self.stop - self.start)):
+                            (("CF", "FREQ:CENT"), (self.start + self.stop) / 2), (("FREQ:SPAN", "SP"), self.stop - self.start)):
                 if k in keys:
                     return fmt(v)
             return str(self.points) if "POIN" in k.split(":") else "0"
@@ -168,6 +179,8 @@ class Instrument:
             return "0"
         if k in IDLE:
             return IDLE[k]
+        if k == "TP":                              # trace points: 0 short, 1 long
+            return "0" if self.points < 1001 else "1"
         if k.endswith(":CURR"):                     # sweeps done of the count set: all of them
             return self.store.get(k[:-5], "1")
         # --- traces, each in the format its instrument sends

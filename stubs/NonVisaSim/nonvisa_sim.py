@@ -29,6 +29,16 @@ def spectrum(start, stop, ref, n):
     return [ref - 70 + 50 * math.exp(-((start + (stop - start) * i / max(n - 1, 1) - mid) / w) ** 2) for i in range(n)]
 
 
+BANDWIDTHS = [m * 10 ** e for e in range(2, 8) for m in (1, 2, 3, 5) if m * 10 ** e <= 20e6]
+
+
+def hz(v):
+    """A bandwidth as the NRA names it: 30000 -> "30kHz"."""
+    for prefix, f in (("M", 1e6), ("k", 1e3), ("", 1)):
+        if v >= f:
+            return "%g%sHz" % (v / f, prefix)
+
+
 def sweep_time(span, rbw):
     """Seconds one sweep takes: 2 span / RBW^2, at least 20 ms."""
     return max(0.02, 2 * span / max(rbw, 1.0) ** 2)
@@ -79,6 +89,13 @@ class Nra:
                 self.avg = int(a[1])
             elif cmd == "SPECTRUM_AVG_CONFIG?":
                 return "NUMBER,%d,60,0" % self.avg
+            elif cmd in ("RL_LIST?", "RBW_LIST?", "VBW_LIST?"):   # count, then "name",value pairs
+                if cmd == "RL_LIST?":                  # reference levels in the unit set
+                    items = [("%d%s" % (v, self.unit), v) for v in range(-50, 40, 10)]
+                else:                                  # RBWs up to the span, VBWs up to the RBW
+                    top = self.config[1] if cmd == "RBW_LIST?" else self.config[2]
+                    items = [(hz(v), v) for v in BANDWIDTHS if v <= top]
+                return "%d,%s,0" % (len(items), ",".join('"%s",%d' % i for i in items))
             elif cmd == "SWEEP_STATE?":
                 return "%d,0" % self.sweeps()
             elif cmd == "SPECTRUM_DETECTOR?":           # index, trace mode, ?, detector, points
@@ -205,8 +222,8 @@ class Server(socketserver.ThreadingTCPServer):
 
 
 class Ehp50f:
-    """Narda EHP-50F probe on its serial line: #00?Q* battery, #00F<span><0x80+range>* settings,
-    #00?I* settings read back, #00m7* one spectrum frame of 3 x 1048 bytes (X, Y, Z)."""
+    """Narda EHP-50F probe on its serial line: #00?Q* and #00d* battery, #00F<span><0x80+range>*
+    settings, #00?I* settings read back, #00m7* one spectrum frame of 3 x 1048 bytes (X, Y, Z)."""
     SPANS_HZ = [100, 200, 500, 1e3, 2e3, 10e3, 100e3, 400e3]
     BATTERY = 200                                  # 200 * 0.0165 + 2.0 = 5.30 V
     SHARE = (1, 2, 2)
@@ -241,7 +258,7 @@ class Ehp50f:
                 while b"*" in buf:
                     msg, buf = buf.split(b"*", 1)
                     msg = msg[msg.rfind(b"#"):]
-                    if msg == b"#00?Q":
+                    if msg in (b"#00?Q", b"#00d"):
                         os.write(master, b"#" + bytes([self.BATTERY]) + b"*")
                     elif msg == b"#00?I":
                         os.write(master, b"#I%d%d*" % (self.span, self.range))
