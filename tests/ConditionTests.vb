@@ -1,5 +1,3 @@
-Imports WM9500
-
 Public Class ConditionTests
     <Fact>
     Public Sub ConditionFileKeepsTheExtendedAreaAngles()

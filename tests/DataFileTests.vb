@@ -1,9 +1,3 @@
-Imports System.Diagnostics
-Imports System.Drawing
-Imports System.Reflection
-Imports System.Windows.Forms
-Imports WM9500
-
 ''' <summary>
 ''' The File menu's data-file jobs, clicked on a main window in viewer mode (the mode the
 ''' program takes under any process name but WM9500, as here), on a data folder written the
@@ -139,16 +133,10 @@ Public Class DataFileTests
         Main.Close()
     End Sub
 
-    ''' <summary>
-    ''' Measuring mode (a viewer has the condition menus off): the form is shown without its Load,
-    ''' which takes this runner for a viewer, and runs InitForm as Load does in measuring mode.
-    ''' </summary>
+    ''' <summary>In measuring mode (a viewer has the condition menus off).</summary>
     <Fact>
     Public Sub ConditionFileSavesAndLoads()
-        Main = New FormMain
-        RemoveHandler Main.Load, DirectCast([Delegate].CreateDelegate(GetType(EventHandler), Main, "FormMain_Load"), EventHandler)
-        Main.Show()
-        Assert.Equal(0, GetType(FormMain).GetMethod("InitForm", Flags).Invoke(Main, Nothing))
+        Main = StartMeasuring(New FormMain)
         Dim Cond As String = Path.Combine(Path.GetTempPath(), "DataFileTestsCond.csv")
         Dim StepBox As NumericUpDown = Member(Main, "NumericCondStep")
         StepBox.Value = 70

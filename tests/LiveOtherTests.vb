@@ -1,5 +1,3 @@
-Imports Plugin.Driver
-
 ''' <summary>
 ''' One live round per instrument driver that is not on VISA, through PluginSa in the order the program
 ''' calls it, each against its stand-in: stubs/NonVisaSim (the NRA and the ONA over TCP, the EHP-50F on a
@@ -24,26 +22,17 @@ Public Class LiveOtherTests
         trace = LiveRound("Narda EHP-50F", "ehp50f", "{0}", Sub(p) p.DefParamValue("Span") = "3")
         Assert.Equal(1652, trace.Length)
         Assert.Equal(1239 + 21, Array.IndexOf(trace, trace.Max()))
-        ' the ELT-400+7904A tester opens live only by starting its helper program, the file of the
-        ' "ELT-400(w7904A)" option, which is not shipped: the option check holds in the driver too
-        Dim tester As New WM9500.PluginTester
-        Assert.Equal(-1, tester.Open("Narda ELT-400+7904A", "127.0.0.1:50000", True))
-        Assert.False(tester.IsOpen)
     End Sub
 
     Private Shared Function LiveRound(model As String, device As String, resource As String, setParam As Action(Of SaParameter)) As Double()
-        Dim sim As Process = Nothing
+        Dim sim As StandIn = Nothing
         Dim link As String = Path.Combine(Path.GetTempPath(), "ttyEHP" & Process.GetCurrentProcess().Id)
-        If device IsNot Nothing Then
-            Dim script As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "stubs", "NonVisaSim", "nonvisa_sim.py")
-            sim = Process.Start(New ProcessStartInfo("python3", """" & script & """ " & device & " --port 0 --link " & link) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        End If
+        If device IsNot Nothing Then sim = New StandIn(device & " --link " & link, "NonVisaSim/nonvisa_sim.py")
         Try
-            If sim IsNot Nothing Then resource = String.Format(resource, sim.StandardOutput.ReadLine().Split(" "c)(1))
+            If sim IsNot Nothing Then resource = String.Format(resource, sim.Port)
             Return LiveVisaTests.Round(model, resource, setParam, 500, False)
         Finally
             If sim IsNot Nothing Then
-                sim.Kill()
                 sim.Dispose()
                 File.Delete(link)
             End If

@@ -1,5 +1,3 @@
-Imports Plugin.Driver
-
 ''' <summary>
 ''' One live round per VISA driver, through PluginSa in the order the program calls it, each against
 ''' an instrument stand-in (stubs/InstrumentSim) that has that instrument's own sweep point count.
@@ -32,10 +30,8 @@ Public Class LiveVisaTests
     End Sub
 
     Private Shared Function LiveRound(model As String, points As Integer, asked As Integer) As Double()
-        Dim script As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "stubs", "InstrumentSim", "instrument_sim.py")
-        Dim sim As Process = Process.Start(New ProcessStartInfo("python3", """" & script & """ --port 0 --points " & points) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Try
-            Dim port As String = sim.StandardOutput.ReadLine().Split(" "c)(1)
+        Using sim As New StandIn("--points " & points)
+            Dim port As String = sim.Port
             ' the serial meters go by their serial resource name, mapped to the stand-in's port
             Environment.SetEnvironmentVariable("VISA32_MAP", "ASRL3::INSTR=127.0.0.1:" & port)
             Dim resource As String = If(model.StartsWith("Narda"), "ASRL3::INSTR", "TCPIP0::127.0.0.1::" & port & "::SOCKET")
@@ -43,10 +39,7 @@ Public Class LiveVisaTests
                                               p.TracePoints = asked
                                               p.PreAmp = "Off"
                                           End Sub, 300, True)
-        Finally
-            sim.Kill()
-            sim.Dispose()
-        End Try
+        End Using
     End Function
 
     ''' <summary>

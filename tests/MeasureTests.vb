@@ -1,8 +1,5 @@
 Imports System.Configuration
-Imports System.Reflection
 Imports System.Text.RegularExpressions
-Imports System.Windows.Forms
-Imports WM9500
 
 ''' <summary>
 ''' Measuring from the main window, non-live: the analyser's traces come from DummyData, the probe
@@ -23,7 +20,6 @@ Public Class MeasureTests
         Return If(F IsNot Nothing, F.GetValue(Main), GetType(FormMain).GetProperty(Name, Flags).GetValue(Main))
     End Function
 
-    ''' <summary>FormMain as Program.Main shows it in measuring mode: Load takes this runner for a viewer, so its measuring-mode steps run here.</summary>
     Public Sub New()
         Directory.CreateDirectory(ApplicationInfo.SystemFolder)
         For Each N In {"SystemInfo.cnf", "ApplicationInfo.cnf", ConditionInfo.LastCondFileName}
@@ -35,10 +31,7 @@ Public Class MeasureTests
     End Sub
 
     Private Sub Open()
-        Main = New FormMain
-        RemoveHandler Main.Load, DirectCast([Delegate].CreateDelegate(GetType(EventHandler), Main, "FormMain_Load"), EventHandler)
-        Main.Show()
-        Assert.Equal(0, GetType(FormMain).GetMethod("InitForm", Flags).Invoke(Main, Nothing))
+        Main = StartMeasuring(New FormMain)
         Dim R As New FormResult With {.TopLevel = False, .FormBorderStyle = FormBorderStyle.None, .Dock = DockStyle.Fill, .AppInfo = M("AppInfo")}
         M("TabPageResult").Controls.Add(R) : R.Visible = True
         GetType(FormMain).GetField("FormR", Flags).SetValue(Main, R)
@@ -211,12 +204,11 @@ Public Class MeasureTests
     ''' <summary>Live: the analyser, the tracker and the DIO are their stand-ins; the tracker's probe sweeps over cell (0, 0).</summary>
     <Fact>
     Public Sub LiveRunMeasuresTheAnalyserWhereTheTrackerIs()
-        Dim Script As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "stubs", "InstrumentSim", "instrument_sim.py")
-        Dim Sim = Process.Start(New ProcessStartInfo("python3", """" & Script & """ --port 0 --points 501") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim Sim As New StandIn("--points 501")
         Dim Devices = {Tracker.Start(ConfigurationManager.AppSettings("StereoCameraAddress")), UsbIo.Start(ConfigurationManager.AppSettings("DioAddress"))}
         Try
             Dim Sys = Path.Combine(ApplicationInfo.SystemFolder, "SystemInfo.cnf"), App = Path.Combine(ApplicationInfo.SystemFolder, "ApplicationInfo.cnf")
-            File.WriteAllText(Sys, File.ReadAllText(Sys).Replace("::5025::", "::" & Sim.StandardOutput.ReadLine().Split(" "c)(1) & "::"))
+            File.WriteAllText(Sys, File.ReadAllText(Sys).Replace("::5025::", "::" & Sim.Port & "::"))
             File.WriteAllText(App, Regex.Replace(File.ReadAllText(App), "^(SA|DIO|StereoCamera), False", "$1, True", RegexOptions.Multiline))
             Main.Dispose() : Open()
             Dim Data As AreaData = M("MeasData")
@@ -234,7 +226,7 @@ Public Class MeasureTests
         Finally
             UsbIo.Trigger = False
             For Each D In Devices : D.Stop() : Next
-            Sim.Kill()
+            Sim.Dispose()
         End Try
     End Sub
 End Class

@@ -1,5 +1,3 @@
-Imports Plugin.Driver
-
 Public Class PluginDriversTests
     ''' <summary>
     ''' Every analyser model that PluginSa finds in plugins/ runs the measuring loop of FormMain

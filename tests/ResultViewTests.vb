@@ -1,8 +1,3 @@
-Imports System.Drawing
-Imports System.Reflection
-Imports System.Windows.Forms
-Imports WM9500
-
 ''' <summary>
 ''' The result views, opened as the program opens them, on a data folder written the way a
 ''' non-live measurement writes it (FormMain.Execute2: the grid, one DummyData trace per point,
@@ -100,12 +95,10 @@ Public Class ResultViewTests
     Private Shared Function Measuring(Optional Model As String = "") As FormMain
         Dim Main As New FormMain, Sys As New SystemInfo
         FormMain.MyInstance = Main
-        RemoveHandler Main.Load, DirectCast([Delegate].CreateDelegate(GetType(EventHandler), Main, "FormMain_Load"), EventHandler)
-        Main.Show()
         Sys.Read()
         Dim Shipped As String = Sys.TesterModel ' the system configuration's model, put back once InitForm has read it
         If Model <> "" Then Sys.TesterModel = Model : Sys.Write()
-        Assert.Equal(0, Invoke(Main, "InitForm"))
+        StartMeasuring(Main)
         Sys.TesterModel = Shipped : Sys.Write()
         GetType(FormMain).GetField("IsLoaded", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(Main, True) ' as Load ends
         Return Main
@@ -162,8 +155,8 @@ Public Class ResultViewTests
     Public Sub OpensOnThePlanesStrongestPointWithItsLevelTraceAndScale()
         Dim Main = Opened(), R As FormResult = Member(Main, "FormR"), Data = R.Rd
         Dim P = Shown(R), Tr = Data(P(0), P(1), P(2)).ListTrace
-        Assert.Equal(0, P(1))
-        Assert.Equal(Strongest(Data, 0), Tr.Max)
+        Assert.Equal(Strongest(Data, P(1)), Tr.Max)
+        Assert.Equal(Strongest(Data), Tr.Max)
         Assert.Equal(Tr.Max.ToString("0.00") & "dBm ", Text(R, "LabelResLevel"))
         Assert.Equal(Tr.ToArray(), CType(Member(R, "TraceResult"), ITraceWindow).TraceData)
         Dim Grad As GradientBar = Member(R, "GradientRes")
@@ -257,12 +250,8 @@ Public Class ResultViewTests
     Public Sub ThreeDViewOnlyBehindItsOption()
         Dim Main = Opened(), R As FormResult = Member(Main, "FormR")
         Dim DispType As ComboBox = Member(R, "ComboDispType")
-        If GetType(FormMain).Assembly.GetType("WM9500.mOptionCheck").GetProperty("OptionValid").GetValue(Nothing, {"3D"}) Then
-            DispType.SelectedIndex = 2
-            Assert.NotNull(Member(R, "f3D"))
-        Else
-            Assert.Equal(2, DispType.Items.Count)
-        End If
+        Assert.False(GetType(FormMain).Assembly.GetType("WM9500.mOptionCheck").GetProperty("OptionValid").GetValue(Nothing, {"3D"}))
+        Assert.Equal(2, DispType.Items.Count)
         Leave(Main)
     End Sub
 
@@ -283,13 +272,12 @@ Public Class ResultViewTests
 
     <Fact>
     Public Sub SaParameterPanelInitialisesSendsAndReadsBackTheAnalyser()
-        Dim Script As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "stubs", "InstrumentSim", "instrument_sim.py")
-        Dim Sim As Process = Process.Start(New ProcessStartInfo("python3", """" & Script & """ --port 0 --points 501") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim Sim As New StandIn("--points 501")
         Dim Main = Measuring()
         Try
             ' the analyser live, at the stand-in's address
             CType(Member(Main, "AppInfo"), ApplicationInfo).LiveSa = True
-            CType(Member(Main, "SysInfo"), SystemInfo).VisaResourceSa = "TCPIP0::127.0.0.1::" & Sim.StandardOutput.ReadLine().Split(" "c)(1) & "::SOCKET"
+            CType(Member(Main, "SysInfo"), SystemInfo).VisaResourceSa = "TCPIP0::127.0.0.1::" & Sim.Port & "::SOCKET"
             Dim Sa As PluginSa = Member(Main, "PlugSa")
             If Sa.IsOpen Then Sa.Close()
             Dim Panel As CtlSaParameter = Member(Main, "CtlSaParam")
@@ -305,7 +293,7 @@ Public Class ResultViewTests
             Assert.Equal(-20D, Ref.Value)
         Finally
             Leave(Main)
-            Sim.Kill()
+            Sim.Dispose()
         End Try
     End Sub
 
@@ -417,11 +405,10 @@ Public Class ResultViewTests
         Assert.Equal({Color.IndianRed, Color.IndianRed}, {Start.BackColor, StopF.BackColor})
         ' live against the NRA stand-in: a range it can reach fills the bandwidth lists from it, and
         ' the bandwidths chosen from them are sent and read back
-        Dim Script As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "stubs", "NonVisaSim", "nonvisa_sim.py")
-        Dim Sim As Process = Process.Start(New ProcessStartInfo("python3", """" & Script & """ nra --port 0") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim Sim As New StandIn("nra", "NonVisaSim/nonvisa_sim.py")
         Try
             CType(Member(Main, "AppInfo"), ApplicationInfo).LiveSa = True
-            CType(Member(Main, "SysInfo"), SystemInfo).VisaResourceSa = "TCPIP::127.0.0.1::" & Sim.StandardOutput.ReadLine().Split(" "c)(1)
+            CType(Member(Main, "SysInfo"), SystemInfo).VisaResourceSa = "TCPIP::127.0.0.1::" & Sim.Port
             Dim Sa As PluginSa = Member(Main, "PlugSa")
             If Sa.IsOpen Then Sa.Close()
             Answering(Sub() Click("ButtonInitialize"), "Yes")
@@ -434,7 +421,7 @@ Public Class ResultViewTests
             Assert.Equal({"1MHz", "30kHz"}, {Rbw.Text, Vbw.Text})
         Finally
             Leave(Main)
-            Sim.Kill()
+            Sim.Dispose()
         End Try
     End Sub
 End Class

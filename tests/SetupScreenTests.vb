@@ -1,8 +1,4 @@
 Imports System.Configuration
-Imports System.Drawing
-Imports System.Reflection
-Imports System.Windows.Forms
-Imports WM9500
 
 ''' <summary>
 ''' The set-up screens, each opened from the main window (measuring mode, non-live) as the program
@@ -19,10 +15,7 @@ Public Class SetupScreenTests
     Public Sub New()
         Main = New FormMain
         Saved = Directory.GetFiles(Sys).ToDictionary(Function(f) f, Function(f) File.ReadAllBytes(f))
-        ' Load would take this runner for a viewer: InitForm runs the measuring-mode start instead.
-        RemoveHandler Main.Load, DirectCast([Delegate].CreateDelegate(GetType(EventHandler), Main, "FormMain_Load"), EventHandler)
-        Main.Show()
-        Assert.Equal(0, GetType(FormMain).GetMethod("InitForm", Flags).Invoke(Main, Nothing))
+        StartMeasuring(Main)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

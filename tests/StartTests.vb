@@ -1,25 +1,17 @@
-Imports System.Reflection
 Imports System.Threading
-Imports System.Windows.Forms
-Imports WM9500
 
 Public Class StartTests
     ''' <summary>
     ''' A first start (the shipped LastCondition.csv copied to the system folder) comes up in
-    ''' measuring mode, and File, Exit saves the last condition. Load takes a process not named
-    ''' WM9500 (this runner) for a viewer, so the form is shown without it and runs InitForm,
-    ''' which Load runs in measuring mode.
+    ''' measuring mode, and File, Exit saves the last condition.
     ''' </summary>
     <Fact>
     Public Sub StartsInMeasuringModeAndExitSavesTheLastCondition()
         Dim LastCond As String = Path.Combine(ApplicationInfo.SystemFolder, ConditionInfo.LastCondFileName)
         If File.Exists(LastCond) Then File.Delete(LastCond)
         Dim Flags = BindingFlags.NonPublic Or BindingFlags.Instance
-        Dim Main As New FormMain
+        Dim Main As FormMain = StartMeasuring(New FormMain)
         Dim Member = Function(Name As String) GetType(FormMain).GetProperty(Name, Flags).GetValue(Main)
-        RemoveHandler Main.Load, DirectCast([Delegate].CreateDelegate(GetType(EventHandler), Main, "FormMain_Load"), EventHandler)
-        Main.Show()
-        Assert.Equal(0, GetType(FormMain).GetMethod("InitForm", Flags).Invoke(Main, Nothing))
         Assert.True(Member("ButtonStart").Enabled)
 
         File.Delete(LastCond)

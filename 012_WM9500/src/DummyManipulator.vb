@@ -9,7 +9,7 @@ Public Class DummyManipulator
     Dim StopSW As Boolean = False
 
     Private Shared ReadOnly m_instance As New DummyManipulator()
-    ' Keys held down, kept from the key messages of every window of the program (in place of user32 GetAsyncKeyState).
+    ' Keys held down, kept from the key messages of every window of the program.
     Private Shared ReadOnly KeysDown As New HashSet(Of Integer)
     Public Shared Function GetAsyncKeyState(ByVal vKey As Integer) As Short
         SyncLock KeysDown

@@ -1,5 +1,7 @@
 Option Compare Text
 Imports System.IO
+Imports SubroutinesForm
+Imports SubroutinesProcess
 Public Class FormConfig
     Private SysInfoValue As New SystemInfo
     Private DevInfoValue As New DeviceInfo

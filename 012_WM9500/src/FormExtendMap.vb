@@ -3,6 +3,7 @@ Option Explicit On
 Imports System.Drawing
 Imports System.Windows.Forms
 Imports Plugin
+Imports Plugin.DataCreater
 
 ''' <summary>
 ''' Hidden tool window that lays the noise map over the measured area's background picture. Closing

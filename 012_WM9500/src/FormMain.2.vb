@@ -1,6 +1,7 @@
 Option Compare Text
 
 Imports ChartDirector
+Imports Microsoft.DirectX.Direct3D
 Imports SpectrumAnalyzerInterfaces
 Imports System.Drawing.Printing
 Imports System.Globalization

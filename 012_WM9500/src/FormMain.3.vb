@@ -4,6 +4,7 @@ Imports System.IO
 Imports System.Xml.Serialization
 Imports Plugin.Driver
 Imports WM9500.My.Resources
+Imports WM9500.NoiseCondition
 Imports WM9500.NoiseUnit
 
 Partial Public Class FormMain

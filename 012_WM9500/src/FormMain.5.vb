@@ -5,6 +5,7 @@ Imports System
 Imports System.Math
 Imports System.Windows
 Imports Plugin
+Imports Plugin.FileEx
 Imports WM9500.FileEx
 Imports Plugin.Driver
 Imports ChartDirector
@@ -12,6 +13,7 @@ Imports iTextSharp.text
 Imports iTextSharp.text.pdf
 Imports SpectrumAnalyzerInterfaces
 Imports System.Xml.Serialization
+Imports Plugin.Stat
 Imports System.Xml.XPath
 Imports Microsoft.WindowsAPICodePack.DirectX.Controls
 

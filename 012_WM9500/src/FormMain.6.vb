@@ -5,6 +5,7 @@ Imports System.Reflection.Assembly
 Imports System.Text
 Imports Microsoft.WindowsAPICodePack.DirectX.Controls
 Imports Plugin.Common
+Imports Plugin.Device
 
 Imports WM9500.DirectX.Controls
 Imports WM9500.My.Resources

@@ -7,6 +7,7 @@ Imports System.Runtime.InteropServices
 
 Imports System.IO.Ports
 
+Imports WM9500.MyMath
 
 Partial Public Class FormMain
     Inherits System.Windows.Forms.Form

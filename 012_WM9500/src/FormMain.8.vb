@@ -3,8 +3,12 @@ Option Compare Text
 Imports System.Convert
 Imports System.Runtime.InteropServices
 Imports Microsoft.WindowsAPICodePack
+Imports Microsoft.WindowsAPICodePack.DirectX.Direct3D11
+Imports Microsoft.WindowsAPICodePack.DirectX.DirectXgi
+Imports netchartdir
 
 Imports Plugin
+Imports Plugin.PlugManager
 Imports Plugin.Common
 
 

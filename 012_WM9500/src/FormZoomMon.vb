@@ -1,3 +1,4 @@
+Imports SA_Interface
 
 Public Class FormZoomMon
     Private _PlugWebCam As PluginWebCamera

@@ -322,6 +322,8 @@ Public Class ChangeInstInfo
 End Class
 
 Public Class ControlCapture
+    Private Declare Function PrintWindow Lib "User32.dll" (hwnd As IntPtr, hDC As IntPtr, nFlags As Integer) As Boolean
+
     Public Shared Function Capture0(ctrl As Control) As Bitmap
         Dim bmp As New Bitmap(ctrl.Width, ctrl.Height)
         ctrl.DrawToBitmap(bmp, New Rectangle(0, 0, ctrl.Width, ctrl.Height))
@@ -329,17 +331,24 @@ Public Class ControlCapture
     End Function
 
     ''' <summary>
-    ''' The control renders itself into the bitmap (DrawToBitmap in place of user32 PrintWindow),
-    ''' so covered parts are captured too.
+    ''' PrintWindow asks the window to render itself into the bitmap's DC, so covered parts are
+    ''' captured too. The DC must be released before the Graphics is disposed.
     ''' </summary>
     Public Shared Function Capture1(ctrl As Control) As Bitmap
-        Return Capture0(ctrl)
+        Dim bmp As New Bitmap(ctrl.Width, ctrl.Height)
+        Dim g As Graphics = Graphics.FromImage(bmp)
+
+        Dim hDC As IntPtr = g.GetHdc()
+        PrintWindow(ctrl.Handle, hDC, 0)
+        g.ReleaseHdc(hDC)
+
+        g.Dispose()
+        Return bmp
     End Function
 
     ''' <summary>
-    ''' Copies the control's client area as the screen shows it once repainted (CopyFromScreen in
-    ''' place of a gdi32 BitBlt), so overlapping windows appear in the image; a part off the
-    ''' screen stays blank.
+    ''' Copies the control's client area as the screen shows it once repainted, so overlapping
+    ''' windows appear in the image; a part off the screen stays blank.
     ''' </summary>
     Public Shared Function Capture2(ctrl As Control) As Bitmap
         Application.DoEvents()

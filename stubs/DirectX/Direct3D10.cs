@@ -1,6 +1,6 @@
 // Stand-in for the Windows API Code Pack DirectX library, namespace Microsoft.WindowsAPICodePack.DirectX.Direct3D10:
 // the device, resources, pipeline stages and effect types that the 3D view (Form3Ddisp) calls. It keeps the
-// state the caller sets, copies buffer and texture data into memory it owns, and draws nothing.
+// state the caller sets and draws nothing.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -76,40 +76,28 @@ namespace Microsoft.WindowsAPICodePack.DirectX.Direct3D10
     public struct PassDescription { public string Name; public IntPtr InputAssemblerInputSignature; public uint InputAssemblerInputSignatureSize; }
     public struct EffectTechniqueDescription { public string Name; public uint Passes; }
 
-    // A buffer keeps a copy of its initial data, as Direct3D does when the buffer is created.
     public class D3DBuffer : IDisposable
     {
-        public BufferDescription Description { get; private set; }
-        public byte[] Data { get; private set; }
-        internal D3DBuffer(BufferDescription d, SubresourceData[] init)
-        {
-            Description = d; Data = new byte[d.ByteWidth];
-            if (init != null && init.Length > 0 && init[0].SystemMemory != IntPtr.Zero) Marshal.Copy(init[0].SystemMemory, Data, 0, Data.Length);
-        }
         public void Dispose() { }
     }
 
-    // A texture keeps its pixels; Map hands out unmanaged memory that Unmap copies back.
+    // Map hands out unmanaged memory of the texture's size, freed by Unmap.
     public class Texture2D : IDisposable
     {
         IntPtr mapped;
-        public Texture2DDescription Description { get; private set; }
-        public byte[] Pixels { get; private set; }
-        internal uint RowPitch { get { return Description.Width * (Description.Format == Format.R32G32B32A32_Float ? 16u : 4u); } }
+        readonly uint rowPitch, size;
 
-        internal Texture2D(Texture2DDescription d) { Description = d; Pixels = new byte[RowPitch * d.Height]; }
+        internal Texture2D(Texture2DDescription d) { rowPitch = d.Width * (d.Format == Format.R32G32B32A32_Float ? 16u : 4u); size = rowPitch * d.Height; }
 
         public MappedTexture2D Map(uint subresource, Map mapType, MapOptions mapOptions)
         {
-            if (mapped == IntPtr.Zero) mapped = Marshal.AllocHGlobal(Pixels.Length);
-            Marshal.Copy(Pixels, 0, mapped, Pixels.Length);
-            return new MappedTexture2D { Data = mapped, RowPitch = RowPitch };
+            if (mapped == IntPtr.Zero) mapped = Marshal.AllocHGlobal((int)size);
+            return new MappedTexture2D { Data = mapped, RowPitch = rowPitch };
         }
 
         public void Unmap(uint subresource)
         {
             if (mapped == IntPtr.Zero) return;
-            Marshal.Copy(mapped, Pixels, 0, Pixels.Length);
             Marshal.FreeHGlobal(mapped); mapped = IntPtr.Zero;
         }
 
@@ -117,10 +105,10 @@ namespace Microsoft.WindowsAPICodePack.DirectX.Direct3D10
     }
 
     public class RenderTargetView : IDisposable { public Texture2D Resource { get; internal set; } public void Dispose() { } }
-    public class DepthStencilView { public Texture2D Resource { get; internal set; } public DepthStencilViewDescription Description { get; internal set; } }
-    public class ShaderResourceView { public Texture2D Resource { get; internal set; } public ShaderResourceViewDescription Description { get; internal set; } }
-    public class RasterizerState { public RasterizerDescription Description { get; internal set; } }
-    public class InputLayout { public InputElementDescription[] Elements { get; internal set; } }
+    public class DepthStencilView { public Texture2D Resource { get; internal set; } }
+    public class ShaderResourceView { public Texture2D Resource { get; internal set; } }
+    public class RasterizerState { }
+    public class InputLayout { }
 
     public class IndexBuffer
     {
@@ -161,43 +149,33 @@ namespace Microsoft.WindowsAPICodePack.DirectX.Direct3D10
         public InputAssemblerStage IA { get; private set; }
         public RasterizerStage RS { get; private set; }
         public OutputMergerStage OM { get; private set; }
-        public ColorRgba LastClearColor { get; private set; }
-        public long DrawnIndices { get; private set; }
 
         public static D3DDevice CreateDeviceAndSwapChain(IntPtr windowHandle)
         {
             return new D3DDevice { SwapChain = new SwapChain(windowHandle), IA = new InputAssemblerStage(), RS = new RasterizerStage(), OM = new OutputMergerStage() };
         }
 
-        public D3DBuffer CreateBuffer(BufferDescription description, params SubresourceData[] initialData) { return new D3DBuffer(description, initialData); }
+        public D3DBuffer CreateBuffer(BufferDescription description, params SubresourceData[] initialData) { return new D3DBuffer(); }
         public Texture2D CreateTexture2D(Texture2DDescription description) { return new Texture2D(description); }
         public RenderTargetView CreateRenderTargetView(Texture2D resource) { return new RenderTargetView { Resource = resource }; }
-        public DepthStencilView CreateDepthStencilView(Texture2D resource, DepthStencilViewDescription description) { return new DepthStencilView { Resource = resource, Description = description }; }
-        public ShaderResourceView CreateShaderResourceView(Texture2D resource, ShaderResourceViewDescription description) { return new ShaderResourceView { Resource = resource, Description = description }; }
-        public RasterizerState CreateRasterizerState(RasterizerDescription description) { return new RasterizerState { Description = description }; }
+        public DepthStencilView CreateDepthStencilView(Texture2D resource, DepthStencilViewDescription description) { return new DepthStencilView { Resource = resource }; }
+        public ShaderResourceView CreateShaderResourceView(Texture2D resource, ShaderResourceViewDescription description) { return new ShaderResourceView { Resource = resource }; }
+        public RasterizerState CreateRasterizerState(RasterizerDescription description) { return new RasterizerState(); }
         public InputLayout CreateInputLayout(InputElementDescription[] inputElements, IntPtr shaderBytecodeWithInputSignature, uint shaderBytecodeWithInputSignatureSize)
-        { return new InputLayout { Elements = inputElements }; }
-        public Effect CreateEffectFromCompiledBinary(BinaryReader binaryReader)
-        {
-            var ms = new MemoryStream();
-            binaryReader.BaseStream.CopyTo(ms);
-            return new Effect(ms.ToArray());
-        }
+        { return new InputLayout(); }
+        public Effect CreateEffectFromCompiledBinary(BinaryReader binaryReader) { return new Effect(); }
 
-        public void ClearRenderTargetView(RenderTargetView renderTargetView, ColorRgba colorRgba) { LastClearColor = colorRgba; }
+        public void ClearRenderTargetView(RenderTargetView renderTargetView, ColorRgba colorRgba) { }
         public void ClearDepthStencilView(DepthStencilView depthStencilView, ClearOptions clearOptions, float depth, byte stencil) { }
         public void ClearState() { IA = new InputAssemblerStage(); RS = new RasterizerStage(); OM = new OutputMergerStage(); }
-        public void DrawIndexed(uint indexCount, uint startIndexLocation, int baseVertexLocation) { DrawnIndices += indexCount; }
-        public void DrawIndexedInstanced(uint indexCountPerInstance, uint instanceCount, uint startIndexLocation, int baseVertexLocation, uint startInstanceLocation)
-        { DrawnIndices += (long)indexCountPerInstance * instanceCount; }
+        public void DrawIndexed(uint indexCount, uint startIndexLocation, int baseVertexLocation) { }
+        public void DrawIndexedInstanced(uint indexCountPerInstance, uint instanceCount, uint startIndexLocation, int baseVertexLocation, uint startInstanceLocation) { }
     }
 
-    // An effect holds the compiled binary and the values set on its variables, looked up by name.
+    // An effect holds the values set on its variables, looked up by name.
     public class Effect
     {
         readonly Dictionary<string, EffectVariable> vars = new Dictionary<string, EffectVariable>();
-        public byte[] Binary { get; private set; }
-        internal Effect(byte[] binary) { Binary = binary; }
         public EffectTechnique GetTechniqueByName(string name) { return new EffectTechnique(name); }
         public EffectVariable GetVariableByName(string name)
         {

@@ -31,7 +31,6 @@ namespace Microsoft.WindowsAPICodePack.DirectX.Graphics
     {
         SwapChainDescription desc;
         Texture2D buffer;
-        public uint PresentCount { get; private set; }
 
         internal SwapChain(IntPtr window)
         {
@@ -57,6 +56,6 @@ namespace Microsoft.WindowsAPICodePack.DirectX.Graphics
             });
         }
 
-        public void Present(uint syncInterval, PresentOptions options) { PresentCount++; }
+        public void Present(uint syncInterval, PresentOptions options) { }
     }
 }

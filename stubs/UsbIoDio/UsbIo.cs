@@ -10,7 +10,7 @@ using System.Threading;
 public static class UsbIo
 {
     public static bool Trigger { get; set; }
-    public static int OutPort { get; private set; }
+    static int OutPort;
 
     public static void Main(string[] args)
     {

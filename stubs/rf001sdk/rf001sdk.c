@@ -70,13 +70,6 @@ int rf001_get_firmware_version(void *handle, uint8_t *major, uint8_t *minor)
     return SUCCESS;
 }
 
-int rf001_get_serial_number(void *handle, char *buffer)
-{
-    if (handle != HANDLE || !opened) return INVALID_HANDLE;
-    strcpy(buffer, SERIAL);
-    return SUCCESS;
-}
-
 int rf001_get_alarm(void *handle, int *alarm)
 {
     if (handle != HANDLE || !opened) return INVALID_HANDLE;

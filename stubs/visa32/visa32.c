@@ -1,6 +1,6 @@
 /* Stand-in for the VISA C library (visa32): the vi* functions that 008_Plugin's VisaNS module
  * declares (Lib "visa32.dll"), doing real reads and writes over TCP.
- * Mono finds it as libvisa32.so beside Plugin.dll (built by visa32.proj into bin/WM9500/).
+ * Mono finds it as libvisa32.so beside Plugin.dll (built by visa32.csproj into bin/WM9500/).
  *
  * Resources: "TCPIP[n]::host::port::SOCKET" connects to host:port. Any other name (GPIB0::17::INSTR,
  * ASRL3::INSTR, TCPIP0::host::INSTR, USB...) is looked up in the setting VISA32_MAP, an environment

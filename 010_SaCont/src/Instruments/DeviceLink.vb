@@ -1,7 +1,6 @@
 Imports System.Configuration
 Imports System.IO
 Imports System.Net.Sockets
-Imports Plugin
 
 Namespace Instruments
 ''' <summary>

@@ -1,6 +1,3 @@
-Imports Plugin
-Imports Plugin.Driver
-
 Namespace Instruments
 ''' <summary>
 ''' DIO of the hand-held probe: input bit 0 is the trigger switch, output bit 0 the LED. Each call

@@ -346,7 +346,7 @@ Namespace Instruments
             ' The log level depends on whether the query went through, not on the code the meter
             ' returned.
             If errInt = 0 Then
-                Logging.Write(msg, Logging.Level.Warn)
+                Logging.Write(msg, Logging.Level.Msg)
             Else
                 Logging.Write(msg, Logging.Level.Errs)
             End If

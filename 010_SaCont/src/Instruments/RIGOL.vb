@@ -338,7 +338,7 @@ Public Class RIGOL
         End If
 
         Sw.Stop()
-        ' The elapsed transfer time is logged at level L3.
+        ' The elapsed transfer time is logged at level Msg.
         WriteLog("<== ", Sw.Elapsed.TotalMilliseconds.ToString("0.00") & " ms", Plugin.Logging.Level.Msg)
         Return Status
     End Function

@@ -1,6 +1,3 @@
-Imports Plugin
-Imports Plugin.Driver
-
 Namespace Instruments
 ''' <summary>
 ''' OptiTrack stereo camera that tracks the probe (the models of SystemInfo.cnf SensorModel). In

@@ -1,8 +1,6 @@
 Imports System.Drawing
 Imports System.IO
 Imports System.Windows.Forms
-Imports Plugin
-Imports Plugin.Driver
 
 Namespace Instruments
 ''' <summary>
