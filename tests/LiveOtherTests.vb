@@ -12,9 +12,11 @@ Public Class LiveOtherTests
         Dim trace() As Double = LiveRound("Narda NRA-3000RX", "nra", "TCPIP::127.0.0.1::{0}", Sub(p) p.NRAUnitStr = "DBM")
         Assert.Equal(501, trace.Length)
         Assert.Equal(-30.0, trace(250), 2)
-        trace = LiveRound("Ona", "ona", "TCPIP0::127.0.0.1::{0}::SOCKET", Nothing)
+        Dim ona As SaParameter = Nothing
+        trace = LiveRound("Ona", "ona", "TCPIP0::127.0.0.1::{0}::SOCKET", Sub(p) ona = p)
         Assert.Equal(501, trace.Length)
         Assert.Equal(-30.0, trace(250), 2)
+        Assert.Equal(0.02, ona.SweepTimeS, 3) ' read back in seconds: the stand-in's shortest sweep
         ' a carrier of -30 dBm at 150 MHz, swept from 100 to 500 MHz in steps of the 1 MHz RBW
         trace = LiveRound("RFNet RF001", Nothing, "", Nothing)
         Assert.Equal(401, trace.Length)

@@ -206,33 +206,38 @@ Public Class MeasureTests
         Assert.False(M("ButtonSave").Enabled)
     End Sub
 
-    ''' <summary>Live: the analyser, the tracker and the DIO are their stand-ins; the tracker's probe sweeps over cell (0, 0).</summary>
+    ''' <summary>
+    ''' Live: the analyser (the R3132; the RF001 receiver, with the 11 points of its default span and RBW), the
+    ''' tracker and the DIO are their stand-ins; the tracker's probe sweeps over cell (0, 0).
+    ''' </summary>
     <Fact>
     Public Sub LiveRunMeasuresTheAnalyserWhereTheTrackerIs()
-        Dim Script As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "stubs", "InstrumentSim", "instrument_sim.py")
-        Dim Sim = Process.Start(New ProcessStartInfo("python3", """" & Script & """ --port 0 --points 501") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Dim Devices = {Tracker.Start(ConfigurationManager.AppSettings("StereoCameraAddress")), UsbIo.Start(ConfigurationManager.AppSettings("DioAddress"))}
-        Try
-            Dim Sys = Path.Combine(ApplicationInfo.SystemFolder, "SystemInfo.cnf"), App = Path.Combine(ApplicationInfo.SystemFolder, "ApplicationInfo.cnf")
-            File.WriteAllText(Sys, File.ReadAllText(Sys).Replace("::5025::", "::" & Sim.StandardOutput.ReadLine().Split(" "c)(1) & "::"))
-            File.WriteAllText(App, Regex.Replace(File.ReadAllText(App), "^(SA|DIO|StereoCamera), False", "$1, True", RegexOptions.Multiline))
-            Main.Dispose() : Open()
-            Dim Data As AreaData = M("MeasData")
-            Dim Started As Func(Of Boolean) = Function() M("ButtonAbort").Enabled, Measured As Func(Of Boolean) = Function() Data(0, 0, 0) IsNot Nothing
-            Me.Script({Started, Measured}.Concat(AbortSteps()).ToArray)
-            UsbIo.Trigger = True
-            M("ButtonStart").PerformClick()
-            Dim Folder As String = M("PathOfTempData")
-            Folders.Add(Folder)
-            Dim Trace = File.ReadAllLines(Path.Combine(Folder, "X0000Y0000Z0000.csv")).Select(Function(l) CDbl(l)).ToArray
-            Assert.Equal(501, Trace.Length)
-            Dim Row = File.ReadAllLines(Path.Combine(Folder, "Result.csv")).Last(Function(l) l <> "").Split(","c)
-            Assert.True(CDbl(Row(1)) >= 0 AndAlso CDbl(Row(1)) < 100 AndAlso CDbl(Row(3)) >= 0 AndAlso CDbl(Row(3)) < 100, String.Join(",", Row))
-            Assert.Equal(Trace.Max, CDbl(Row(5)), 3)
-        Finally
-            UsbIo.Trigger = False
-            For Each D In Devices : D.Stop() : Next
-            Sim.Kill()
-        End Try
+        For Each Round In {("Advantest R3132", 501), ("RFNet RF001", 11)}
+            Dim Script As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "stubs", "InstrumentSim", "instrument_sim.py")
+            Dim Sim = Process.Start(New ProcessStartInfo("python3", """" & Script & """ --port 0 --points " & Round.Item2) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim Devices = {Tracker.Start(ConfigurationManager.AppSettings("StereoCameraAddress")), UsbIo.Start(ConfigurationManager.AppSettings("DioAddress"))}
+            Try
+                Dim Sys = Path.Combine(ApplicationInfo.SystemFolder, "SystemInfo.cnf"), App = Path.Combine(ApplicationInfo.SystemFolder, "ApplicationInfo.cnf")
+                File.WriteAllText(Sys, Regex.Replace(Regex.Replace(File.ReadAllText(Sys), "::\d+::", "::" & Sim.StandardOutput.ReadLine().Split(" "c)(1) & "::"), "^TesterModel, [^,]*", "TesterModel, " & Round.Item1, RegexOptions.Multiline))
+                File.WriteAllText(App, Regex.Replace(File.ReadAllText(App), "^(SA|DIO|StereoCamera|ExecuteWithInitSa), False", "$1, True", RegexOptions.Multiline))
+                Main.Dispose() : Open()
+                Dim Data As AreaData = M("MeasData")
+                Dim Started As Func(Of Boolean) = Function() M("ButtonAbort").Enabled, Measured As Func(Of Boolean) = Function() Data(0, 0, 0) IsNot Nothing
+                Me.Script({Started, Measured}.Concat(AbortSteps()).ToArray)
+                UsbIo.Trigger = True
+                M("ButtonStart").PerformClick()
+                Dim Folder As String = M("PathOfTempData")
+                Folders.Add(Folder)
+                Dim Trace = File.ReadAllLines(Path.Combine(Folder, "X0000Y0000Z0000.csv")).Select(Function(l) CDbl(l)).ToArray
+                Assert.Equal(Round.Item2, Trace.Length)
+                Dim Row = File.ReadAllLines(Path.Combine(Folder, "Result.csv")).Last(Function(l) l <> "").Split(","c)
+                Assert.True(CDbl(Row(1)) >= 0 AndAlso CDbl(Row(1)) < 100 AndAlso CDbl(Row(3)) >= 0 AndAlso CDbl(Row(3)) < 100, String.Join(",", Row))
+                Assert.Equal(Trace.Max, CDbl(Row(5)), 3)
+            Finally
+                UsbIo.Trigger = False
+                For Each D In Devices : D.Stop() : Next
+                Sim.Kill()
+            End Try
+        Next
     End Sub
 End Class

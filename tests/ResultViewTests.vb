@@ -303,6 +303,16 @@ Public Class ResultViewTests
             Click("btnGetParam")
             Assert.Equal("10 MHz", Start.Value & " " & Text(Panel, "ComboFreqStartUnit"))
             Assert.Equal(-20D, Ref.Value)
+            Leave(Main)
+            ' a field meter reads its panel's items one by one: the probe comes from the meter (its serial port mapped to the stand-in)
+            Environment.SetEnvironmentVariable("VISA32_MAP", "ASRL3::INSTR=127.0.0.1:" & CType(Member(Main, "SysInfo"), SystemInfo).VisaResourceSa.Split(":"c)(4))
+            Main = Measuring("Narda NBM-520")
+            CType(Member(Main, "AppInfo"), ApplicationInfo).LiveSa = True
+            CType(Member(Main, "SysInfo"), SystemInfo).VisaResourceSa = "ASRL3::INSTR"
+            CType(Member(Main, "PlugSa"), PluginSa).Close()
+            Panel = Member(Main, "CtlSaParam")
+            Click("btnGetParam")
+            Assert.Equal("SIM-PROBE", Panel.Controls.OfType(Of Label).First(Function(l) CStr(l.Tag) = "Probe").Text)
         Finally
             Leave(Main)
             Sim.Kill()

@@ -26,6 +26,23 @@ Public Class StartTests
         Member("MenuFileExit").PerformClick()
         Assert.True(Main.IsDisposed)
         Assert.True(File.Exists(LastCond))
+
+        ' these models start as well
+        Dim Sys As New SystemInfo
+        Sys.Read()
+        Dim Shipped As String = Sys.TesterModel
+        Try
+            For Each Model In {"Narda THM1176", "Anritsu MS2661B", "R&S RTM-2000", "Keysight MXR"}
+                Sys.TesterModel = Model : Sys.Write()
+                Main = New FormMain
+                RemoveHandler Main.Load, DirectCast([Delegate].CreateDelegate(GetType(EventHandler), Main, "FormMain_Load"), EventHandler)
+                Main.Show()
+                Assert.Equal(0, GetType(FormMain).GetMethod("InitForm", Flags).Invoke(Main, Nothing))
+                Main.Dispose()
+            Next
+        Finally
+            Sys.TesterModel = Shipped : Sys.Write()
+        End Try
     End Sub
 
     ''' <summary>

@@ -702,6 +702,8 @@ Public Class CtlSaParameter
         Try
             Dim SaParam As New Driver.SaParameter
             SaParam.SetDefaults()
+            ' the panel's items, which the field meters read back one by one
+            GetParam(SaParam)
 
             If ercd = 0 Then
                 ercd = PlugSa.ReadParams(SaParam, True)

@@ -263,7 +263,7 @@ Partial Public Class FormMain
     ''' nowTrace
     ''' </summary>
     ''' <remarks></remarks>
-    Private nowTrace As TraceData
+    Private nowTrace As New TraceData
 
     'Windows フォーム デザイナで必要です。
     Private components As System.ComponentModel.IContainer

@@ -65,6 +65,9 @@ Public Class InstUnit
         ElseIf Name = "RFNet RF001" Then
             Rst = iKind.RF001
             UnitType_ = NoiseUnit.Series.dBm
+        ElseIf Name = "R&S RTM-2000" OrElse Name.Contains("MXR") Then
+            Rst = iKind.RTM2000
+            UnitType_ = NoiseUnit.Series.dBm
         Else
             Rst = iKind.NormalSA
             UnitType_ = NoiseUnit.Series.dBm

@@ -13,6 +13,8 @@ Namespace Driver
             AttDb = CInt(Val(DefParamValue("ATT")))
             TraceMode = [Enum].Parse(GetType(TraceModeType), DefParamValue("Trace Mode"))
             SweepCount = CInt(Val(DefParamValue("Sweep Count")))
+            ' the driver's sweep takes one point per RBW step over the span
+            TracePoints = CInt((FreqStopHz - FreqStartHz) / RbwHz) + 1
         End Sub
     End Class
 End Namespace

@@ -18,13 +18,14 @@ Namespace Instruments
 
         '~~~ Support
         Private ReadOnly RbwItemsHzValue As Long() =
-           New Long() {}
+           New Long() {1 * MHz}
 
         Private ReadOnly VbwItemsHzValue As Long() =
-           New Long() {}
+           New Long() {1 * MHz}
 
         Private ReadOnly DetectorItemsValue As Plugin.Driver.SaParameter.DetectorType() =
-           New Plugin.Driver.SaParameter.DetectorType() {}
+           New Plugin.Driver.SaParameter.DetectorType() {Plugin.Driver.SaParameter.DetectorType.Normal, Plugin.Driver.SaParameter.DetectorType.Positive,
+               Plugin.Driver.SaParameter.DetectorType.Negative, Plugin.Driver.SaParameter.DetectorType.Sample}
 
         Private ReadOnly PreampItemsValue As String() = New String() {}
 

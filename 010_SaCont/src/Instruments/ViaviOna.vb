@@ -575,7 +575,7 @@ Public Class ViaviOna
         End If
         Sockt.Send("SPECtrum:SWEEp:TIME?")
         Rsp = Sockt.Recv(2048)
-        timeSec = CDbl(Rsp) * MHz
+        timeSec = CDbl(Rsp)
     End Sub
 
     Private Sub SetDetector(ByVal detector As SaParameter.DetectorType)
