@@ -18,6 +18,19 @@ Public Class StartTests
         Member("MenuFileExit").PerformClick()
         Assert.True(Main.IsDisposed)
         Assert.True(File.Exists(LastCond))
+
+        ' these models start as well
+        Dim Sys As New SystemInfo
+        Sys.Read()
+        Dim Shipped As String = Sys.TesterModel
+        Try
+            For Each Model In {"Narda THM1176", "Anritsu MS2661B", "R&S RTM-2000", "Keysight MXR"}
+                Sys.TesterModel = Model : Sys.Write()
+                StartMeasuring(New FormMain).Dispose()
+            Next
+        Finally
+            Sys.TesterModel = Shipped : Sys.Write()
+        End Try
     End Sub
 
     ''' <summary>The exception of a failed start is logged, also one that Mono gives no TargetSite.</summary>

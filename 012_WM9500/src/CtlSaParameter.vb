@@ -451,6 +451,11 @@ Public Class CtlSaParameter
                             Case Else
                         End Select
                     End If
+                    ' The oscilloscope's waveform: its sample count and time span, as read from it.
+                    If SaParam.SaModelName = "R&S RTM-2000" Then
+                        SaParam.TracePoints = CInt(CDbl(SaParam.DefParamValue("TracePoints")))
+                        SaParam.SweepTimeS = UnitEx.RemoveSubUnit(SaParam.DefParamValue("SweepTime"))
+                    End If
                 Else
                     SaParam.YaxisUnit = ComboSaUnit.Text
                     ' The unit text minus "Hz" gives the prefix, for example "MHz" gives "M" and
@@ -702,6 +707,8 @@ Public Class CtlSaParameter
         Try
             Dim SaParam As New Driver.SaParameter
             SaParam.SetDefaults()
+            ' the panel's items, which the field meters read back one by one
+            GetParam(SaParam)
 
             If ercd = 0 Then
                 ercd = PlugSa.ReadParams(SaParam, True)

@@ -192,8 +192,9 @@ class Instrument:
             return self.block(struct.pack("<%df" % self.points, *self.trace()))
         if k == "CHAN:DATA":                       # float32, most significant byte first
             return self.block(struct.pack(">%df" % self.points, *self.trace()))
-        if k == "CHAN:DATA:HEAD":                  # start, stop, points, values per point
-            return "%s,%s,%d,1" % (fmt(self.start), fmt(self.stop), self.points)
+        if k == "CHAN:DATA:HEAD":                  # start, stop (s: 10 divisions of TIM:SCAL about TIM:POS), points, values per point
+            scale, pos = number(self.store.get("TIM:SCAL", "1E-3"))[0], number(self.store.get("TIM:POS", "0"))[0]
+            return "%s,%s,%d,1" % (fmt(pos - 5 * scale), fmt(pos + 5 * scale), self.points)
         if k == "WAV:DATA":                        # ASCII values, each followed by a comma
             return "".join("%.3f," % v for v in self.trace())
         if k == "XMA":                             # start index, count; in 0.01 dB

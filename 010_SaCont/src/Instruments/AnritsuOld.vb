@@ -18,13 +18,14 @@ Namespace Instruments
 
         '~~~ Support
         Private ReadOnly RbwItemsHzValue As Long() =
-           New Long() {}
+           New Long() {1 * KHz, 3 * KHz, 10 * KHz, 30 * KHz, 100 * KHz, 300 * KHz, 1 * MHz, 3 * MHz}
 
         Private ReadOnly VbwItemsHzValue As Long() =
-           New Long() {}
+           New Long() {1, 3, 10, 30, 100, 300, 1 * KHz, 3 * KHz, 10 * KHz, 30 * KHz, 100 * KHz, 300 * KHz, 1 * MHz, 3 * MHz}
 
         Private ReadOnly DetectorItemsValue As Plugin.Driver.SaParameter.DetectorType() =
-           New Plugin.Driver.SaParameter.DetectorType() {}
+           New Plugin.Driver.SaParameter.DetectorType() {Plugin.Driver.SaParameter.DetectorType.Normal, Plugin.Driver.SaParameter.DetectorType.Positive,
+               Plugin.Driver.SaParameter.DetectorType.Negative, Plugin.Driver.SaParameter.DetectorType.Sample}
 
         Private ReadOnly PreampItemsValue As String() = New String() {}
 

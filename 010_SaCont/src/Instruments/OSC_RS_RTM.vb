@@ -34,7 +34,9 @@ Namespace Instruments
 									 "Trig Source, 1,CB,_,EXT,CH1,EXT",
 									 "Trig Slope, 1,CB,_,POS,POS,NEG",
 									 "Trig Level, 1,T,V, 5,-10,10",
-									 "Trig Coupling, 1,CB,_,DC,DC,AC"}
+									 "Trig Coupling, 1,CB,_,DC,DC,AC",
+									 "TracePoints, 1,LV,,10000",
+									 "SweepTime, 1,LV,S,1"}
 			End Get
 		End Property
 		Public Property IsAbort() As Boolean Implements Driver.ISpectrumAnalyzer.IsAbort
@@ -268,6 +270,15 @@ Namespace Instruments
 					Case "Trig Coupling"
 						If ret = 0 Then QueryCmd("TRIG:EXT:COUP?", ans)
 						If ret = 0 Then Param.DefParamVal(i) = ans
+					Case "TracePoints"
+						' The waveform's sample count and time span come from the header of the
+						' channel's data: start, stop, sample count, values per sample.
+						If ret = 0 Then SendCmd("CHAN1:DATA:POIN DEF")
+						If ret = 0 Then QueryCmd("CHAN1:DATA:HEAD?", ans)
+						If ret = 0 Then Param.TracePoints = CInt(ans.Split(",")(2)) : Param.DefParamVal(i) = Param.TracePoints.ToString
+					Case "SweepTime"
+						If ret = 0 Then QueryCmd("CHAN1:DATA:HEAD?", ans)
+						If ret = 0 Then Param.SweepTimeS = CDbl(ans.Split(",")(1)) - CDbl(ans.Split(",")(0)) : Param.DefParamVal(i) = UnitEx.AddSubUnit(Param.SweepTimeS, "")
 				End Select
 			Next i
 
