@@ -229,6 +229,10 @@ Namespace Instruments
 			ret = SendCmd("STOP")
 			Dim ch As String = "1"
 			Dim TrigSour As String = "EXT"
+			' The waveform's sample count and time span come from the header of the channel's
+			' data: start, stop, sample count, values per sample.
+			Dim Head As String() = Nothing
+			If ret = 0 Then SendCmd("CHAN1:DATA:POIN DEF") : QueryCmd("CHAN1:DATA:HEAD?", ans) : Head = ans.Split(",")
 			For i As Integer = 0 To Param.DefParam.Length - 1
 				Select Case Param.DefParam(i).Name
 					Case "CH1 Coupling"
@@ -271,14 +275,9 @@ Namespace Instruments
 						If ret = 0 Then QueryCmd("TRIG:EXT:COUP?", ans)
 						If ret = 0 Then Param.DefParamVal(i) = ans
 					Case "TracePoints"
-						' The waveform's sample count and time span come from the header of the
-						' channel's data: start, stop, sample count, values per sample.
-						If ret = 0 Then SendCmd("CHAN1:DATA:POIN DEF")
-						If ret = 0 Then QueryCmd("CHAN1:DATA:HEAD?", ans)
-						If ret = 0 Then Param.TracePoints = CInt(ans.Split(",")(2)) : Param.DefParamVal(i) = Param.TracePoints.ToString
+						If ret = 0 Then Param.TracePoints = CInt(Head(2)) : Param.DefParamVal(i) = Param.TracePoints.ToString
 					Case "SweepTime"
-						If ret = 0 Then QueryCmd("CHAN1:DATA:HEAD?", ans)
-						If ret = 0 Then Param.SweepTimeS = CDbl(ans.Split(",")(1)) - CDbl(ans.Split(",")(0)) : Param.DefParamVal(i) = UnitEx.AddSubUnit(Param.SweepTimeS, "")
+						If ret = 0 Then Param.SweepTimeS = CDbl(Head(1)) - CDbl(Head(0)) : Param.DefParamVal(i) = UnitEx.AddSubUnit(Param.SweepTimeS, "")
 				End Select
 			Next i
 
