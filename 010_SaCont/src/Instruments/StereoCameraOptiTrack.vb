@@ -138,7 +138,9 @@ Public Class StereoCameraOptiTrack
     ''' <summary>Reads "x y z pitch yaw roll" into p; 1 when the tracker gives no pose.</summary>
     Private Function ReadPose(p() As Double) As Integer
         Try
-            Dim f() As String = Link.Query("POS").Split(" "c)
+            Dim r As String = Link.Query("POS")
+            If r = "NONE" Then Return 1
+            Dim f() As String = r.Split(" "c)
             For i As Integer = 0 To 5
                 p(i) = Double.Parse(f(i), Globalization.CultureInfo.InvariantCulture)
             Next
