@@ -139,7 +139,10 @@ Public Class MeasureTests
         Assert.Equal(401, Trace0.Length)
         Assert.Equal(Trace0.Max, P("50,50"), 3)
         Assert.True(P.ContainsKey("250,150"))
-        Assert.Equal(3, File.ReadAllLines(Path.Combine(Folder, "DataLog.csv")).Length)
+        ' DataLog.csv: [Data], then a line per stored trace (a cell swept again while S is still held adds a line of the same position).
+        Dim Log = File.ReadAllLines(Path.Combine(Folder, "DataLog.csv"))
+        Assert.Equal("[Data]", Log(0))
+        Assert.Equal(2, Log.Skip(1).Distinct.Count)
         ' The test map shows the measured cells in the colours of the scale (the higher peak nearer red, the lower nearer blue) and the others empty.
         Dim Map As Drawing.Bitmap = CType(M("PictureTestNoise"), PictureBox).Image
         Dim R As Drawing.Rectangle = M("PictTestNoise").NoiseMapRect
