@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
 using Plugin;
@@ -469,7 +470,7 @@ namespace HP856X.Instruments
 		public int QueryError(string ErrMsg)
 		{
 			int result = 0;
-			int num = Write("SYST:ERR?");
+			int num = Write("ERR?");
 			if (num == 0)
 			{
 				num = Read(ref ErrMsg, 256);
@@ -699,7 +700,7 @@ namespace HP856X.Instruments
 			}
 			else
 			{
-				string text = string.Format("ST {0}S", timeSec);
+				string text = string.Format(CultureInfo.InvariantCulture, "ST {0}S", timeSec);
 				if (num == 0)
 				{
 					num = Write(text);
@@ -831,7 +832,7 @@ namespace HP856X.Instruments
 		{
 			int num = 0;
 			string text = unit.ToUpper();
-			string text2 = string.Format("RL {0}{1}", level, text);
+			string text2 = string.Format(CultureInfo.InvariantCulture, "RL {0}{1}", level, text);
 			if (num == 0)
 			{
 				num = Write(text2);
@@ -859,7 +860,7 @@ namespace HP856X.Instruments
 		private int SetReferenceLevelOffset(double level)
 		{
 			int num = 0;
-			string text = string.Format("ROFFSET {0}DB", level);
+			string text = string.Format(CultureInfo.InvariantCulture, "ROFFSET {0}DB", level);
 			if (num == 0)
 			{
 				num = Write(text);
