@@ -66,19 +66,22 @@ namespace SpectrumAnalyzerInterfaces {
             var list = new List<SpectrumAnalyzerPlugin>();
             var type = typeof(ISpectrumAnalyzer).FullName;
 
-            // Any exception, such as an unloadable dll or a type load failure, ends the whole
-            // search, and plugins already collected are still returned.
+            // A file that cannot be loaded, such as an unloadable dll or a type load failure, is
+            // skipped and the search continues with the remaining files.
             try {
                 foreach (var file in Directory.GetFiles(directoryPath, "*.dll")) {
-                    foreach (var i in Assembly.LoadFrom(file).GetTypes()) {
-                        if (i.IsClass && i.IsPublic && !i.IsAbstract) {
-                            // The interface is matched by full name, so a class implementing an
-                            // ISpectrumAnalyzer from a separately loaded copy of this assembly is
-                            // still found.
-                            if (i.GetInterface(type) != null) {
-                                list.Add(new SpectrumAnalyzerPlugin(file, i.FullName));
+                    try {
+                        foreach (var i in Assembly.LoadFrom(file).GetTypes()) {
+                            if (i.IsClass && i.IsPublic && !i.IsAbstract) {
+                                // The interface is matched by full name, so a class implementing an
+                                // ISpectrumAnalyzer from a separately loaded copy of this assembly is
+                                // still found.
+                                if (i.GetInterface(type) != null) {
+                                    list.Add(new SpectrumAnalyzerPlugin(file, i.FullName));
+                                }
                             }
                         }
+                    } catch {
                     }
                 }
             } catch {
