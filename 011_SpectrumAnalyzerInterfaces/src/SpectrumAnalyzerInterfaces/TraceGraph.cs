@@ -1318,7 +1318,7 @@ namespace SpectrumAnalyzerInterfaces
 				float r = (float)((f - start) / (stop - start));
 				if (float.IsNaN(r) || float.IsInfinity(r)) throw new Exception("invalid value.");
 				var rect = GraphRectangle;
-				x = rect.X + rect.Width * r;
+				x = rect.Width * r;
 			}
 			catch (Exception)
 			{
