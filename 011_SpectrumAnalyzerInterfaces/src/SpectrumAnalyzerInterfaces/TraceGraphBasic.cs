@@ -517,7 +517,7 @@ namespace SpectrumAnalyzerInterfaces {
             double freqStar = (double)p.FreqSTAR;
             double sweepPoint = (double)p.PTS;
 
-            if (null == p || sweepPoint < 2) {
+            if (null == p || sweepPoint < 2 || 0 == freqStar) {
                 return;
             }
             // 点の間隔を(0.0〜1.0の範囲で)求める
@@ -683,7 +683,7 @@ namespace SpectrumAnalyzerInterfaces {
             decimal xMax = p.FreqSTOP;
 
             decimal freq;
-            if (LogScale) {
+            if (LogScale && 0 < xMin) {
                 freq = FromRangeAndRatioLog(xMin, xMax, ratio);
             }
             else {
