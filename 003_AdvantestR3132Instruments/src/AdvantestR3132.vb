@@ -670,7 +670,7 @@ Public Class AdvantestR3132
             If (retCode = 0) Then retCode = Write("AS 1")
         Else
             If (retCode = 0) Then retCode = Write("AS 0")
-            cmd = String.Format("SW {0}", timeSec)
+            cmd = String.Format(Globalization.CultureInfo.InvariantCulture, "SW {0}", timeSec)
             If (retCode = 0) Then retCode = Write(cmd)
         End If
 
@@ -767,7 +767,7 @@ Public Class AdvantestR3132
     Private Function SetReferenceLevel(ByVal level As Double) As Integer
         Dim retCode As Integer = 0, cmd As String
 
-        cmd = String.Format("RL {0}", level)
+        cmd = String.Format(Globalization.CultureInfo.InvariantCulture, "RL {0}", level)
         If (retCode = 0) Then retCode = Write(cmd)
 
         Return retCode
@@ -787,7 +787,7 @@ Public Class AdvantestR3132
         Dim retCode As Integer = 0, cmd As String
 
         ' ON is always sent, so the offset is enabled even when the level is 0.
-        cmd = String.Format("RO ON {0}", level)
+        cmd = String.Format(Globalization.CultureInfo.InvariantCulture, "RO ON {0}", level)
         If (retCode = 0) Then retCode = Write(cmd)
 
         Return retCode

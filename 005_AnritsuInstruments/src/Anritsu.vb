@@ -575,7 +575,7 @@ Public Class Anritsu
 
                 ' The value is in seconds with no unit suffix, e.g. the default 125 ms is sent as
                 ' ":SWE:TIME 0.125".
-                Dim cmd As String = String.Format(":SWE:TIME {0}", timeSec)
+                Dim cmd As String = String.Format(Globalization.CultureInfo.InvariantCulture, ":SWE:TIME {0}", timeSec)
                 If err = 0 Then err = Write(cmd)
             End If
         End If
@@ -692,7 +692,7 @@ Public Class Anritsu
     'Sets the Reference Level in current units, normally dBm
     Private Function SetReferenceLevel(ByVal level As Double, Optional ByVal traceNum As Integer = 1) As Integer
         Dim err As Integer = 0
-        Dim cmd As String = String.Format(":DISP:WIND{0}:TRAC:Y:RLEV {1}", traceNum, level)
+        Dim cmd As String = String.Format(Globalization.CultureInfo.InvariantCulture, ":DISP:WIND{0}:TRAC:Y:RLEV {1}", traceNum, level)
 
         If err = 0 Then err = Write(cmd)
         Return err
@@ -712,7 +712,7 @@ Public Class Anritsu
 
     Private Function SetReferenceLevelOffset(ByVal level As Double, Optional ByVal traceNum As Integer = 1) As Integer
         Dim err As Integer = 0
-        Dim cmd As String = String.Format(":DISP:WIND{0}:TRAC:Y:RLEV:OFFS {1}", traceNum, level)
+        Dim cmd As String = String.Format(Globalization.CultureInfo.InvariantCulture, ":DISP:WIND{0}:TRAC:Y:RLEV:OFFS {1}", traceNum, level)
 
         If err = 0 Then err = Write(cmd)
 

@@ -846,7 +846,7 @@ Public Class AnritsuMS2720T
         Else
             ' The time is sent in seconds without a unit suffix, e.g. 125 ms is written as
             ' 0.125.
-            Dim cmd As String = String.Format(":SWE:TIME {0}", timeSec)
+            Dim cmd As String = String.Format(Globalization.CultureInfo.InvariantCulture, ":SWE:TIME {0}", timeSec)
             If ret_val = 0 Then ret_val = Write(cmd)
         End If
         Return ret_val
@@ -980,7 +980,7 @@ Public Class AnritsuMS2720T
     Private Function SetReferenceLevel(ByVal level As Double,
               Optional ByVal traceNum As Integer = 1) As Integer
         Dim ret_val As Integer = 0
-        Dim cmd As String = String.Format(":DISP:WIND:TRAC:Y:RLEV {0}", level)
+        Dim cmd As String = String.Format(Globalization.CultureInfo.InvariantCulture, ":DISP:WIND:TRAC:Y:RLEV {0}", level)
         If ret_val = 0 Then ret_val = Write(cmd)
         Return ret_val
     End Function
@@ -1005,7 +1005,7 @@ Public Class AnritsuMS2720T
     Private Function SetReferenceLevelOffset(ByVal level As Double,
               Optional ByVal traceNum As Integer = 1) As Integer
         Dim ret_val As Integer = 0
-        Dim cmd As String = String.Format(":DISP:WIND:TRAC:Y:RLEV:OFFS {0}", level)
+        Dim cmd As String = String.Format(Globalization.CultureInfo.InvariantCulture, ":DISP:WIND:TRAC:Y:RLEV:OFFS {0}", level)
         If ret_val = 0 Then ret_val = Write(cmd)
         Return ret_val
     End Function

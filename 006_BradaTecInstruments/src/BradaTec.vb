@@ -730,7 +730,7 @@ Public Class BradaTec
             ' "ST 50 MS ".
             Dim stMs As Double = timeSec * KHz
 
-            Dim sendStr As String = String.Format("ST {0} MS ", stMs)
+            Dim sendStr As String = String.Format(Globalization.CultureInfo.InvariantCulture, "ST {0} MS ", stMs)
             If Status = 0 Then Status = Write(sendStr)
         End If
         CheckErrorForDebug()
@@ -858,7 +858,7 @@ Public Class BradaTec
         Dim unitStr As String = unit.ToUpper()
         ' unit must not be Nothing, because ToUpper is called on it. The name is sent upper-cased,
         ' so "dBm" goes out as "DBM".
-        Dim sendStr As String = String.Format("RL {0} {1} ", level, unitStr)
+        Dim sendStr As String = String.Format(Globalization.CultureInfo.InvariantCulture, "RL {0} {1} ", level, unitStr)
         If Status = 0 Then Status = Write(sendStr)
         CheckErrorForDebug()
         Return Status
@@ -902,7 +902,7 @@ Public Class BradaTec
             If Status = 0 Then Status = Write(sendStr)
         End If
 
-        sendStr = String.Format("RLO {0} ", level)
+        sendStr = String.Format(Globalization.CultureInfo.InvariantCulture, "RLO {0} ", level)
 
         If Status = 0 Then Status = Write(sendStr)
         CheckErrorForDebug()

@@ -893,7 +893,7 @@ Public Class KeySightBSA
             If ret = r.OK Then
                 ret = Write(":SWE:TIME:AUTO OFF")
             End If
-            Dim cmd As String = String.Format(":SWE:TIME {0}", timeSec)
+            Dim cmd As String = String.Format(Globalization.CultureInfo.InvariantCulture, ":SWE:TIME {0}", timeSec)
             If ret = r.OK Then
                 ret = Write(cmd)
             End If
@@ -1106,7 +1106,7 @@ Public Class KeySightBSA
         Dim ret As Integer = r.OK
 
         ' traceNum picks the display window, e.g. 1 with -20 gives ":DISP:WIND1:TRAC:Y:RLEV -20".
-        Dim cmd As String = String.Format(":DISP:WIND{0}:TRAC:Y:RLEV {1}", traceNum, level)
+        Dim cmd As String = String.Format(Globalization.CultureInfo.InvariantCulture, ":DISP:WIND{0}:TRAC:Y:RLEV {1}", traceNum, level)
         If ret = r.OK Then
             ret = Write(cmd)
         End If
@@ -1146,7 +1146,7 @@ Public Class KeySightBSA
     Private Function SetReferenceLevelOffset(ByVal level As Double, Optional traceNum As Integer = 1) As Integer
         Dim ret As Integer = r.OK
 
-        Dim cmd As String = String.Format(":DISP:WIND{0}:TRAC:Y:RLEV:OFFS {1}", traceNum, level)
+        Dim cmd As String = String.Format(Globalization.CultureInfo.InvariantCulture, ":DISP:WIND{0}:TRAC:Y:RLEV:OFFS {1}", traceNum, level)
         If ret = r.OK Then
             ret = Write(cmd)
         End If

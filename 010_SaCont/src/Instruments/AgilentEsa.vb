@@ -736,7 +736,7 @@ Namespace Instruments
                     If Err = 0 Then Err = Write(":SWE:TIME:AUTO ON")
                 End If
             Else
-                Cmd = String.Format(":SWE:TIME {0}", timeSec)
+                Cmd = String.Format(Globalization.CultureInfo.InvariantCulture, ":SWE:TIME {0}", timeSec)
                 If Err = 0 Then Err = Write(Cmd)
             End If
 
@@ -861,7 +861,7 @@ Namespace Instruments
             Dim Cmd As String
 
             ' traceNo selects the display window, which defaults to window 1.
-            Cmd = String.Format(":DISP:WIND{0}:TRAC:Y:RLEV {1}", traceNo, level)
+            Cmd = String.Format(Globalization.CultureInfo.InvariantCulture, ":DISP:WIND{0}:TRAC:Y:RLEV {1}", traceNo, level)
             If (Err = 0) Then Err = Write(Cmd)
 
             Return (Err)
@@ -885,7 +885,7 @@ Namespace Instruments
             Dim Err As Integer = 0
             Dim Cmd As String
 
-            Cmd = String.Format(":DISP:WIND{0}:TRAC:Y:RLEV:OFFS {1}", traceNo, level)
+            Cmd = String.Format(Globalization.CultureInfo.InvariantCulture, ":DISP:WIND{0}:TRAC:Y:RLEV:OFFS {1}", traceNo, level)
             If (Err = 0) Then Err = Write(Cmd)
 
             Return (Err)

@@ -231,10 +231,10 @@ Namespace Instruments
             If Param.ReferenceLevelOffset = 0 Then
                 If result = RET_SUCCESS Then result = Write("ROFFSET OFF")
             Else
-                If result = RET_SUCCESS Then result = Write("ROFFSET " & Param.ReferenceLevelOffset.ToString)
+                If result = RET_SUCCESS Then result = Write("ROFFSET " & Param.ReferenceLevelOffset.ToString(Globalization.CultureInfo.InvariantCulture))
             End If
 
-            If result = RET_SUCCESS Then result = Write("RL " & Param.ReferenceLevel.ToString)
+            If result = RET_SUCCESS Then result = Write("RL " & Param.ReferenceLevel.ToString(Globalization.CultureInfo.InvariantCulture))
 
             If result = RET_SUCCESS Then result = SetAttenuator(Param.AttDb, Param.AttAuto)
             If result = RET_SUCCESS Then result = SetRbw(Param.RbwHz, Param.RbwAuto)

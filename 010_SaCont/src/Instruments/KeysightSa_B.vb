@@ -672,7 +672,7 @@ Public Class KeysightSa_B
                     Cmd = String.Format(":SWE:ACQ:AUTO OFF")
                     If (ret = 0) Then ret = Write(Cmd)
 
-                    Cmd = String.Format("SWE:TIME {0}", timeSec)
+                    Cmd = String.Format(Globalization.CultureInfo.InvariantCulture, "SWE:TIME {0}", timeSec)
                     If (ret = 0) Then ret = Write(Cmd)
                 End If
 
@@ -681,10 +681,10 @@ Public Class KeysightSa_B
             Cmd = String.Format(":SWE:ACQ:AUTO OFF")
             If (ret = 0) Then ret = Write(Cmd)
             If (ZeroSpanMode = True) Then
-                Cmd = String.Format("SWE:TIME {0}", timeSec)
+                Cmd = String.Format(Globalization.CultureInfo.InvariantCulture, "SWE:TIME {0}", timeSec)
                 If (ret = 0) Then ret = Write(Cmd)
             Else
-                Cmd = String.Format("SWE:ACQ {0}", timeSec)
+                Cmd = String.Format(Globalization.CultureInfo.InvariantCulture, "SWE:ACQ {0}", timeSec)
                 If (ret = 0) Then ret = Write(Cmd)
             End If
 
@@ -841,7 +841,7 @@ Public Class KeysightSa_B
         Dim ret As Integer = 0
         Dim Cmd As String
 
-        Cmd = String.Format(":DISP:WIND:TRAC{0}:Y:RLEV {1}", traceNo, level)
+        Cmd = String.Format(Globalization.CultureInfo.InvariantCulture, ":DISP:WIND:TRAC{0}:Y:RLEV {1}", traceNo, level)
         If (ret = 0) Then ret = Write(Cmd)
 
         Return ret

@@ -535,7 +535,7 @@ Public Class RIGOL
         Else
             If (Status = 0) Then Status = Write(":SWE:TIME:AUTO OFF")
             ' Time is sent in seconds without a unit, e.g. 0.125 gives ":SWE:TIME 0.125".
-            Dim cmd As String = String.Format(":SWE:TIME {0}", timeSec)
+            Dim cmd As String = String.Format(Globalization.CultureInfo.InvariantCulture, ":SWE:TIME {0}", timeSec)
             If (Status = 0) Then Status = Write(cmd)
         End If
 
@@ -659,7 +659,7 @@ Public Class RIGOL
 
     Private Function SetReferenceLevel(level As Double, Optional traceNum As Integer = 1) As Integer
         Dim Status As Integer = 0
-        Dim cmd As String = String.Format(":DISP:WIN:TRAC:Y:RLEV {0}", level)
+        Dim cmd As String = String.Format(Globalization.CultureInfo.InvariantCulture, ":DISP:WIN:TRAC:Y:RLEV {0}", level)
         If (Status = 0) Then Status = Write(cmd)
 
         Return Status
@@ -680,7 +680,7 @@ Public Class RIGOL
     Private Function SetReferenceLevelOffset(level As Double, Optional traceNum As Integer = 1) As Integer
         Dim Status As Integer = 0
 
-        Dim cmd As String = String.Format(":DISP:WIN:TRAC:Y:RLEV:OFFS {0}", level)
+        Dim cmd As String = String.Format(Globalization.CultureInfo.InvariantCulture, ":DISP:WIN:TRAC:Y:RLEV:OFFS {0}", level)
         If (Status = 0) Then Status = Write(cmd)
 
         Return Status

@@ -533,7 +533,7 @@ Namespace Instruments
                 If e = InstError.NONE Then e = Write("SWE:TIME:AUTO OFF")
                 ' No unit is appended, so the value is taken in the instrument's default unit,
                 ' seconds. Example: 0.125 sends "SWE:TIME 0.125".
-                cmd = String.Format("SWE:TIME {0}", timeSec)
+                cmd = String.Format(Globalization.CultureInfo.InvariantCulture, "SWE:TIME {0}", timeSec)
                 If e = InstError.NONE Then e = Write(cmd)
             End If
             Return e
@@ -633,7 +633,7 @@ Namespace Instruments
 
         Private Function SetReferenceLevel(level As Double) As Integer
             Dim e As Integer = 0
-            Dim str As String = String.Format("DISP:WIND:TRAC:Y:RLEV {0}", level)
+            Dim str As String = String.Format(Globalization.CultureInfo.InvariantCulture, "DISP:WIND:TRAC:Y:RLEV {0}", level)
             If e = InstError.NONE Then e = Write(str)
             Return e
         End Function
@@ -649,7 +649,7 @@ Namespace Instruments
 
         Private Function SetReferenceLevelOffset(level As Double) As Integer
             Dim e As Integer = 0
-            Dim str As String = String.Format("DISP:WIND:TRAC:Y:RLEV:OFFS {0}", level)
+            Dim str As String = String.Format(Globalization.CultureInfo.InvariantCulture, "DISP:WIND:TRAC:Y:RLEV:OFFS {0}", level)
             If e = InstError.NONE Then e = Write(str)
             Return e
         End Function

@@ -661,7 +661,7 @@ Public Class RsFsv30xx
                 If ret = ReturnValue.Ok Then ret = Write(":SWE:TIME:AUTO OFF")
                 ' The time is sent without a unit, so it is in seconds. For example, 0.125 becomes
                 ' ":SWE:TIME 0.125".
-                Dim cmd As String = String.Format(":SWE:TIME {0}", timeSec)
+                Dim cmd As String = String.Format(Globalization.CultureInfo.InvariantCulture, ":SWE:TIME {0}", timeSec)
                 If ret = ReturnValue.Ok Then ret = Write(cmd)
             End If
             Return ret
@@ -768,7 +768,7 @@ Public Class RsFsv30xx
             Dim ret As Integer = ReturnValue.Ok
             ' traceNum selects the display window in this command. Setup and ReadParams always use
             ' window 1.
-            Dim cmd As String = String.Format(":DISP:WIND{0}:TRAC:Y:RLEV {1}", traceNum, level)
+            Dim cmd As String = String.Format(Globalization.CultureInfo.InvariantCulture, ":DISP:WIND{0}:TRAC:Y:RLEV {1}", traceNum, level)
             If ret = ReturnValue.Ok Then ret = Write(cmd)
             Return ret
         End Function
@@ -786,7 +786,7 @@ Public Class RsFsv30xx
 
         Private Function SetReferenceLevelOffset(ByVal level As Double, Optional ByVal traceNum As Integer = 1) As Integer
             Dim ret As Integer = ReturnValue.Ok
-            Dim cmd As String = String.Format(":DISP:WIND{0}:TRAC:Y:RLEV:OFFS {1}", traceNum, level)
+            Dim cmd As String = String.Format(Globalization.CultureInfo.InvariantCulture, ":DISP:WIND{0}:TRAC:Y:RLEV:OFFS {1}", traceNum, level)
             If ret = ReturnValue.Ok Then ret = Write(cmd)
             Return ret
         End Function

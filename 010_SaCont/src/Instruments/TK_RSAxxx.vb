@@ -857,7 +857,7 @@ Public Class TK_RSAxxx
         Dim res As Integer = RETURN_SUCCESS
         Dim cmd As String
 
-        cmd = String.Format(":INPut:RLEVel {0}", level)
+        cmd = String.Format(Globalization.CultureInfo.InvariantCulture, ":INPut:RLEVel {0}", level)
         If res = RETURN_SUCCESS Then
             res = Write(cmd)
         End If

@@ -558,7 +558,7 @@ Public Class ViaviOna
         If auto Then
             If Not ZeroSpanMode Then Sockt.Send("SPECtrum:SWEEp:TIME:MODE Auto")
         Else
-            Dim cmd = String.Format("SPECtrum:SWEEp:TIME {0} s", timeSec)
+            Dim cmd = String.Format(Globalization.CultureInfo.InvariantCulture, "SPECtrum:SWEEp:TIME {0} s", timeSec)
             Sockt.Send(cmd)
         End If
     End Sub
@@ -634,7 +634,7 @@ Public Class ViaviOna
     End Sub
 
     Private Sub SetReferenceLevel(ByVal level As Double)
-        Dim cmd = String.Format("SPECtrum:AMPlitude:REFerence {0}", level)
+        Dim cmd = String.Format(Globalization.CultureInfo.InvariantCulture, "SPECtrum:AMPlitude:REFerence {0}", level)
         Sockt.Send(cmd)
     End Sub
 
