@@ -266,6 +266,13 @@ Public Class ResultViewTests
         AddHandler Win.Graph.MarkerChanged, Sub(s, e) Markers = e.Markers
         Win.Graph.PeakSearch(1, 1)
         Assert.Equal(Trace.Max.ToString("0.00") & " dBm", Markers(0).Level)
+        ' a sweep from 0 Hz on the log scale: the pointer's frequency is read on the linear axis
+        Dim Shown As ITraceWindow = Member(R, "TraceResult"), FromZero As New Plugin.Driver.SaParameter
+        FromZero.CopyFrom(Shown.SaParam) : FromZero.FreqStartHz = 0
+        Shown.SaParam = FromZero
+        Dim Linear As String = Win.Graph.GetXValue(100)
+        Win.IsLogScale = True
+        Assert.Equal(Linear, Win.Graph.GetXValue(100))
         Win.Dispose()
         Leave(Main)
     End Sub

@@ -702,7 +702,7 @@ namespace SpectrumAnalyzerInterfaces
 				var left = ZoneStarHz;
 				var right = ZoneStopHz;
 				decimal frequency;
-				if (LogScale)
+				if (LogScale && 0 < left)
 				{
 					frequency = FromRangeAndRatioLog(left, right, ratio);
 				}
@@ -838,7 +838,7 @@ namespace SpectrumAnalyzerInterfaces
 			int starIndex = ZoneStarIndex;
 			int stopIndex = ZoneStopIndex;
 			int count = ZoneStopIndex - ZoneStarIndex + 1;
-			if (freq == null || count < 1)
+			if (freq == null || count < 1 || ZoneStarHz == 0)
 			{
 				return;
 			}
@@ -963,7 +963,7 @@ namespace SpectrumAnalyzerInterfaces
 			double stopFrequency = (double)freq.FreqSTOP;
 			double starFrequency = (double)freq.FreqSTAR;
 			double pts = (double)freq.PTS;
-			if (freq == null || pts < 2)
+			if (freq == null || pts < 2 || starFrequency == 0)
 			{
 				return;
 			}
@@ -1056,7 +1056,7 @@ namespace SpectrumAnalyzerInterfaces
 
 			var freq = _param;
 			var points = (double)freq.PTS;
-			if (freq == null || points < 2)
+			if (freq == null || points < 2 || freq.FreqSTAR == 0)
 			{
 				return;
 			}
