@@ -1,4 +1,4 @@
-// Stand-in for the Logicool C920 web camera, whose frames the plug-in 010_SaCont WebCameraC920
+// Stand-in for the Logicool C920 web camera, whose frames the plug-in SaCont WebCameraC920
 // takes over TCP. "FRAME w h" is answered with the byte count of one JPEG frame of w x h pixels,
 // then the frame: a test card with a grid, the frame number and the time.
 // Run: C920Camera.exe 127.0.0.1:<port>

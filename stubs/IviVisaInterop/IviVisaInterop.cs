@@ -1,5 +1,5 @@
 // Stand-in for Ivi.Visa.Interop (VISA COM: ResourceManager, IVisaSession, IMessage,
-// FormattedIO488), with only the members that 010_SaCont's DriverBase calls, shaped as in VISA COM.
+// FormattedIO488), with only the members that SaCont's DriverBase calls, shaped as in VISA COM.
 // DriverBase reaches them only in live mode. Sessions do real I/O over TCP: "TCPIP[n]::host::port::SOCKET"
 // connects to host:port; other resource names are looked up in VISA32_MAP, as the visa32 stand-in does
 // ("NAME=host:port;...;*=host:port").

@@ -1,5 +1,5 @@
 // Stand-in for the OptiTrack stereo camera (the tracker of the hand-held probe), which the plug-in
-// 010_SaCont StereoCameraOptiTrack drives over TCP. "POS" is answered with the probe tip's pose
+// SaCont StereoCameraOptiTrack drives over TCP. "POS" is answered with the probe tip's pose
 // "x y z pitch yaw roll" (metres, degrees): the probe, held 50 mm above the origin, sweeps to and
 // fro over 200 x 200 mm and tilts as it goes; the tip is shifted by the "Offset y z" of the last
 // "PROJECT <project lines>". "CAMERA index videotype exposure threshold intensity" with intensity 0

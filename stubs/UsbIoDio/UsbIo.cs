@@ -1,5 +1,5 @@
 // Stand-in for the Km2Net USB-IO2.0(AKI) DIO of the hand-held probe, whose ports the plug-in
-// 010_SaCont DioKm2NetUsbIo2 exchanges over TCP. "IO n" writes the output port n (bit 0: LED) and
+// SaCont DioKm2NetUsbIo2 exchanges over TCP. "IO n" writes the output port n (bit 0: LED) and
 // is answered with the input port (bit 0: trigger switch, 1 = pressed).
 // Run: UsbIoDio.exe 127.0.0.1:<port>; each Enter presses or releases the trigger switch.
 using System;

@@ -1,4 +1,4 @@
-/* Stand-in for the RF001 SDK library (rf001sdk.dll) that 010_SaCont's RF001Sdk class declares:
+/* Stand-in for the RF001 SDK library (rf001sdk.dll) that SaCont's RF001Sdk class declares:
  * one simulated RF001 receiver. Mono finds it as librf001sdk.so beside SaCont.dll (built by
  * rf001sdk.csproj into bin/WM9500/plugins/).
  *

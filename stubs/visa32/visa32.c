@@ -1,4 +1,4 @@
-/* Stand-in for the VISA C library (visa32): the vi* functions that 008_Plugin's VisaNS module
+/* Stand-in for the VISA C library (visa32): the vi* functions that Plugin's VisaNS module
  * declares (Lib "visa32.dll"), doing real reads and writes over TCP.
  * Mono finds it as libvisa32.so beside Plugin.dll (built by visa32.csproj into bin/WM9500/).
  *
