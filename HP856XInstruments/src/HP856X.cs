@@ -171,21 +171,21 @@ namespace HP856X.Instruments
 		}
 		public int Initialize()
 		{
-			int num = 0;
-			string text = "";
-			if (num == 0)
+			int retCode = 0;
+			string resp = "";
+			if (retCode == 0)
 			{
-				num = Write("ERR?");
+				retCode = Write("ERR?");
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = Read(ref text, 0);
+				retCode = Read(ref resp, 0);
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = Write("IP");
+				retCode = Write("IP");
 			}
-			return num;
+			return retCode;
 		}
 		public int SetDefaults(ref SaParameter Param)
 		{
@@ -198,63 +198,63 @@ namespace HP856X.Instruments
 		}
 		public int Setup(SaParameter Param)
 		{
-			string text = "";
-			int num = 0;
+			string resp = "";
+			int retCode = 0;
 			// Parameters are cached before any write. Later calls such as SetTraceMode (VAVG
 			// count) and GetTrace (reference level, points) read from this copy.
 			InstParams.CopyFrom(Param);
-			if (num == 0)
+			if (retCode == 0)
 			{
 				// The error query and its read come first, presumably so a queued error reply does
 				// not get mixed up with later responses. Initialize does the same before IP.
-				num = Write("ERR?");
+				retCode = Write("ERR?");
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = Read(ref text, 0);
+				retCode = Read(ref resp, 0);
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = Write("LG 10DB");
+				retCode = Write("LG 10DB");
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = SetLevelUnit(Param.YaxisUnit);
+				retCode = SetLevelUnit(Param.YaxisUnit);
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = SetStartFrequency(Param.FreqStartHz);
+				retCode = SetStartFrequency(Param.FreqStartHz);
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = SetStopFrequency(Param.FreqStopHz);
+				retCode = SetStopFrequency(Param.FreqStopHz);
 			}
 			// Attenuation is put in auto before the offset and reference level are written, then
 			// set to the requested value afterwards. The requested reference level is therefore
 			// applied without a fixed attenuation constraining it.
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = SetAttenuator(0.0, true);
+				retCode = SetAttenuator(0.0, true);
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = SetReferenceLevelOffset(Param.ReferenceLevelOffset);
+				retCode = SetReferenceLevelOffset(Param.ReferenceLevelOffset);
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = SetReferenceLevel(Param.ReferenceLevel, Param.YaxisUnit);
+				retCode = SetReferenceLevel(Param.ReferenceLevel, Param.YaxisUnit);
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = SetAttenuator(Param.AttDb, Param.AttAuto);
+				retCode = SetAttenuator(Param.AttDb, Param.AttAuto);
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = SetRbw(Param.RbwHz, Param.RbwAuto);
+				retCode = SetRbw(Param.RbwHz, Param.RbwAuto);
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = SetVbw(Param.VbwHz, Param.VbwAuto);
+				retCode = SetVbw(Param.VbwHz, Param.VbwAuto);
 			}
 			// Sweep times below 50 ms are raised to 0.05 s. This writes back into the caller's
 			// Param object, but InstParams was copied before and keeps the original value.
@@ -262,25 +262,25 @@ namespace HP856X.Instruments
 			{
 				Param.SweepTimeS = 0.05;
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = SetSweepTime(Param.SweepTimeS, Param.SweepTimeAuto);
+				retCode = SetSweepTime(Param.SweepTimeS, Param.SweepTimeAuto);
 			}
 			// ClearWrite is written first, ignoring its status, so the requested mode starts from
 			// a cleared trace.
-			if (num == 0)
+			if (retCode == 0)
 			{
 				SetTraceMode(SaParameter.TraceModeType.ClearWrite);
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = SetTraceMode(Param.TraceMode);
+				retCode = SetTraceMode(Param.TraceMode);
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = SetDetector(Param.Detector);
+				retCode = SetDetector(Param.Detector);
 			}
-			return num;
+			return retCode;
 		}
 		public int ReadParams(ref SaParameter Param)
 		{
@@ -350,7 +350,7 @@ namespace HP856X.Instruments
 		}
 		public int Sweep(SaParameter.TraceModeType Mode = SaParameter.TraceModeType.ClearWrite, int SweepCount = 1)
 		{
-			int num = 0;
+			int retCode = 0;
 			// The completed-sweep counter resets on every Sweep call. CheckSweepComplete compares
 			// against it.
 			this.SweepCount = 0;
@@ -359,93 +359,93 @@ namespace HP856X.Instruments
 			// Trace is cleared and then re-armed in max hold, so accumulation starts fresh. The
 			// detector is then rewritten from the stored parameters.
 			case SaParameter.TraceModeType.AverageHold:
-				if (num == 0)
+				if (retCode == 0)
 				{
-					num = Write("CLRW TRA");
+					retCode = Write("CLRW TRA");
 				}
-				if (num == 0)
+				if (retCode == 0)
 				{
-					num = Write("MXMH TRA");
+					retCode = Write("MXMH TRA");
 				}
-				if (num == 0)
+				if (retCode == 0)
 				{
-					num = SetDetector(InstParams.Detector);
+					retCode = SetDetector(InstParams.Detector);
 				}
 				break;
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = StartSingleSweep();
+				retCode = StartSingleSweep();
 			}
-			return num;
+			return retCode;
 		}
 		public int CheckSweepComplete(ref bool Complete)
 		{
-			bool flag = false;
+			bool sweepDone = false;
 			// CheckOpc returns its status boxed as object, so it is converted back to an int here.
-			int num = Conversions.ToInteger(CheckOpc(ref flag));
+			int retCode = Conversions.ToInteger(CheckOpc(ref sweepDone));
 			// In SingleSweep mode averaging runs inside the instrument (VAVG), so a single sweep
 			// completes the job. Otherwise the driver repeats sweeps SweepCount times.
-			int num2 = InstParams.SweepCount;
+			int targetCount = InstParams.SweepCount;
 			if (InstParams.TraceMode == SaParameter.TraceModeType.SingleSweep)
 			{
-				num2 = 1;
+				targetCount = 1;
 			}
 			Complete = false;
 			// Each completion bumps the local count. Until it reaches the target, the next single
 			// sweep is triggered from here, so the caller must keep polling this method to advance
 			// multi-sweep runs.
-			if (flag)
+			if (sweepDone)
 			{
 				SweepCount = checked(SweepCount + 1);
-				if (SweepCount >= num2)
+				if (SweepCount >= targetCount)
 				{
 					Complete = true;
 				}
-				else if (num == 0)
+				else if (retCode == 0)
 				{
-					num = StartSingleSweep();
+					retCode = StartSingleSweep();
 				}
 			}
-			return num;
+			return retCode;
 		}
 		public int GetTrace(ref double[] Trace, double Offset = 0.0, int traceNum = 1)
 		{
-			int num = 0;
-			if (num == 0)
+			int retCode = 0;
+			if (retCode == 0)
 			{
 				// Binary trace format must be selected before TRA? is sent, or the two-byte
 				// decoding below would read text.
-				num = Write("TDF B");
+				retCode = Write("TDF B");
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = Write("TRA?");
+				retCode = Write("TRA?");
 			}
 			// The buffer is sized for two bytes per point, with TracePoints taken from the last
 			// ReadParams. GetSweepPoints always reports 601, so 1202 bytes are expected. If
 			// TracePoints is still zero, the trace comes back empty.
-			byte[] array = new byte[checked(InstParams.TracePoints * 2)];
-			if (num == 0)
+			byte[] rawData = new byte[checked(InstParams.TracePoints * 2)];
+			if (retCode == 0)
 			{
-				num = Read(ref array, 0);
+				retCode = Read(ref rawData, 0);
 			}
-			int num2 = checked(InstParams.TracePoints - 1);
-			Trace = new double[checked(num2 + 1)];
+			int lastIndex = checked(InstParams.TracePoints - 1);
+			Trace = new double[checked(lastIndex + 1)];
 			// This dB-per-division factor must match the "LG 10DB" scale written in Setup.
 			// Changing one without the other skews every level.
-			double num3 = 10.0;
-			for (int i = 0; i <= num2; i = checked(i + 1))
+			double dbPerDiv = 10.0;
+			for (int i = 0; i <= lastIndex; i = checked(i + 1))
 			{
 				// Each point arrives as two bytes, high byte first. Example: bytes 0x02,0x58 give
 				// 2*256+88 = 600.
-				int num4 = checked((int)array[i * 2] * 256 + (int)array[i * 2 + 1]);
+				int counts = checked(rawData[i * 2] * 256 + rawData[i * 2 + 1]);
 				// Scaling assumes 10 dB per division with 600 counts at the reference level, so 60
 				// counts equal one division. Example: 600 gives RL+0, 540 gives RL-10, and 0 gives
 				// RL-100 dB.
-				Trace[i] = Offset + InstParams.ReferenceLevel + num3 * ((double)num4 / 60.0 - 10.0);
+				Trace[i] = Offset + InstParams.ReferenceLevel + dbPerDiv * (counts / 60.0 - 10.0);
 			}
-			return num;
+			return retCode;
 		}
 		public int Alignment(bool State)
 		{
@@ -470,12 +470,12 @@ namespace HP856X.Instruments
 		public int QueryError(string ErrMsg)
 		{
 			int result = 0;
-			int num = Write("ERR?");
-			if (num == 0)
+			int retCode = Write("ERR?");
+			if (retCode == 0)
 			{
-				num = Read(ref ErrMsg, 256);
+				retCode = Read(ref ErrMsg, 256);
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
 				// The leading field before the first comma is parsed as the error number.
 				// Conversions.ToInteger throws when that field is not numeric.
@@ -488,51 +488,51 @@ namespace HP856X.Instruments
 		}
 		public int MultiFunction(string func, ref object obj1, ref object obj2)
 		{
-			int num = 0;
+			int retCode = 0;
 			// For UpdateDuringSweepMode with a bool argument, false is always reported.
 			if (Operators.CompareString(func, "UpdateDuringSweepMode", false) == 0 && obj1.GetType() == typeof(bool))
 			{
 				obj1 = false;
 			}
-			return num;
+			return retCode;
 		}
 		private int StartSingleSweep()
 		{
-			int num = 0;
-			bool flag = false;
+			int retCode = 0;
+			bool sweepDone = false;
 			// The status is queried once before SNGLS and the result is discarded. This read-back
 			// of STB? happens ahead of the new sweep, so a stale done bit does not end the next
 			// poll early.
-			CheckOpc(ref flag);
-			if (num == 0)
+			CheckOpc(ref sweepDone);
+			if (retCode == 0)
 			{
-				num = Write("SNGLS");
+				retCode = Write("SNGLS");
 			}
-			return num;
+			return retCode;
 		}
 		private object CheckOpc(ref bool Complete)
 		{
-			int num = 0;
-			string text = "";
-			int num2 = 0;
+			int retCode = 0;
+			string resp = "";
+			int status = 0;
 			Complete = false;
 			if (LiveMode)
 			{
-				if (num == 0)
+				if (retCode == 0)
 				{
-					num = Write("STB?");
+					retCode = Write("STB?");
 				}
-				if (num == 0)
+				if (retCode == 0)
 				{
-					num = Read(ref text, 0);
+					retCode = Read(ref resp, 0);
 				}
-				if (num == 0)
+				if (retCode == 0)
 				{
-					num2 = Conversions.ToInteger(text);
+					status = Conversions.ToInteger(resp);
 				}
 				// Bit value 4 of the status byte is taken as sweep-done. Outside live mode
 				// completion is reported at once, so the sweep logic can run without hardware.
-				if ((num2 & 4) != 0)
+				if ((status & 4) != 0)
 				{
 					Complete = true;
 				}
@@ -541,141 +541,141 @@ namespace HP856X.Instruments
 			{
 				Complete = true;
 			}
-			return num;
+			return retCode;
 		}
 		private int SetStartFrequency(double freqHz)
 		{
-			int num = 0;
-			string text = string.Format("FA {0}HZ", freqHz);
-			if (num == 0)
+			int retCode = 0;
+			string cmd = string.Format("FA {0}HZ", freqHz);
+			if (retCode == 0)
 			{
-				num = Write(text);
+				retCode = Write(cmd);
 			}
-			return num;
+			return retCode;
 		}
 		private int GetStartFrequency(ref double freqHz)
 		{
-			int num = 0;
-			string text = "";
-			if (num == 0)
+			int retCode = 0;
+			string resp = "";
+			if (retCode == 0)
 			{
-				num = Write("FA?");
+				retCode = Write("FA?");
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = Read(ref text, 0);
+				retCode = Read(ref resp, 0);
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				freqHz = Conversion.Val(text);
+				freqHz = Conversion.Val(resp);
 			}
-			return num;
+			return retCode;
 		}
 		private int SetStopFrequency(double freqHz)
 		{
-			int num = 0;
-			string text = string.Format("FB {0}HZ", freqHz);
-			if (num == 0)
+			int retCode = 0;
+			string cmd = string.Format("FB {0}HZ", freqHz);
+			if (retCode == 0)
 			{
-				num = Write(text);
+				retCode = Write(cmd);
 			}
-			return num;
+			return retCode;
 		}
 		private int GetStopFrequency(ref double freqHz)
 		{
-			int num = 0;
-			string text = "";
-			if (num == 0)
+			int retCode = 0;
+			string resp = "";
+			if (retCode == 0)
 			{
-				num = Write("FB?");
+				retCode = Write("FB?");
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = Read(ref text, 0);
+				retCode = Read(ref resp, 0);
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				freqHz = Conversion.Val(text);
+				freqHz = Conversion.Val(resp);
 			}
-			return num;
+			return retCode;
 		}
 		private int SetRbw(double rbwHz, bool auto)
 		{
-			int num = 0;
+			int retCode = 0;
 			if (auto)
 			{
-				if (num == 0)
+				if (retCode == 0)
 				{
-					num = Write("RB AUTO");
+					retCode = Write("RB AUTO");
 				}
 			}
 			else
 			{
-				string text = string.Format("RB {0}HZ", rbwHz);
-				if (num == 0)
+				string cmd = string.Format("RB {0}HZ", rbwHz);
+				if (retCode == 0)
 				{
-					num = Write(text);
+					retCode = Write(cmd);
 				}
 			}
-			return num;
+			return retCode;
 		}
 		private int GetRbw(ref double rbwHz)
 		{
-			int num = 0;
-			string text = "";
+			int retCode = 0;
+			string resp = "";
 			rbwHz = 0.0;
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = Write("RB?");
+				retCode = Write("RB?");
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = Read(ref text, 0);
+				retCode = Read(ref resp, 0);
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				rbwHz = Conversion.Val(text);
+				rbwHz = Conversion.Val(resp);
 			}
-			return num;
+			return retCode;
 		}
 		private int SetVbw(double vbwHz, bool auto)
 		{
-			int num = 0;
+			int retCode = 0;
 			if (auto)
 			{
-				if (num == 0)
+				if (retCode == 0)
 				{
-					num = Write("VB AUTO");
+					retCode = Write("VB AUTO");
 				}
 			}
 			else
 			{
-				string text = string.Format("VB {0}HZ", vbwHz);
-				if (num == 0)
+				string cmd = string.Format("VB {0}HZ", vbwHz);
+				if (retCode == 0)
 				{
-					num = Write(text);
+					retCode = Write(cmd);
 				}
 			}
-			return num;
+			return retCode;
 		}
 		private int GetVbw(ref double vbwHz)
 		{
-			int num = 0;
-			string text = "";
+			int retCode = 0;
+			string resp = "";
 			vbwHz = 0.0;
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = Write("VB?");
+				retCode = Write("VB?");
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = Read(ref text, 0);
+				retCode = Read(ref resp, 0);
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				vbwHz = Conversion.Val(text);
+				vbwHz = Conversion.Val(resp);
 			}
-			return num;
+			return retCode;
 		}
 		private int SetSweepPoints(int points)
 		{
@@ -690,46 +690,46 @@ namespace HP856X.Instruments
 		}
 		private int SetSweepTime(double timeSec, bool auto)
 		{
-			int num = 0;
+			int retCode = 0;
 			if (auto)
 			{
-				if (num == 0)
+				if (retCode == 0)
 				{
-					num = Write("ST AUTO");
+					retCode = Write("ST AUTO");
 				}
 			}
 			else
 			{
-				string text = string.Format(CultureInfo.InvariantCulture, "ST {0}S", timeSec);
-				if (num == 0)
+				string cmd = string.Format(CultureInfo.InvariantCulture, "ST {0}S", timeSec);
+				if (retCode == 0)
 				{
-					num = Write(text);
+					retCode = Write(cmd);
 				}
 			}
-			return num;
+			return retCode;
 		}
 		private int GetSweepTime(ref double timeSec)
 		{
-			int num = 0;
-			string text = "";
+			int retCode = 0;
+			string resp = "";
 			timeSec = 0.0;
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = Write("ST?");
+				retCode = Write("ST?");
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = Read(ref text, 0);
+				retCode = Read(ref resp, 0);
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				timeSec = Conversion.Val(text);
+				timeSec = Conversion.Val(resp);
 			}
-			return num;
+			return retCode;
 		}
 		private int SetDetector(SaParameter.DetectorType detector)
 		{
-			int num = 0;
+			int retCode = 0;
 			string value = "";
 			switch (detector)
 			{
@@ -746,28 +746,28 @@ namespace HP856X.Instruments
 				value = "SMP";
 				break;
 			}
-			string text = string.Format("DET {0}", value);
-			if (num == 0)
+			string cmd = string.Format("DET {0}", value);
+			if (retCode == 0)
 			{
-				num = Write(text);
+				retCode = Write(cmd);
 			}
-			return num;
+			return retCode;
 		}
 		private int GetDetector(ref SaParameter.DetectorType detector)
 		{
-			int num = 0;
-			string text = "";
-			if (num == 0)
+			int retCode = 0;
+			string resp = "";
+			if (retCode == 0)
 			{
-				num = Write("DET?");
+				retCode = Write("DET?");
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = Read(ref text, 0);
+				retCode = Read(ref resp, 0);
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				switch (text.Trim().ToUpper())
+				switch (resp.Trim().ToUpper())
 				{
 				case "NEG":
 					detector = SaParameter.DetectorType.NegPeak;
@@ -787,103 +787,102 @@ namespace HP856X.Instruments
 					break;
 				}
 			}
-			return num;
+			return retCode;
 		}
 		private int SetAttenuator(double attDb, bool auto)
 		{
-			int num = 0;
+			int retCode = 0;
 			if (auto)
 			{
-				if (num == 0)
+				if (retCode == 0)
 				{
-					num = Write("AT AUTO");
+					retCode = Write("AT AUTO");
 				}
 			}
 			else
 			{
-				string text = string.Format("AT {0}DB", attDb);
-				if (num == 0)
+				string cmd = string.Format("AT {0}DB", attDb);
+				if (retCode == 0)
 				{
-					num = Write(text);
+					retCode = Write(cmd);
 				}
 			}
-			return num;
+			return retCode;
 		}
 		private int GetAttenuator(ref double attDb)
 		{
-			int num = 0;
-			string text = "";
+			int retCode = 0;
+			string resp = "";
 			attDb = 0.0;
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = Write("AT?");
+				retCode = Write("AT?");
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = Read(ref text, 0);
+				retCode = Read(ref resp, 0);
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				attDb = Conversion.Val(text);
+				attDb = Conversion.Val(resp);
 			}
-			return num;
+			return retCode;
 		}
 		private int SetReferenceLevel(double level, string unit)
 		{
-			int num = 0;
-			string text = unit.ToUpper();
-			string text2 = string.Format(CultureInfo.InvariantCulture, "RL {0}{1}", level, text);
-			if (num == 0)
+			int retCode = 0;
+			string cmd = string.Format(CultureInfo.InvariantCulture, "RL {0}{1}", level, unit.ToUpper());
+			if (retCode == 0)
 			{
-				num = Write(text2);
+				retCode = Write(cmd);
 			}
-			return num;
+			return retCode;
 		}
 		private int GetReferenceLevel(ref double level)
 		{
-			int num = 0;
-			string text = "";
-			if (num == 0)
+			int retCode = 0;
+			string resp = "";
+			if (retCode == 0)
 			{
-				num = Write("RL?");
+				retCode = Write("RL?");
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = Read(ref text, 0);
+				retCode = Read(ref resp, 0);
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				level = Conversion.Val(text);
+				level = Conversion.Val(resp);
 			}
-			return num;
+			return retCode;
 		}
 		private int SetReferenceLevelOffset(double level)
 		{
-			int num = 0;
-			string text = string.Format(CultureInfo.InvariantCulture, "ROFFSET {0}DB", level);
-			if (num == 0)
+			int retCode = 0;
+			string cmd = string.Format(CultureInfo.InvariantCulture, "ROFFSET {0}DB", level);
+			if (retCode == 0)
 			{
-				num = Write(text);
+				retCode = Write(cmd);
 			}
-			return num;
+			return retCode;
 		}
 		private int GetReferenceLevelOffset(ref double level)
 		{
-			int num = 0;
-			string text = "";
-			if (num == 0)
+			int retCode = 0;
+			string resp = "";
+			if (retCode == 0)
 			{
-				num = Write("ROFFSET?");
+				retCode = Write("ROFFSET?");
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = Read(ref text, 0);
+				retCode = Read(ref resp, 0);
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				level = Conversion.Val(text);
+				level = Conversion.Val(resp);
 			}
-			return num;
+			return retCode;
 		}
 		private int SetAverageCount(int count)
 		{
@@ -912,8 +911,8 @@ namespace HP856X.Instruments
 				Write("CLRW TRA");
 				// In SingleSweep mode the instrument averages InstParams.SweepCount sweeps via
 				// VAVG.
-				string text = string.Format("VAVG {0}", InstParams.SweepCount);
-				result = Write(text);
+				string cmd = string.Format("VAVG {0}", InstParams.SweepCount);
+				result = Write(cmd);
 				break;
 			}
 			}
@@ -925,30 +924,29 @@ namespace HP856X.Instruments
 		}
 		private int SetLevelUnit(string unit)
 		{
-			int num = 0;
-			string text = unit.ToUpper();
-			string text2 = string.Format("AUNITS {0}", text);
-			if (num == 0)
+			int retCode = 0;
+			string cmd = string.Format("AUNITS {0}", unit.ToUpper());
+			if (retCode == 0)
 			{
-				num = Write(text2);
+				retCode = Write(cmd);
 			}
-			return num;
+			return retCode;
 		}
 		private int GetLevelUnit(ref string unit)
 		{
-			int num = 0;
-			string text = "";
-			if (num == 0)
+			int retCode = 0;
+			string resp = "";
+			if (retCode == 0)
 			{
-				num = Write("AUNITS?");
+				retCode = Write("AUNITS?");
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				num = Read(ref text, 0);
+				retCode = Read(ref resp, 0);
 			}
-			if (num == 0)
+			if (retCode == 0)
 			{
-				switch (text.Trim().ToUpper())
+				switch (resp.Trim().ToUpper())
 				{
 				case "DBM":
 					unit = "dBm";
@@ -971,7 +969,7 @@ namespace HP856X.Instruments
 					break;
 				}
 			}
-			return num;
+			return retCode;
 		}
 		private int ContinuousSweep()
 		{
