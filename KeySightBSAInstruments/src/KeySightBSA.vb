@@ -38,8 +38,7 @@ Public Class KeySightBSA
     Private ReadOnly DetectorItemsValue() As SaParameter.DetectorType = {SaParameter.DetectorType.Normal, SaParameter.DetectorType.Positive, SaParameter.DetectorType.Negative}
     Private ReadOnly PreampItemsValue() As String = {"Off", "On"}
     ''' <summary>
-    ''' The trace length is fixed at 461 points. SetDefaults, ReadParams and GetSweepPoints each use
-    ''' the same literal.
+    ''' The trace length is fixed at 461 points. SetDefaults, ReadParams and GetSweepPoints each use it.
     ''' </summary>
     Private ReadOnly TracePointsMax As Integer = 461
 
@@ -183,7 +182,7 @@ Public Class KeySightBSA
         Param.Detector = SaParameter.DetectorType.Positive
         Param.TraceMode = SaParameter.TraceModeType.Write
         Param.SweepCount = 1
-        Param.TracePoints = 461
+        Param.TracePoints = TracePointsMax
         Param.PreAmp = False
         Return r.OK
     End Function
@@ -375,7 +374,7 @@ Public Class KeySightBSA
         ' Preamp
         GetInternalPreAmp(Param.PreAmp)
         ' Trace Points
-        Param.TracePoints = 461
+        Param.TracePoints = TracePointsMax
 
         ' Later sweeps and trace reads use these read-back values.
         InstParams.CopyFrom(Param)
@@ -864,7 +863,7 @@ Public Class KeySightBSA
     Private Function GetSweepPoints(ByRef points As Integer) As Integer
         Dim ret As Integer = r.OK
         ' Fixed for these models; nothing is queried.
-        points = 461
+        points = TracePointsMax
         Return ret
     End Function
 

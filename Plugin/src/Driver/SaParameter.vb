@@ -205,7 +205,7 @@ Namespace Driver
         End Property
         ''' <summary>
         ''' InstType decides which section Write emits and whether SetDefaults, CopyFrom and CopyTo
-        ''' touch the definition arrays. Those methods test the literal 2, which equals OtherInst.
+        ''' touch the definition arrays. Those methods test for OtherInst.
         ''' </summary>
         Dim InstType As Integer = NormalSA ' 通常のSA制御として実行する
         Const NormalSA As Integer = 0      ' 通常のSA制御として実行する
@@ -603,7 +603,7 @@ Namespace Driver
 
             ' Only OtherInst resets DefParamVal to the defaults and forces a single data point.
             ' DefParamVal must be at least as long as DefParam.
-            If InstType = 2 Then
+            If InstType = OtherInst Then
                 TracePointsValue = 1
                 For i As Integer = 0 To DefParam.Length - 1
                     DefParamVal(i) = DefParam(i).DefValue
@@ -644,7 +644,7 @@ Namespace Driver
             ' target keeps its own. They are resized to the source length, so a source with no
             ' entries leaves both empty (ReDim to -1). The source's DefParamVal must be at least
             ' as long as its DefParam.
-            If Param.InstType = 2 Then
+            If Param.InstType = OtherInst Then
 
                 ReDim DefParam(Param.DefParam.Length - 1)
                 ReDim DefParamVal(Param.DefParam.Length - 1)
@@ -698,7 +698,7 @@ Namespace Driver
             ' already has some must hold at least as many entries in both arrays as this object,
             ' or the loop throws IndexOutOfRangeException. Entries past this object's length are
             ' left untouched.
-            If Me.InstType = 2 Then
+            If Me.InstType = OtherInst Then
                 If Param.DefParam.Length = 0 Then
                     ReDim Param.DefParam(DefParam.Length - 1)
                     ReDim Param.DefParamVal(DefParam.Length - 1)
