@@ -543,27 +543,27 @@ Namespace Instruments
 
 
         Private Function CheckOpc(ByRef Complete As Boolean)
-            Dim Err As Integer = 0
+            Dim Stb As Integer = 0
 
             '--- í èÌÇÕÉ^ÉCÉÄÉAÉEÉgÇÕON
             Complete = False
 
 
-            Dim Stat As Integer = Spoll(Err)
+            Dim Err As Integer = Spoll(Stb)
 
             ' Without a live instrument the poll result is replaced by the completion bit, so
             ' every sweep finishes on its first check.
             If LiveMode = False Then
-                Err = &H20 '--- OPCèÛë‘
+                Stb = &H20 '--- OPCèÛë‘
             End If
 
-            ' Bit &H20 is the event summary bit that *ESE 1 ties to operation complete. Stat, the
+            ' Bit &H20 is the event summary bit that *ESE 1 ties to operation complete. Err, the
             ' poll call's status, is what gets returned.
-            If (Err And &H20) <> 0 Then
+            If (Stb And &H20) <> 0 Then
                 Complete = True
             End If
 
-            Return Stat
+            Return Err
         End Function
 
         Private Function SetStartFrequency(freqHz As Double) As Integer

@@ -478,20 +478,20 @@ Public Class KeysightSa_B
     ''' status byte. This only works after CmdOpcStart has armed *ESE 1.
     ''' </summary>
     Private Function CheckOpc(ByRef Complete As Boolean)
-        Dim i As Integer = 0
+        Dim stb As Integer = 0
         Dim ret As Integer = 0
 
         Complete = False
 
-        ret = CInt(Spoll(i))
+        ret = CInt(Spoll(stb))
 
         ' SL900SA may not support GPIB. If LiveMode is False, Return OPC true.
         If (Not LiveMode) Then
-            i = &H20
+            stb = &H20
         End If
-        ' When not live, i is forced to &H20, so every poll reports completion whatever Spoll
+        ' When not live, stb is forced to &H20, so every poll reports completion whatever Spoll
         ' returned.
-        If ((i And &H20) <> 0&) Then
+        If ((stb And &H20) <> 0&) Then
             Complete = True
         End If
 

@@ -412,22 +412,22 @@ Namespace Instruments
 
         ''' <summary>
         ''' Bit 5 (value 32) of the status byte is the event status summary bit. CmdOpcStart's *ESE
-        ''' 1 sets it once *OPC marks the command done. Example: e = 96 sets Complete, e = 64 does
-        ''' not. Outside live mode e is forced to 32, so every check reports complete at once. The
-        ''' returned value is the Spoll result, not e.
+        ''' 1 sets it once *OPC marks the command done. Example: stb = 96 sets Complete, stb = 64
+        ''' does not. Outside live mode stb is forced to 32, so every check reports complete at once.
+        ''' The returned value is the Spoll result, not stb.
         ''' </summary>
         Private Function CheckOpc(ByRef Complete As Boolean)
-            Dim e As Integer = 0
+            Dim stb As Integer = 0
             Complete = False
-            Dim sp As Integer
-            sp = Spoll(e)
+            Dim e As Integer
+            e = Spoll(stb)
             If LiveMode = False Then
-                e = 32
+                stb = 32
             End If
-            If (e And 32) Then
+            If (stb And 32) Then
                 Complete = True
             End If
-            Return sp
+            Return e
         End Function
 
         Private Function GetStartFrequency(ByRef freqHz As Double) As Integer

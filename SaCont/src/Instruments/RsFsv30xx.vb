@@ -510,12 +510,12 @@ Public Class RsFsv30xx
         Private Function CheckOpc(ByRef Complete As Boolean)
             Dim spol As Integer = 0
             Complete = False
-            Dim stb As Integer = Spoll(spol)
+            Dim ret As Integer = Spoll(spol)
             ' Outside live mode the poll result is replaced by 32, so every sweep reports complete
             ' at once.
             If LiveMode = False Then spol = 32
             If (spol And 32) Then Complete = True
-            Return stb
+            Return ret
         End Function
 
 #Region "SetFunction"
