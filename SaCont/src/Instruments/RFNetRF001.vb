@@ -363,38 +363,31 @@ Public Class RFNetRF001
         Opc = 0
 
         ' -----------------------------------------------------------------
-        Dim attenuator_Renamed As Double = Param.AttDb
-        Dim rbw_Renamed As RF001Rbw = RF001Rbw.Rbw100kHz
+        attenuator = Param.AttDb
+        rbw = RF001Rbw.Rbw100kHz
         ' Only 10 and 1000 kHz are mapped explicitly. Every other RbwKhz value, 100 included,
         ' falls back to the 100 kHz setting chosen above.
         Select Case Param.RbwKhz
             Case 10
-                rbw_Renamed = RF001Rbw.Rbw10kHz
+                rbw = RF001Rbw.Rbw10kHz
             Case 1000   '= 1M
-                rbw_Renamed = RF001Rbw.Rbw1MHz
+                rbw = RF001Rbw.Rbw1MHz
         End Select
-        Dim startf_Renamed As Double = Param.FreqStartHz
-        Dim stopf_Renamed As Double = Param.FreqStopHz
+        startf = Param.FreqStartHz
+        stopf = Param.FreqStopHz
         ' The step in Hz is the RBW value, not the span divided by a fixed point count, so a
         ' narrower RBW means more trace points.
-        Dim stepf_Renamed As Double = Param.RbwHz
+        stepf = Param.RbwHz
 
         ' Points are spaced one RBW apart, so the count is span divided by RBW plus one. Example:
         ' start 0 Hz, stop 1 MHz, RBW 100 kHz gives 1e6 / 1e5 + 1 = 11 points. Stop equal to start
         ' gives a single point. CInt rounds a fractional quotient to the nearest integer, and to
         ' the even one on .5. An RbwHz of zero makes the quotient infinite, and CInt then throws
         ' an OverflowException.
-        Dim dataCount_Renamed As Integer = CInt((stopf_Renamed - startf_Renamed) / stepf_Renamed) + 1
-
-        attenuator = attenuator_Renamed
-        rbw = rbw_Renamed
-        startf = startf_Renamed
-        stopf = stopf_Renamed
-        stepf = stepf_Renamed
-        dataCount = dataCount_Renamed
+        dataCount = CInt((stopf - startf) / stepf) + 1
 
         'データ配列の用意
-        ReDim Tracedata(dataCount_Renamed - 1)
+        ReDim Tracedata(dataCount - 1)
 
         'スレッドの生成 アボートに備えて非同期で処理する
         'すでにスレッドが実行中なら何もしない　正しければここを通らない
