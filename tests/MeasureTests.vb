@@ -15,7 +15,7 @@ Public Class MeasureTests
     Private ReadOnly Settings As New Dictionary(Of String, String)
     Private ReadOnly Folders As New List(Of String)
 
-    Private Function M(Name As String) As Object
+    Private Function MainMember(Name As String) As Object
         Dim F = GetType(FormMain).GetField(Name, Flags)
         Return If(F IsNot Nothing, F.GetValue(Main), GetType(FormMain).GetProperty(Name, Flags).GetValue(Main))
     End Function
@@ -32,12 +32,12 @@ Public Class MeasureTests
 
     Private Sub Open()
         Main = StartMeasuring(New FormMain)
-        Dim R As New FormResult With {.TopLevel = False, .FormBorderStyle = FormBorderStyle.None, .Dock = DockStyle.Fill, .AppInfo = M("AppInfo")}
-        M("TabPageResult").Controls.Add(R) : R.Visible = True
+        Dim R As New FormResult With {.TopLevel = False, .FormBorderStyle = FormBorderStyle.None, .Dock = DockStyle.Fill, .AppInfo = MainMember("AppInfo")}
+        MainMember("TabPageResult").Controls.Add(R) : R.Visible = True
         GetType(FormMain).GetField("FormR", Flags).SetValue(Main, R)
-        If Not CType(M("AppInfo"), ApplicationInfo).LiveStereoCamera Then DummyManipulator.Singleton.Open(New Position(0, 0.001, 0))
+        If Not CType(MainMember("AppInfo"), ApplicationInfo).LiveStereoCamera Then DummyManipulator.Singleton.Open(New Position(0, 0.001, 0))
         ' A small area: 3 x 2 cells of 100 mm on the X-Z plane, one plane high.
-        M("NumericCondStep").Value = 100 : M("NumericCondHeightUpper").Value = 100 : M("NumericCondHeightLower").Value = 0
+        MainMember("NumericCondStep").Value = 100 : MainMember("NumericCondHeightUpper").Value = 100 : MainMember("NumericCondHeightLower").Value = 0
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -78,8 +78,8 @@ Public Class MeasureTests
                                If i = Steps.Length Then T.Stop()
                                ' A run that hangs is aborted, whatever it asks, so that the test fails instead of waiting forever.
                                If Watch.Elapsed.TotalSeconds > 60 Then
-                                   If M("ButtonAbort").Enabled Then M("ButtonAbort").PerformClick()
-                                   If Not (Answer("Yes") OrElse Answer("OK") OrElse M("IsMeasure")) Then T.Stop()
+                                   If MainMember("ButtonAbort").Enabled Then MainMember("ButtonAbort").PerformClick()
+                                   If Not (Answer("Yes") OrElse Answer("OK") OrElse MainMember("IsMeasure")) Then T.Stop()
                                End If
                                Busy = False
                            End Sub
@@ -88,9 +88,9 @@ Public Class MeasureTests
 
     ''' <summary>Steps that measure one point at the centre of cell (X, Z) with the S key held, then release S.</summary>
     Private Function MeasurePoint(X As Integer, Z As Integer) As Func(Of Boolean)()
-        Dim Data As AreaData = M("MeasData")
+        Dim Data As AreaData = MainMember("MeasData")
         Return {Function()
-                    If Not M("ButtonAbort").Enabled Then Return False
+                    If Not MainMember("ButtonAbort").Enabled Then Return False
                     DummyManipulator.Singleton.DbgPosSet(X * 100 + 50, 0.001, Z * 100 + 50) : Key(Keys.S, True) : Return True
                 End Function,
                 Function()
@@ -101,7 +101,7 @@ Public Class MeasureTests
 
     Private Function AbortSteps() As Func(Of Boolean)()
         Return {Function()
-                    M("ButtonAbort").PerformClick() : Return True
+                    MainMember("ButtonAbort").PerformClick() : Return True
                 End Function, Function() Answer("Yes")}
     End Function
 
@@ -114,7 +114,7 @@ Public Class MeasureTests
         Steps.AddRange(AbortSteps())
         Script(Steps.ToArray)
         Start.PerformClick()
-        Dim Folder As String = M("PathOfTempData")
+        Dim Folder As String = MainMember("PathOfTempData")
         Folders.Add(Folder)
         Return Folder
     End Function
@@ -127,7 +127,7 @@ Public Class MeasureTests
 
     <Fact>
     Public Sub StartMeasuresTheTriggeredPointsAndDrawsThem()
-        Dim Folder = Measure(M("MenuTestStart"), 0, 0, 2, 1)
+        Dim Folder = Measure(MainMember("MenuTestStart"), 0, 0, 2, 1)
         For Each F In {"ConditionInfo.csv", "TagInfo.csv", "Result.csv", "DataLog.csv", "AllTrace.csv", "TestTime.csv", "TimeFirst.xml",
                        "X0000Y0000Z0000.csv", "X0002Y0000Z0001.csv", "System\Cal.csv", "System\SystemInfo.cnf", "System\BackgroundImage.jpg"}
             Assert.True(File.Exists(Path.Combine(Folder, F)), F)
@@ -144,28 +144,28 @@ Public Class MeasureTests
         Assert.Equal("[Data]", Log(0))
         Assert.Equal(2, Log.Skip(1).Distinct.Count)
         ' The test map shows the measured cells in the colours of the scale (the higher peak nearer red, the lower nearer blue) and the others empty.
-        Dim Map As Drawing.Bitmap = CType(M("PictureTestNoise"), PictureBox).Image
-        Dim R As Drawing.Rectangle = M("PictTestNoise").NoiseMapRect
+        Dim Map As Drawing.Bitmap = CType(MainMember("PictureTestNoise"), PictureBox).Image
+        Dim R As Drawing.Rectangle = MainMember("PictTestNoise").NoiseMapRect
         Dim Cell = Function(X As Integer, Z As Integer) Map.GetPixel(CInt(R.Left + (X + 0.5) * R.Width / 3), CInt(R.Bottom - (Z + 0.5) * R.Height / 2))
         Dim Hi = If(P("50,50") > P("250,150"), Cell(0, 0), Cell(2, 1)), Lo = If(P("50,50") > P("250,150"), Cell(2, 1), Cell(0, 0))
         ' (Two DummyData traces can share a peak: then the scale has no span.)
         If P("50,50") <> P("250,150") Then Assert.True(Hi.GetSaturation > 0.3 AndAlso Lo.GetSaturation > 0.3 AndAlso Hi.GetHue < Lo.GetHue, $"{Hi} {Lo}")
         Assert.Equal(Drawing.Color.White.ToArgb, Cell(1, 0).ToArgb)
-        Assert.True(M("ButtonSave").Enabled AndAlso M("ButtonRestart").Enabled)
+        Assert.True(MainMember("ButtonSave").Enabled AndAlso MainMember("ButtonRestart").Enabled)
     End Sub
 
     <Fact>
     Public Sub AbortedRunRestartsInItsFolder()
-        Dim Folder = Measure(M("ButtonStart"), 0, 0)
+        Dim Folder = Measure(MainMember("ButtonStart"), 0, 0)
         Assert.False(File.Exists(Path.Combine(Folder, "X0001Y0000Z0001.csv")))
-        Assert.Equal(Folder, Measure(M("ButtonRestart"), 1, 1))
+        Assert.Equal(Folder, Measure(MainMember("ButtonRestart"), 1, 1))
         Assert.Equal({"50,50", "150,150"}, Peaks(Folder).Keys.OrderBy(Function(k) k.Length))
         Assert.Equal(2, File.ReadAllLines(Path.Combine(Folder, "DataLog.csv")).Count(Function(l) l.Contains("[Data]")))
     End Sub
 
     <Fact>
     Public Sub RestartDataOpensAfterTheProgramStartsAgain()
-        Dim Folder = Measure(M("ButtonStart"), 0, 0)
+        Dim Folder = Measure(MainMember("ButtonStart"), 0, 0)
         Dim Peak = Peaks(Folder)("50,50")
         ' A run cut off before its end leaves DataLog.csv and the point files only.
         File.Delete(Path.Combine(Folder, "Result.csv")) : File.Delete(Path.Combine(Folder, "AllTrace.csv"))
@@ -178,21 +178,21 @@ Public Class MeasureTests
                    Next
                    Return Answer("OK")
                End Function)
-        M("MenuOpenRestartData").PerformClick()
-        Assert.Equal(Peak, CType(M("MeasData"), AreaData).GetTrace(0, 0, 0).ListTrace.Max, 3)
-        Assert.True(M("ButtonRestart").Enabled AndAlso Not M("ButtonStart").Enabled)
-        Assert.Equal(Folder.Replace("\", "/"), Measure(M("ButtonRestart"), 2, 0))
+        MainMember("MenuOpenRestartData").PerformClick()
+        Assert.Equal(Peak, CType(MainMember("MeasData"), AreaData).GetTrace(0, 0, 0).ListTrace.Max, 3)
+        Assert.True(MainMember("ButtonRestart").Enabled AndAlso Not MainMember("ButtonStart").Enabled)
+        Assert.Equal(Folder.Replace("\", "/"), Measure(MainMember("ButtonRestart"), 2, 0))
         Assert.Equal(2, Peaks(Folder).Count)
     End Sub
 
     <Fact>
     Public Sub SaveMovesTheRunToTheNamedDataFolder()
-        Dim Temp = Measure(M("ButtonStart"), 1, 0)
+        Dim Temp = Measure(MainMember("ButtonStart"), 1, 0)
         Dim Peak = Peaks(Temp)("150,50")
-        Dim Saved = Path.Combine(CType(M("SysInfo"), SystemInfo).FolderData, "R3132", "MeasureTests")
+        Dim Saved = Path.Combine(CType(MainMember("SysInfo"), SystemInfo).FolderData, "R3132", "MeasureTests")
         Folders.Add(Saved)
         Script(Function() Answer("OK", "MeasureTests"))
-        M("ButtonSave").PerformClick()
+        MainMember("ButtonSave").PerformClick()
         Assert.False(Directory.Exists(Temp))
         For Each F In {"ConditionInfo.csv", "Result.csv", "DataLog.csv", "AllTrace.csv", "TestTime.csv", "System/Cal.csv"}
             Assert.True(File.Exists(Path.Combine(Saved, F)), F)
@@ -201,7 +201,7 @@ Public Class MeasureTests
         Assert.False(File.Exists(Path.Combine(Saved, "X0001Y0000Z0000.csv")))
         Assert.Equal(Peak, Peaks(Saved)("150,50"))
         Assert.Equal(Peak, File.ReadAllLines(Path.Combine(Saved, "AllTrace.csv"))(0).Split(","c).Skip(9).Max(Function(v) CDbl(v)), 3)
-        Assert.False(M("ButtonSave").Enabled)
+        Assert.False(MainMember("ButtonSave").Enabled)
     End Sub
 
     ''' <summary>
@@ -218,12 +218,12 @@ Public Class MeasureTests
                 File.WriteAllText(Sys, Regex.Replace(Regex.Replace(File.ReadAllText(Sys), "::\d+::", "::" & Sim.Port & "::"), "^TesterModel, [^,]*", "TesterModel, " & Round.Item1, RegexOptions.Multiline))
                 File.WriteAllText(App, Regex.Replace(File.ReadAllText(App), "^(SA|DIO|StereoCamera|ExecuteWithInitSa), False", "$1, True", RegexOptions.Multiline))
                 Main.Dispose() : Open()
-                Dim Data As AreaData = M("MeasData")
-                Dim Started As Func(Of Boolean) = Function() M("ButtonAbort").Enabled, Measured As Func(Of Boolean) = Function() Data(0, 0, 0) IsNot Nothing
+                Dim Data As AreaData = MainMember("MeasData")
+                Dim Started As Func(Of Boolean) = Function() MainMember("ButtonAbort").Enabled, Measured As Func(Of Boolean) = Function() Data(0, 0, 0) IsNot Nothing
                 Me.Script({Started, Measured}.Concat(AbortSteps()).ToArray)
                 UsbIo.Trigger = True
-                M("ButtonStart").PerformClick()
-                Dim Folder As String = M("PathOfTempData")
+                MainMember("ButtonStart").PerformClick()
+                Dim Folder As String = MainMember("PathOfTempData")
                 Folders.Add(Folder)
                 Dim Trace = File.ReadAllLines(Path.Combine(Folder, "X0000Y0000Z0000.csv")).Select(Function(l) CDbl(l)).ToArray
                 Assert.Equal(Round.Item2, Trace.Length)
@@ -232,7 +232,7 @@ Public Class MeasureTests
                 Assert.Equal(Trace.Max, CDbl(Row(5)), 3)
             Finally
                 UsbIo.Trigger = False
-                CType(M("PlugSa"), PluginSa).Close() ' as the program's exit closes it
+                CType(MainMember("PlugSa"), PluginSa).Close() ' as the program's exit closes it
                 For Each D In Devices : D.Stop() : Next
                 Sim.Dispose()
             End Try

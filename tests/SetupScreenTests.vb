@@ -25,7 +25,7 @@ Public Class SetupScreenTests
     End Sub
 
     ''' <summary>A field or property of Obj (or of its base classes), public or not.</summary>
-    Private Shared Function C(Obj As Object, Name As String) As Object
+    Private Shared Function Member(Obj As Object, Name As String) As Object
         Dim T As Type = Obj.GetType()
         Do
             Dim F = T.GetField(Name, Flags)
@@ -36,8 +36,8 @@ Public Class SetupScreenTests
         Loop
     End Function
 
-    Private Shared Function C(Of T)(Obj As Object, Name As String) As T
-        Return DirectCast(C(Obj, Name), T)
+    Private Shared Function Member(Of T)(Obj As Object, Name As String) As T
+        Return DirectCast(Member(Obj, Name), T)
     End Function
 
     ''' <summary>A step: Act on the topmost dialog when it is a T.</summary>
@@ -48,8 +48,8 @@ Public Class SetupScreenTests
     ''' <summary>Types a point into FormGetAxes_New (non-live, the boxes take input) and presses OK.</summary>
     Private Shared Function Axes(X As Double, Y As Double, Z As Double) As Func(Of Form, Action)
         Return Dlg(Of FormGetAxes_New)(Sub(F)
-                                           C(Of Control)(F, "TextBox_X").Text = CStr(X) : C(Of Control)(F, "TextBox_Y").Text = CStr(Y) : C(Of Control)(F, "TextBox_Z").Text = CStr(Z)
-                                           C(Of Button)(F, "ButtonOkay").PerformClick()
+                                           Member(Of Control)(F, "TextBox_X").Text = CStr(X) : Member(Of Control)(F, "TextBox_Y").Text = CStr(Y) : Member(Of Control)(F, "TextBox_Z").Text = CStr(Z)
+                                           Member(Of Button)(F, "ButtonOkay").PerformClick()
                                        End Sub)
     End Function
 
@@ -83,7 +83,7 @@ Public Class SetupScreenTests
                                              End Sub)
                            End Sub
         T.Start()
-        Dim Target = C(Main, Item)
+        Dim Target = Member(Main, Item)
         If TypeOf Target Is ToolStripItem Then CType(Target, ToolStripItem).PerformClick() Else CType(Target, Button).PerformClick()
         T.Stop()
         Assert.Equal(Steps.Length, i)
@@ -100,20 +100,20 @@ Public Class SetupScreenTests
         Dim Image As String = Path.Combine(ApplicationInfo.SystemFolder, "BackgroundImage.jpg")
         Dim Said As New List(Of String)
         Try
-            Assert.Equal(0, CType(C(Main, "PlugWebCam"), PluginWebCamera).Open("Logicool C920", New Size(640, 480), True, Plugin.Logging.Level.Msg))
+            Assert.Equal(0, CType(Member(Main, "PlugWebCam"), PluginWebCamera).Open("Logicool C920", New Size(640, 480), True, Plugin.Logging.Level.Msg))
             Run("ButtonCalib",
-                Dlg(Of FormCalib)(Sub(F) C(Of Button)(F, "ButtonCalibPos").PerformClick()),
-                Dlg(Of FormCalib)(Sub(F) C(Of Button)(F, "ButtonCalibPos").PerformClick()),
+                Dlg(Of FormCalib)(Sub(F) Member(Of Button)(F, "ButtonCalibPos").PerformClick()),
+                Dlg(Of FormCalib)(Sub(F) Member(Of Button)(F, "ButtonCalibPos").PerformClick()),
                 Axes(0, 0, 0), Axes(320, 0, 210),
-                Dlg(Of FormCalib)(Sub(F) C(Of Button)(F, "BtnZoomMon").PerformClick()),
-                Dlg(Of FormZoomMon)(Sub(F) C(Of Button)(F, "BtnCapture").PerformClick()),
-                Dlg(Of FormCalib)(Sub(F) C(Of Button)(F, "ButtonSetGroundPlane").PerformClick()),
+                Dlg(Of FormCalib)(Sub(F) Member(Of Button)(F, "BtnZoomMon").PerformClick()),
+                Dlg(Of FormZoomMon)(Sub(F) Member(Of Button)(F, "BtnCapture").PerformClick()),
+                Dlg(Of FormCalib)(Sub(F) Member(Of Button)(F, "ButtonSetGroundPlane").PerformClick()),
                 Dlg(Of FormGrandPlaneSelect)(Sub(F)
-                                                 C(Of RadioButton)(F, "RadioSetXZplane").Checked = True
-                                                 C(Of Button)(F, "ButtonOkay").PerformClick()
+                                                 Member(Of RadioButton)(F, "RadioSetXZplane").Checked = True
+                                                 Member(Of Button)(F, "ButtonOkay").PerformClick()
                                              End Sub),
                 Axes(0, 0, 0), Axes(100, 0, 0), Axes(0, 0, 100),
-                Dlg(Of FormCalib)(Sub(F) C(Of Button)(F, "ButtonClose").PerformClick()),
+                Dlg(Of FormCalib)(Sub(F) Member(Of Button)(F, "ButtonClose").PerformClick()),
                 Box(DialogResult.Yes, Said))
         Finally
             Cam.Stop()
@@ -122,7 +122,7 @@ Public Class SetupScreenTests
         Assert.Equal(0, Cal.Read())
         Assert.Equal({320.0, 210.0}, {Cal(2).AxisX, Cal(2).AxisZ})
         Assert.True(Cal.IsTransform)
-        Assert.True(CType(C(Main, "CalInfo"), CalibrationInfo).IsTransform)
+        Assert.True(CType(Member(Main, "CalInfo"), CalibrationInfo).IsTransform)
         Assert.NotEqual(Saved(Image), File.ReadAllBytes(Image))
     End Sub
 
@@ -136,20 +136,20 @@ Public Class SetupScreenTests
         Dim Said As New List(Of String), Label As String = ""
         Run("MenuConfSyst",
             Dlg(Of FormConfig)(Sub(F)
-                                   Label = C(Of Control)(F, "LabelVisa").Text
-                                   C(Of Control)(F, "TextVisa").Text = ""
-                                   C(Of Button)(F, "ButtonOkay").PerformClick()
+                                   Label = Member(Of Control)(F, "LabelVisa").Text
+                                   Member(Of Control)(F, "TextVisa").Text = ""
+                                   Member(Of Button)(F, "ButtonOkay").PerformClick()
                                End Sub),
             Box(DialogResult.OK, Said),
             Dlg(Of FormConfig)(Sub(F)
                                    Assert.Equal(Saved(Cnf), File.ReadAllBytes(Cnf))
-                                   C(Of Control)(F, "TextVisa").Text = "TCPIP0::127.0.0.1::5025::SOCKET"
-                                   C(Of Control)(F, "ComboTesterModel").Text = "Anritsu MS2830A"
-                                   C(Of Button)(F, "ButtonOkay").PerformClick()
+                                   Member(Of Control)(F, "TextVisa").Text = "TCPIP0::127.0.0.1::5025::SOCKET"
+                                   Member(Of Control)(F, "ComboTesterModel").Text = "Anritsu MS2830A"
+                                   Member(Of Button)(F, "ButtonOkay").PerformClick()
                                End Sub))
         Assert.Contains(Label, Said(0))
         Assert.Contains("TesterModel, Anritsu MS2830A", File.ReadAllText(Cnf))
-        Assert.Equal("Anritsu MS2830A", CType(C(Main, "PlugSa"), PluginSa).ModelName)
+        Assert.Equal("Anritsu MS2830A", CType(Member(Main, "PlugSa"), PluginSa).ModelName)
     End Sub
 
     ''' <summary>Marker offset with the live stereo camera (its stand-in) saves the project under a new name; loaded, it shifts the tracked position by the tip offset.</summary>
@@ -158,13 +158,13 @@ Public Class SetupScreenTests
         Dim Trk = Tracker.Start(ConfigurationManager.AppSettings("StereoCameraAddress"))
         Dim Saved As String = Path.Combine(Path.GetTempPath(), "Offset.ttp")
         File.Delete(Saved)
-        Dim Msg As String = "", Cam As PluginStereoCamera = C(Main, "PlugStereoCam"), PosX, PosY, PosZ As Double
+        Dim Msg As String = "", Cam As PluginStereoCamera = Member(Main, "PlugStereoCam"), PosX, PosY, PosZ As Double
         Try
             Assert.Equal(0, Cam.Open("MotiveTracker32", True, Plugin.Logging.Level.Msg))
             Run("menuSetOffset",
                 Dlg(Of FormSetOffset)(Sub(F)
-                                          C(Of NumericUpDown)(F, "nudOffsmmY").Value = 25
-                                          C(Of Button)(F, "btnSet").PerformClick()
+                                          Member(Of NumericUpDown)(F, "nudOffsmmY").Value = 25
+                                          Member(Of Button)(F, "btnSet").PerformClick()
                                       End Sub),
                 Function(F)
                     Dim Name = F.Controls.Cast(Of Control).SelectMany(Function(x) x.Controls.Cast(Of Control).Prepend(x)).OfType(Of ComboBox).FirstOrDefault(Function(x) x.DropDownStyle = ComboBoxStyle.DropDown)
@@ -175,8 +175,8 @@ Public Class SetupScreenTests
                            End Sub
                 End Function,
                 Dlg(Of FormSetOffset)(Sub(F)
-                                          Msg = C(Of Control)(F, "lResMsg").Text
-                                          C(Of Button)(F, "btnQuit").PerformClick()
+                                          Msg = Member(Of Control)(F, "lResMsg").Text
+                                          Member(Of Button)(F, "btnQuit").PerformClick()
                                       End Sub))
             Assert.Equal(0, Cam.LoadProject(Saved))
             Assert.Equal(0, Cam.Measure(CalibrationInfo.BallNumType.One, PosX, PosY, PosZ))
@@ -192,32 +192,32 @@ Public Class SetupScreenTests
     <Fact>
     Public Sub MeasurementControlAppliesItsSettings()
         Run("ButtonMeasureCtrl", Dlg(Of FormMeasureControl)(Sub(F)
-                                                                 C(Of CheckBox)(F, "CheckBoxMeasUntrackable").Checked = True
-                                                                 C(Of Button)(F, "ButtonOK").PerformClick()
+                                                                 Member(Of CheckBox)(F, "CheckBoxMeasUntrackable").Checked = True
+                                                                 Member(Of Button)(F, "ButtonOK").PerformClick()
                                                              End Sub))
-        Assert.True(CType(C(Main, "MeasureCtrlInfo"), MeasureControlInfo).MeasureAtUntrackable)
+        Assert.True(CType(Member(Main, "MeasureCtrlInfo"), MeasureControlInfo).MeasureAtUntrackable)
     End Sub
 
     ''' <summary>The extended area set in its dialog becomes the area of the condition and locks the heights to its Y range.</summary>
     <Fact>
     Public Sub ExtendedAreaBecomesTheAreaOfTheCondition()
         Run("btnExAreaSet", Dlg(Of FormAreaSetEx)(Sub(F)
-                                                      C(Of CheckBox)(F, "CheckExAreaEffect").Checked = True
-                                                      C(Of NumericTextBox)(F, "TextXStart").Value = 10.0
-                                                      C(Of NumericTextBox)(F, "TextYStop").Value = 50.0
-                                                      C(Of Button)(F, "ButtonOK").PerformClick()
+                                                      Member(Of CheckBox)(F, "CheckExAreaEffect").Checked = True
+                                                      Member(Of NumericTextBox)(F, "TextXStart").Value = 10.0
+                                                      Member(Of NumericTextBox)(F, "TextYStop").Value = 50.0
+                                                      Member(Of Button)(F, "ButtonOK").PerformClick()
                                                   End Sub))
-        Dim Ex As AreaInfoEx = CType(C(Main, "CondInfo"), ConditionInfo).Area.ExArea
+        Dim Ex As AreaInfoEx = CType(Member(Main, "CondInfo"), ConditionInfo).Area.ExArea
         Assert.True(Ex.ExAreaEffect)
         Assert.Equal({10.0, 50.0}, {Ex.mXStart, Ex.mYStop})
-        Assert.Equal(50D, C(Of NumericUpDown)(Main, "NumericCondHeightUpper").Value)
-        Assert.False(C(Of NumericUpDown)(Main, "NumericCondHeightUpper").Enabled)
+        Assert.Equal(50D, Member(Of NumericUpDown)(Main, "NumericCondHeightUpper").Value)
+        Assert.False(Member(Of NumericUpDown)(Main, "NumericCondHeightUpper").Enabled)
     End Sub
 
     ''' <summary>The Conditions picture draws the background and its grid scaled as the calibration markers are: the grid's far corner lies where their scale puts it.</summary>
     <Fact>
     Public Sub ConditionPictureScalesAsTheMarkers()
-        Dim P As PictureBox = C(Main, "PictureCalibImage"), Grid As Rectangle = C(C(Main, "PictCondNoise"), "NoiseMapRect")
+        Dim P As PictureBox = Member(Main, "PictureCalibImage"), Grid As Rectangle = Member(Member(Main, "PictCondNoise"), "NoiseMapRect")
         Dim Mag As Double, Fit As Rectangle
         Tools.CalculateCenterFitImageInfo(P.Image.Size, P.ClientSize, Mag, Fit)
         Dim Shown As New Bitmap(P.Width, P.Height)
@@ -230,8 +230,8 @@ Public Class SetupScreenTests
     Public Sub AboutShowsTheVersion()
         Dim Version As String = ""
         Run("MenuHelpAbout", Dlg(Of FormAbout)(Sub(F)
-                                                   Version = C(Of Control)(F, "LabelVersion").Text
-                                                   C(Of Button)(F, "ButtonOK").PerformClick()
+                                                   Version = Member(Of Control)(F, "LabelVersion").Text
+                                                   Member(Of Button)(F, "ButtonOK").PerformClick()
                                                End Sub))
         Assert.Contains(GetType(FormMain).Assembly.GetName().Version.ToString(), Version)
     End Sub
@@ -242,15 +242,15 @@ Public Class SetupScreenTests
     ''' </summary>
     <Fact>
     Public Sub RejectionRangesAreSavedSortedAndAReversedOneOff()
-        Dim R As New FormResult With {.TopLevel = False, .AppInfo = C(Main, "AppInfo")}
+        Dim R As New FormResult With {.TopLevel = False, .AppInfo = Member(Main, "AppInfo")}
         GetType(FormMain).GetField("FormR", Flags).SetValue(Main, R)
-        C(Of ToolStripItem)(Main, "menuNRInfoEdit").Enabled = True
+        Member(Of ToolStripItem)(Main, "menuNRInfoEdit").Enabled = True
         File.Delete(Path.Combine(ApplicationInfo.SystemFolder, "RejectionRange.csv"))
         Run("menuNRInfoEdit", Dlg(Of FormRejectionRange)(Sub(F)
-                                                             Dim G As DataGridView = C(F, "dgNrInfo")
+                                                             Dim G As DataGridView = Member(F, "dgNrInfo")
                                                              G.Rows.Add(Nothing, True, "300M", "250M", "reversed")
                                                              G.Rows.Add(Nothing, True, "100M", "200M", "FM")
-                                                             C(Of Button)(F, "ButtonOkay").PerformClick()
+                                                             Member(Of Button)(F, "ButtonOkay").PerformClick()
                                                          End Sub))
         Assert.Equal({"False", "True, 100000000, 200000000, FM", "False, 300000000, 250000000, reversed"},
                      File.ReadAllLines(Path.Combine(ApplicationInfo.SystemFolder, "RejectionRange.csv")))
