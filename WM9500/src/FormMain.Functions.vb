@@ -4,8 +4,8 @@ Imports System.Convert
 Imports System.Runtime.InteropServices
 Imports Microsoft.WindowsAPICodePack
 Imports Microsoft.WindowsAPICodePack.DirectX.Direct3D11
-Imports Microsoft.WindowsAPICodePack.DirectX.DirectXgi
-Imports netchartdir
+Imports Microsoft.WindowsAPICodePack.DirectX.Graphics
+Imports ChartDirector
 
 Imports Plugin
 Imports Plugin.PlugManager

@@ -205,7 +205,7 @@ Partial Public Class FormMain
     ''   フォームイベント
     ''     Load => [FormLoad] => InitForm
     '' 　　   Shown => [FormShown] => LoadDispTestData(ロード after)
-    '' 　　 　Closing => [FormClosing] => GetCond, ConDinfo.WriteLastCond(最終)
+    '' 　　 　Closing => [FormClosing] => GetCond, CondInfo.WriteLastCond(最終)
     '' 　　　 FormClosing => [FormFormClosing]
 
     Private Sub FormMain_Load(sender As Object, e As EventArgs) Handles MyBase.Load

@@ -25,7 +25,7 @@ Partial Public Class FormMain
     Private ReadOnly AppInfo As New ApplicationInfo
 
     ''' <summary>
-    ''' Instance of DeviceSettings.
+    ''' Instance of DeviceInfo.
     ''' </summary>
     ''' <remarks></remarks>
     Private ReadOnly DevInfo As New DeviceInfo
@@ -124,19 +124,19 @@ Partial Public Class FormMain
     Private ReadOnly TestDisplayBarBoxes As New List(Of Rectangle)
 
     ''' <summary>
-    ''' PlugSADevice.
+    ''' PluginSa.
     ''' </summary>
     ''' <remarks></remarks>
     Private PlugSa As New PluginSa
 
     ''' <summary>
-    ''' PlugElt400Device.
+    ''' PluginTester.
     ''' </summary>
     ''' <remarks></remarks>
     Private PlugTs As New PluginTester
 
     ''' <summary>
-    ''' PlugDioDevice.
+    ''' PluginDio.
     ''' </summary>
     ''' <remarks></remarks>
     Private ReadOnly PlugDio As New PluginDio
@@ -169,13 +169,13 @@ Partial Public Class FormMain
     Private FormR As FormResult
 
     ''' <summary>
-    ''' SaCtrlParametorControl
+    ''' CtlSaParameter
     ''' </summary>
     ''' <remarks></remarks>
     Private CtlSaParam As CtlSaParameter
 
     ''' <summary>
-    ''' Elt400CtrlParametorControl
+    ''' CtlElt400
     ''' </summary>
     ''' <remarks></remarks>
     Private CtlEltParam As CtlElt400
