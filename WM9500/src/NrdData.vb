@@ -7,7 +7,7 @@ Imports System.IO
 ''' code, 2 status, then X, Y, Z and sum blocks of Points values from field 3.
 ''' </summary>
 Public Class NrdData
-    Public Points As Integer = 7591 + 0
+    Public Points As Integer = FreqList.Points
     Private TraceStrValue As StringBuilder
     Private IndexPeakValue As Integer = -1
     Private AllTraceValue As List(Of Double)
@@ -368,7 +368,7 @@ Public Class NrdData
         Exposure = CDbl(StrAryTrace(0))
         Dim Ary() As Double = Array.ConvertAll(StrAryTrace, Function(str As String) CDbl(str) / 1000000.0)
         Dim arr As ArrayList = New ArrayList(Ary)
-        Dim P As Integer = 7591
+        Dim P As Integer = FreqList.Points
         Dim StartX As Integer = 2
         Dim StartY As Integer = StartX + P
         Dim StartZ As Integer = StartX + P * 2

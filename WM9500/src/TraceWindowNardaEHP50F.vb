@@ -880,11 +880,11 @@ Public Class TraceWindowNardaEHP50F
                 ' Each edge has a grab band 2 px outside and 8 px inside it. The left edge is
                 ' tested first, so where the bands overlap in a narrow zone the left edge
                 ' wins. With edges at 100 and 300 the bands are 98..108 and 292..302.
-                If (e.X >= (p1 - 2)) AndAlso (e.X <= (p1 + 8)) Then
+                If (e.X >= (p1 - 2)) AndAlso (e.X <= (p1 + MouseTolerance)) Then
                     ZonePos = EnumPosition.OnLineL
                     MouseZoneNo = zoneId
                     Exit For
-                ElseIf (e.X >= (p2 - 8)) AndAlso (e.X <= (p2 + 2)) Then
+                ElseIf (e.X >= (p2 - MouseTolerance)) AndAlso (e.X <= (p2 + 2)) Then
                     ZonePos = EnumPosition.OnLineR
                     MouseZoneNo = zoneId
                     Exit For
@@ -899,7 +899,7 @@ Public Class TraceWindowNardaEHP50F
                     ' The body counts only when more than 10 px from both edges, 111..289 in
                     ' the example above. A zone under about 20 px wide therefore cannot be
                     ' moved as a whole.
-                    If (e.X > (p1 + 8 + 2)) AndAlso (e.X < (p2 - 8 - 2)) Then
+                    If (e.X > (p1 + MouseTolerance + 2)) AndAlso (e.X < (p2 - MouseTolerance - 2)) Then
                         ZonePos = EnumPosition.InsideZone
                         MouseZoneNo = zoneId
                         Exit For

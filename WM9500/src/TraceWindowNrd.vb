@@ -476,7 +476,7 @@ Public Class TraceWindowNrd
             ' The peak is searched only over visible traces between ZoneIndex1 and ZoneIndex2. Y
             ' comes back as -1 when nothing is found, and the marker is skipped.
             Dim y2 As Double = GetPeak(ZoneIndex1, ZoneIndex2, Y)
-            If (Y >= 0) And (Y < 7591) Then
+            If (Y >= 0) And (Y < FreqList.Points) Then
                 Dim F As Double = IndXtoFreqHz(Y)
                 Dim Mes As String
                 If IsDiffreceData Then
@@ -540,7 +540,7 @@ Public Class TraceWindowNrd
                     End Select
                     ' A missing or short array ends the loop, so traces later in the S, Z, Y, X
                     ' order are not drawn either.
-                    If vary Is Nothing OrElse vary.Length < 7591 Then
+                    If vary Is Nothing OrElse vary.Length < FreqList.Points Then
                         'TraceDisp記録領域が未確保の場合アウト
                         Exit For
                     End If
@@ -755,15 +755,15 @@ Public Class TraceWindowNrd
             ' give OnLineR. A zone narrower than about 20 pixels has no inside band and can only
             ' be resized.
             Position = EnumPosition.OutsizeZone
-            If (e.X >= X0 - 2) AndAlso ((e.X <= X0 + 8)) Then
+            If (e.X >= X0 - 2) AndAlso ((e.X <= X0 + MouseTolerance)) Then
                 Position = EnumPosition.OnLineL
                 PictureZone.Cursor = Cursors.VSplit
             End If
-            If (e.X >= X1 - 8) AndAlso ((e.X <= X1 + 2)) Then
+            If (e.X >= X1 - MouseTolerance) AndAlso ((e.X <= X1 + 2)) Then
                 Position = EnumPosition.OnLineR
                 PictureZone.Cursor = Cursors.VSplit
             End If
-            If (e.X > X0 + 8 + 2) AndAlso (e.X < X1 - 8 - 2) Then
+            If (e.X > X0 + MouseTolerance + 2) AndAlso (e.X < X1 - MouseTolerance - 2) Then
                 Position = EnumPosition.InsideZone
                 PictureZone.Cursor = Cursors.NoMoveHoriz
             End If
