@@ -93,7 +93,7 @@ Public Class Ctl3Cuts
         Me.SetLayout()
         ' Before the first SetArea nothing has been drawn, so a resize only lays out the controls.
         If Me.IsShown Then
-            Me.Draw3Cut(Me.IndexX, Me.IndexY, Me.IndexZ) '#1508
+            Me.Draw3Cut(Me.IndexX, Me.IndexY, Me.IndexZ)
         End If
     End Sub
 
@@ -101,7 +101,7 @@ Public Class Ctl3Cuts
         ' SetLayout runs from SizeChanged, which can arrive before the constructor assigns Data.
         ' The Nothing check skips layout then.
         If Not IsNothing(Data) Then
-            ' #1499 : Enterで呼ばれるとIsNothing(Data)でException. #1508 : 元に戻し
+            ' Enterで呼ばれるとIsNothing(Data)でException.
             Dim w3 As Integer = CInt((Data.CountY + Data.CountX) * 0.07 + 1)
             Dim w4 As Integer = CInt((Data.CountY + Data.CountX) * 0.08 + 1)
             ' Layout grid: the columns are w3, CountY (YZ), w4, CountX (XY and XZ), w3, and the
@@ -144,7 +144,7 @@ Public Class Ctl3Cuts
                 Me.LabelYZ_F.Visible = False
                 Me.LabelYZ_R.Visible = False
             End If
-        End If '#1508
+        End If
     End Sub
 
     Private Sub OverPaint(ByRef bmpsrc As Bitmap, bmpover As Bitmap, rect As Rectangle)
@@ -157,7 +157,7 @@ Public Class Ctl3Cuts
     End Sub
 
     Private Sub DrawXZ(IndexY As Integer)
-        If Not IsNothing(Data) Then '#1508
+        If Not IsNothing(Data) Then
             ' A Bitmap cannot have a zero width or height, so a collapsed box is skipped.
             If (Me.PictureBoxXZ.ClientSize.Width = 0 Or Me.PictureBoxXZ.ClientSize.Height = 0) Then Return
 
@@ -207,10 +207,10 @@ Public Class Ctl3Cuts
             ' so moving the marker needs only a Refresh.
             Me.PictureBoxXZ.Image = bmpSrc
             Me.PictureBoxXZ.Refresh()
-        End If '#1508
+        End If
     End Sub
     Private Sub DrawXY(IndexZ As Integer)
-        If Not IsNothing(Data) Then '#1508
+        If Not IsNothing(Data) Then
             If (Me.PictureBoxXY.ClientSize.Width = 0 Or Me.PictureBoxXY.ClientSize.Height = 0) Then Return
 
             '前準備のための各種設定取得
@@ -254,10 +254,10 @@ Public Class Ctl3Cuts
 
             Me.PictureBoxXY.Image = bmpSrc
             Me.PictureBoxXY.Refresh()
-        End If '#1508
+        End If
     End Sub
     Private Sub DrawYZ(IndexX As Integer)
-        If Not IsNothing(Data) Then '#1508
+        If Not IsNothing(Data) Then
             If (Me.PictureBoxYZ.ClientSize.Width = 0 Or Me.PictureBoxYZ.ClientSize.Height = 0) Then Return
 
             '前準備のための各種設定取得
@@ -299,7 +299,7 @@ Public Class Ctl3Cuts
 
             Me.PictureBoxYZ.Image = bmpSrc
             Me.PictureBoxYZ.Refresh()
-        End If '#1508
+        End If
     End Sub
 
     Private Sub DrawMarkerXZ(ByRef g As Graphics, IndexX As Integer, IndexZ As Integer)

@@ -49,7 +49,7 @@ Public Class Form3Ddisp
 
     Private textureRV As ShaderResourceView
 
-    Private backColor_Renamed As New DirectX.Graphics.ColorRgba(0.5F, 0.7F, 0.7F, 1.0F)
+    Private clearColor As New DirectX.Graphics.ColorRgba(0.5F, 0.7F, 0.7F, 1.0F)
 
 
     ' Shader & Buffer
@@ -994,7 +994,7 @@ Public Class Form3Ddisp
 
         '' Redraw scene
         Try
-            device.ClearRenderTargetView(renderTargetView, backColor_Renamed)
+            device.ClearRenderTargetView(renderTargetView, clearColor)
             device.ClearDepthStencilView(depthStencilView, ClearOptions.Depth, CType(1.0F, Single), CType(0, Byte))
 
             Dim techniqueDesc As EffectTechniqueDescription = technique.Description

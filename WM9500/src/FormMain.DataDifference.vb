@@ -305,7 +305,7 @@ Partial Public Class FormMain
                         If IsNothing(tr0) = False AndAlso IsNothing(tr1) = False Then
                             Dim Tmp As New Generic.List(Of Double)
 
-                            'ステップ6:ノイズレベル算出を行う
+                            'ノイズレベル算出を行う
                             For i As Integer = 0 To tr0.Count - 1
                                 ' Relies on tr1 holding at least tr0.Count points. The TracePoints
                                 ' check in CheckDiffData is what keeps the two traces aligned by
@@ -353,7 +353,7 @@ Partial Public Class FormMain
                     Next
                 Next
             Next
-            'ステップ7:各義務ファイル及びデータを作成する
+            '各義務ファイル及びデータを作成する
             WriteDiffResult(DiffFolder, Data0, TraceData_List.ToArray)
             File.WriteAllLines(IO.Path.Combine(DiffFolder, "AllTrace.csv"), _
                 All_TraceData_List.ToArray(), System.Text.Encoding.Default)
@@ -480,7 +480,7 @@ Partial Public Class FormMain
                     Next
                 Next
             Next
-            'ステップ7:各義務ファイル及びデータを作成する
+            '各義務ファイル及びデータを作成する
             WriteDiffResult(DiffFolder, Data0, TraceData_List.ToArray)
         Catch ex As Exception
             Logging.LogError(ex)
@@ -546,7 +546,7 @@ Partial Public Class FormMain
                     Next
                 Next
             Next
-            'ステップ7:各義務ファイル及びデータを作成する
+            '各義務ファイル及びデータを作成する
             WriteDiffResult(DiffFolder, Data0, TraceData_List.ToArray)
             File.WriteAllLines(IO.Path.Combine(DiffFolder, "AllTrace.csv"), _
                 All_TraceData_List.ToArray(), System.Text.Encoding.Default)

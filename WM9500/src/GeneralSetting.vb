@@ -53,12 +53,10 @@ Public Class ApplicationInfo
         NoOpen
     End Enum
 
-    'Klic7112 add(S)
     Public Property SizeAdjust_x As Integer = 0
     Public Property SizeAdjust_y As Integer = 0
     Public Property DispYdirction As Boolean = True
     Public Property ExtMapImageFlag As Boolean = True
-    'Klic7112 add(E)
     Public Property CalinfoVal_min As Double = 0.1
     Public Property CalinfoVal_max As Double = 30
     Public Property FullScreen As Boolean = False
@@ -226,7 +224,6 @@ Public Class ApplicationInfo
                                 DestinationSetting.EnableQuasiPeak = Boolean.Parse(Val)
                             Case "EnableSaAlignCmd"
                                 DestinationSetting.EnableSaAlignCmd = Boolean.Parse(Val)
-                                'Klic7112 add(S)
                                 ' サイズ調整用Factor
                             Case "SizeAdjust_W"
                                 ' This is an implicit string-to-Integer conversion, so text that
@@ -254,7 +251,6 @@ Public Class ApplicationInfo
                                 HdRemain = Double.Parse(Val)
                                 'MgrMERGE2 v3.0.12 add <---
 
-                                'Klic7112 add(E)
 
 
                         End Select
