@@ -255,6 +255,7 @@ Public Class Elt400w7904A
     Public Overloads Function Close() As Integer Implements IMagneticFieldTester.Close
 
         Dim ret As Integer = 0
+        Dim sockEx As Exception = Nothing
 
         Try
 
@@ -276,7 +277,7 @@ Public Class Elt400w7904A
             'write to log
             Me.LogError(ex)
 
-            Throw ex
+            sockEx = ex
 
         End Try
 
@@ -288,7 +289,7 @@ Public Class Elt400w7904A
                 If (hProcess7904A.CloseMainWindow() = False) Then
                     hProcess7904A.Kill()
                 End If
-                hProcess7904A.Close() : hProcess7904A.Dispose()
+                hProcess7904A.Close() : hProcess7904A.Dispose() : hProcess7904A = Nothing
             End If
 
         Catch ex As Exception
@@ -301,6 +302,7 @@ Public Class Elt400w7904A
 
         End Try
 
+        If IsNothing(sockEx) = False Then Throw sockEx
 
         Return ret
 
