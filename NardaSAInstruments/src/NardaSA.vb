@@ -308,10 +308,10 @@ Public Class NardaSA : Inherits Plugin.Driver.InstDriver
         Dim L As Double = Param.ReferenceLevel + RefLvlDiff
         SpConfCmd &= L.ToString & ";"
 
-        If ReturnCode = Driver.ReturnCode_OK Then SendCmd(SpConfCmd, Nothing)
+        If ReturnCode = Driver.ReturnCode_OK Then ReturnCode = SendCmd(SpConfCmd, Nothing)
         Wait(200)
 
-        ReturnCode = SendCmd("MEAS_STOP;", Nothing)
+        If ReturnCode = Driver.ReturnCode_OK Then ReturnCode = SendCmd("MEAS_STOP;", Nothing)
         ' In the reply, the count comes back as field 1, which ReadParams reads.
         Dim Screen As String = "SPECTRUM_AVG_CONFIG NUMBER, " & Param.SweepCount.ToString & ", 60;"
         If ReturnCode = Driver.ReturnCode_OK Then ReturnCode = SendCmd(Screen, Nothing)
@@ -407,13 +407,14 @@ Public Class NardaSA : Inherits Plugin.Driver.InstDriver
                 Param.VbwHz = CType(splitstring(4), Integer)
                 Dim RefLvl As Double = CType(splitstring(5), Double)
 
-                ' RefLvlDiff becomes the gap between the instrument's reading and the caller's
-                ' level, so ReferenceLevel keeps the caller's value. If the caller had 0 and
-                ' the instrument reports -2, RefLvlDiff is -2 and the next Setup sends
-                ' ReferenceLevel - 2.
-                RefLvlDiff = RefLvl - Param.ReferenceLevel
+                ' RefLvlDiff is corrected by the gap between the caller's level and the
+                ' instrument's reading, and ReferenceLevel keeps the caller's value. If the
+                ' caller had 0 and the instrument reports -2, RefLvlDiff grows by 2 and the
+                ' next Setup sends ReferenceLevel + 2.
+                Dim ReqLvl As Double = Param.ReferenceLevel
+                RefLvlDiff += ReqLvl - RefLvl
 
-                Param.ReferenceLevel = RefLvl - RefLvlDiff
+                Param.ReferenceLevel = ReqLvl
             Else
                 ReturnCode = -1
             End If
