@@ -373,8 +373,8 @@ Public Class BradaTec
                 If Status = 0 Then Status = SetDetector(InstParams.Detector)
             Case SaParameter.TraceModeType.Average
                 If Status = 0 Then Status = Write("TRF BLANK ")
-                If Status = 0 Then Write("TRF CLEW ")
-                Status = Write("AVG ON ")
+                If Status = 0 Then Status = Write("TRF CLEW ")
+                If Status = 0 Then Status = Write("AVG ON ")
                 If Status = 0 Then Status = SetDetector(InstParams.Detector)
         End Select
         If Status = 0 Then Status = StartSingleSweep()
@@ -665,9 +665,9 @@ Public Class BradaTec
 #Region "Vbw Function"
     Private Function SetVbw(ByVal vbwHz As Double, ByVal auto As Boolean) As Integer
         Dim Status As Integer = 0
-        ' A manual VBW is kept within 1 Hz to 1 MHz. Example: 5 MHz is sent as 1 MHz.
-        If vbwHz > MHz Then
-            vbwHz = MHz
+        ' A manual VBW is kept within 1 Hz to 3 MHz. Example: 5 MHz is sent as 3 MHz.
+        If vbwHz > 3 * MHz Then
+            vbwHz = 3 * MHz
         End If
 
         If vbwHz < 1 Then
