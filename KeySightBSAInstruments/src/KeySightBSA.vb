@@ -183,7 +183,7 @@ Public Class KeySightBSA
         Param.TraceMode = SaParameter.TraceModeType.Write
         Param.SweepCount = 1
         Param.TracePoints = TracePointsMax
-        Param.PreAmp = False
+        Param.PreAmp = "Off"
         Return r.OK
     End Function
 
