@@ -298,6 +298,13 @@ int viSetAttribute(int vi, int attr, int value) {
   return VI_SUCCESS;                                     /* serial attributes: nothing to set on TCP */
 }
 
+int viGetAttribute(int vi, int attr, int *value) {
+  Sess *s = get(vi);
+  if (!s) return VI_ERROR_INV_OBJECT;
+  if (attr == VI_ATTR_TMO_VALUE) *value = s->tmo;
+  return VI_SUCCESS;
+}
+
 int viStatusDesc(int vi, int status, char *desc) {
   const char *t = "Unknown status code.";
   (void)vi;

@@ -340,13 +340,19 @@ Public Class InstDriver
                 ' giving how many length digits follow. For "#41600…", buf(1) is "4" (52), so 52 -
                 ' 48 + 2 = 6 header bytes and the first value starts at index 6.
                 Dim headerLen As Integer = buf(1) - 48 + 2
-                For idx As Integer = 0 To count - 1
-                    Dim pos As Integer = idx * 4 + headerLen
-                    ' pos + order(n) must stay inside buf. The header length comes from the reply
-                    ' itself, not from the buffer size.
-                    Dim bytes() As Byte = {buf(pos + order(0)), buf(pos + order(1)), buf(pos + order(2)), buf(pos + order(3))}
-                    ReadData(idx) = BitConverter.ToInt32(bytes, 0)
-                Next
+                If retCount < 2 OrElse headerLen < 2 OrElse headerLen > 8 Then
+                    rc = VI_ERROR_INV_LENGTH
+                    WriteErrorLog("Read", rc)
+                    ReadData = New Integer() {}
+                Else
+                    For idx As Integer = 0 To count - 1
+                        Dim pos As Integer = idx * 4 + headerLen
+                        ' pos + order(n) must stay inside buf. The header length comes from the reply
+                        ' itself, not from the buffer size.
+                        Dim bytes() As Byte = {buf(pos + order(0)), buf(pos + order(1)), buf(pos + order(2)), buf(pos + order(3))}
+                        ReadData(idx) = BitConverter.ToInt32(bytes, 0)
+                    Next
+                End If
             Else
                 ' On a failed read the caller's array is replaced by an empty one, so callers must
                 ' check the length before indexing.
@@ -521,7 +527,7 @@ Public Class InstDriver
         If ResourceStr.StartsWith("ASRL") Then
             First = True
             Dim tmp As Integer
-            tmp = Val(ResourceStr.Substring(4, 2))
+            tmp = Val(ResourceStr.Substring(4))
             If tmp < 1 Then ret = False
         End If
 
@@ -730,8 +736,8 @@ Public Class InstDriver
                 Optional ByRef len As Integer = 100) As Integer
 
 
-        ' len only sets the initial capacity of the StringBuilder passed to viScanf.
-        Dim readBuf As System.Text.StringBuilder = New Text.StringBuilder(len)
+        ' len sets the capacity of the StringBuilder passed to viScanf and the most characters read.
+        Dim readBuf As System.Text.StringBuilder = New Text.StringBuilder(len + 1)
 
         ' The %[^…] scan set reads characters up to, but not including, the terminator. A
         ' terminator other than LF, CR or CR LF falls back to stopping at either CR or LF.
@@ -744,15 +750,19 @@ Public Class InstDriver
             Case vbCrLf
                 sTerm = "%[^\r\n]"  'CR/LFまで読み込む
         End Select
+        sTerm = "%" & len.ToString() & sTerm.Substring(1)
 
         Dim rc As Integer = 0
         If LiveMode And IsOpen Then
-            ' The TimeOut property is swapped only for this call and restored afterwards, even
-            ' when an exception was caught.
+            ' The TimeOut property and the VISA session timeout are swapped only for this call and
+            ' restored afterwards, even when an exception was caught.
             Dim pre_timeout As Integer = 0
+            Dim pre_visa_timeout As Integer = 0
             If TimeOutMs > 0 Then
                 pre_timeout = TimeOut
                 TimeOut = TimeOutMs
+                Call viGetAttribute(VisaSessionValue, VI_ATTR_TMO_VALUE, pre_visa_timeout)
+                Call viSetAttribute(VisaSessionValue, VI_ATTR_TMO_VALUE, TimeOutMs)
             End If
             Try
                 rc = viScanf(VisaSessionValue, sTerm, readBuf)
@@ -773,6 +783,7 @@ Public Class InstDriver
             End Try
             If TimeOutMs > 0 Then
                 TimeOut = pre_timeout
+                Call viSetAttribute(VisaSessionValue, VI_ATTR_TMO_VALUE, pre_visa_timeout)
             End If
         End If
         If rc = VI_SUCCESS Then Call WriteLog("<== ", ReadString, Logging.Level.Msg)

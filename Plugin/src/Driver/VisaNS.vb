@@ -111,6 +111,7 @@ Public Module VisaNS
     Public Const VI_ATTR_ASRL_PARITY As Integer = &H3FFF0023
     Public Const VI_ATTR_ASRL_STOP_BITS As Integer = &H3FFF0024
     Public Const VI_ATTR_ASRL_FLOW_CNTRL As Integer = &H3FFF0025
+    Public Const VI_ATTR_TMO_VALUE As Integer = &H3FFF001A
     Public Const VI_GPIB_REN_ADDRESS_GTL As Short = 6
 
     Public Declare Function viOpenDefaultRM Lib "visa32.dll" (ByRef sesn As Integer) As Integer
@@ -127,5 +128,6 @@ Public Module VisaNS
     Public Declare Function viClear Lib "visa32.dll" (ByVal vi As Integer) As Integer
     Public Declare Function viStatusDesc Lib "visa32.dll" (ByVal vi As Integer, ByVal status As Integer, ByVal desc As StringBuilder) As Integer
     Public Declare Function viSetAttribute Lib "visa32.dll" (ByVal vi As Integer, ByVal attrName As Integer, ByVal attrValue As Integer) As Integer
+    Public Declare Function viGetAttribute Lib "visa32.dll" (ByVal vi As Integer, ByVal attrName As Integer, ByRef attrValue As Integer) As Integer
     Public Declare Function viFlush Lib "visa32.dll" (ByVal vi As Integer, ByVal mask As Short) As Integer
 End Module
