@@ -139,6 +139,12 @@ Public Class DriverBase
             Logging.LogError(eb)
             ' Clearing the session makes IsOpen read False, and the exception still reaches the
             ' caller.
+            If VisaSession IsNot Nothing Then
+                Try
+                    VisaSession.Close()
+                Catch
+                End Try
+            End If
             VisaSession = Nothing
             Throw
         End Try
