@@ -261,7 +261,7 @@ Namespace Instruments
                 Case SaParameter.TraceModeType.Average
                     Trc = SaParameter.TraceType.Aver
                     ' The average count is written before SetTraceType turns averaging on.
-                    SetAverageCount(Param.SweepCount)
+                    If (Err = 0) Then Err = SetAverageCount(Param.SweepCount)
             End Select
             If (Err = 0) Then Err = SetTraceType(Trc)
 
@@ -304,46 +304,46 @@ Namespace Instruments
             ' Most getters leave the passed-in value in place when their read fails. GetRbw,
             ' GetVbw, GetAttenuator and GetSweepTime set their value to 0 first, so a failed read
             ' returns 0 there.
-            GetLevelUnit(Param.YaxisUnit)
+            If (Err = 0) Then Err = GetLevelUnit(Param.YaxisUnit)
             Dim dbl As Double = Param.FreqStartHz
-            GetStartFrequency(dbl)
+            If (Err = 0) Then Err = GetStartFrequency(dbl)
             Param.FreqStartHz = dbl
             dbl = Param.FreqStopHz
-            GetStopFrequency(dbl)
+            If (Err = 0) Then Err = GetStopFrequency(dbl)
             Param.FreqStopHz = dbl
 
             dbl = Param.ReferenceLevelOffset
-            GetReferenceLevelOffset(dbl)
+            If (Err = 0) Then Err = GetReferenceLevelOffset(dbl)
             Param.ReferenceLevelOffset = dbl
 
             dbl = Param.ReferenceLevel
-            GetReferenceLevel(dbl)
+            If (Err = 0) Then Err = GetReferenceLevel(dbl)
             Param.ReferenceLevel = dbl
 
             dbl = Param.AttDb
-            GetAttenuator(dbl, Param.AttAuto)
+            If (Err = 0) Then Err = GetAttenuator(dbl, Param.AttAuto)
             ' CInt rounds to the nearest whole number, with halves going to even. For example, 2.5
             ' becomes 2 and 3.5 becomes 4.
             Param.AttDb = CInt(dbl)
 
             dbl = Param.RbwHz
-            GetRbw(dbl, Param.RbwAuto)
+            If (Err = 0) Then Err = GetRbw(dbl, Param.RbwAuto)
             Param.RbwHz = CInt(dbl)
 
             dbl = Param.VbwHz
-            GetVbw(dbl, Param.VbwAuto)
+            If (Err = 0) Then Err = GetVbw(dbl, Param.VbwAuto)
             Param.VbwHz = CInt(dbl)
 
             dbl = Param.SweepTimeS
-            GetSweepTime(dbl, Param.SweepTimeAuto)
+            If (Err = 0) Then Err = GetSweepTime(dbl, Param.SweepTimeAuto)
             Param.SweepTimeS = dbl
 
             Dim det As SaParameter.DetectorType = Param.Detector
-            GetDetector(det)
+            If (Err = 0) Then Err = GetDetector(det)
             Param.Detector = det
 
             Trc = SaParameter.TraceType.Writ
-            GetTraceType(Trc)
+            If (Err = 0) Then Err = GetTraceType(Trc)
             Select Case Trc
                 Case SaParameter.TraceType.Writ
                     Param.TraceMode = SaParameter.TraceModeType.Single
@@ -362,21 +362,21 @@ Namespace Instruments
             End If
 
             Dim prmp As String = Param.PreAmp
-            GetInternalPreAmp(prmp)
+            If (Err = 0) Then Err = GetInternalPreAmp(prmp)
             Param.PreAmp = prmp
 
 
             Dim Pnt As Integer = Param.TracePoints
-            GetSweepPoints(Pnt)
+            If (Err = 0) Then Err = GetSweepPoints(Pnt)
             Param.TracePoints = Pnt
 
             Dim dc As Boolean = Param.DcCoupling
-            GetRfCupling(dc)
+            If (Err = 0) Then Err = GetRfCupling(dc)
             Param.DcCoupling = dc
 
             ' Keeps the stored settings in line with the instrument, so later sweep-completion
             ' checks use the trace mode and count read back here.
-            InstParams.CopyFrom(Param)
+            If (Err = 0) Then InstParams.CopyFrom(Param)
 
             Return (Err)
 
