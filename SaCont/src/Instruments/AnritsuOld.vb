@@ -154,7 +154,7 @@ Namespace Instruments
             Param.TraceMode = Plugin.Driver.SaParameter.TraceModeType.Write
             Param.SweepCount = 1
             Param.TracePoints = 501
-            Param.PreAmp = False
+            Param.PreAmp = "Off"
             ' The frequency span is set only for the listed model, and other names leave the start
             ' and stop frequencies unchanged.
             Select Case ModelName
