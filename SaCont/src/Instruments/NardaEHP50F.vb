@@ -155,6 +155,7 @@ Namespace Instruments
 						' returns -1 without going through the outer catch.
 						While QueryBatteryState() = BAT_ERROR_STR
 							If MsgBox("EHP-50F dose not respond." & vbCrLf & vbCrLf & "Try again?", MsgBoxStyle.Question Or MsgBoxStyle.OkCancel, "Narda EFP-50F") = MsgBoxResult.Cancel Then
+								SerialPort.Close()
 								Return -1
 							End If
 							System.Threading.Thread.Sleep(100)
