@@ -211,7 +211,7 @@ Namespace Instruments
                             ' This relies on the Unit entry sitting directly after MODE in
                             ' DefParam; reordering DefParam would overwrite another setting.
                             Param.DefParamVal(cnt + 1) = Param.YaxisUnit
-                            Param.DefParam(cnt).DefValue = Param.YaxisUnit
+                            Param.DefParam(cnt + 1).DefValue = Param.YaxisUnit
                         End If
                     Case "DETECT"
                         If errInt = 0 Then errInt = SendCmd("SET:DETECTOR?", Ans)
@@ -372,7 +372,7 @@ Namespace Instruments
             ' pause instead.
             If Cmd.Contains("?") Then
                 Try
-                    MyBase.ReadTrm2(Ans, 500)
+                    errInt = MyBase.ReadTrm2(Ans, 500)
                 Catch ex As Exception
                     LogError(ex)
                     MsgBox("Read Error: " & ex.Message)
