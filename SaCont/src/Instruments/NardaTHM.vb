@@ -276,14 +276,16 @@ Public Class NardaTHM
             Select Case Param.DefParam(n).Name
                 Case "Range"
                     If Ret = VisaNS.VI_SUCCESS Then
-                        SendCmd(":SENSe:RANGe:AUTO?", ReadData)
+                        Ret = SendCmd(":SENSe:RANGe:AUTO?", ReadData)
                     End If
-                    If ReadData = "ON" Then
+                    If Ret <> VisaNS.VI_SUCCESS Then Exit For
+                    If ReadData.Trim = "ON" OrElse ReadData.Trim = "1" Then
                         Param.DefParamVal(n) = "AUTO"
                     Else
                         If Ret = VisaNS.VI_SUCCESS Then
-                            SendCmd(":SENSe:RANGe?", ReadData)
+                            Ret = SendCmd(":SENSe:RANGe?", ReadData)
                         End If
+                        If Ret <> VisaNS.VI_SUCCESS Then Exit For
                         Dim DotNum As Double
                         ' The final character of the reply is dropped before the number is parsed.
                         DotNum = CDbl(ReadData.Substring(0, ReadData.Length - 1))
@@ -292,8 +294,9 @@ Public Class NardaTHM
 
                 Case "Unit"
                     If Ret = VisaNS.VI_SUCCESS Then
-                        SendCmd(":UNIT?", ReadData)
+                        Ret = SendCmd(":UNIT?", ReadData)
                     End If
+                    If Ret <> VisaNS.VI_SUCCESS Then Exit For
                     ' The "GAUSS" reply is mapped to "GAUS" so it matches the Unit list item; any
                     ' other reply is stored exactly as received.
                     Select Case ReadData.Trim.ToUpper
@@ -307,14 +310,16 @@ Public Class NardaTHM
 
                 Case "Trigger"
                     If Ret = VisaNS.VI_SUCCESS Then
-                        SendCmd(":TRIGger:SOURce?", ReadData)
+                        Ret = SendCmd(":TRIGger:SOURce?", ReadData)
                     End If
+                    If Ret <> VisaNS.VI_SUCCESS Then Exit For
                     Param.DefParamVal(n) = ReadData
 
                 Case "Timer Period"
                     If Ret = VisaNS.VI_SUCCESS Then
-                        SendCmd(":TRIGger:TIMer?", ReadData)
+                        Ret = SendCmd(":TRIGger:TIMer?", ReadData)
                     End If
+                    If Ret <> VisaNS.VI_SUCCESS Then Exit For
                     ' The reply is in seconds and the parameter is shown in ms. For example, a
                     ' parsed 0.01 becomes "10". TimerVal keeps seconds for Sweep.
                     Dim DBL = CDbl(ReadData.Substring(0, ReadData.Length - 1))
@@ -323,16 +328,18 @@ Public Class NardaTHM
 
                 Case "Block Size"
                     If Ret = VisaNS.VI_SUCCESS Then
-                        SendCmd(":TRIGger:COUNt?", ReadData)
+                        Ret = SendCmd(":TRIGger:COUNt?", ReadData)
                     End If
+                    If Ret <> VisaNS.VI_SUCCESS Then Exit For
                     Param.DefParamVal(n) = ReadData
                     ' BlockN sets the array sizes in GetData, CalcXYZ and GetTrace.
                     BlockN = CInt(ReadData)
 
                 Case "Average"
                     If Ret = VisaNS.VI_SUCCESS Then
-                        SendCmd(":CALCulate:AVERage:COUNt?", ReadData)
+                        Ret = SendCmd(":CALCulate:AVERage:COUNt?", ReadData)
                     End If
+                    If Ret <> VisaNS.VI_SUCCESS Then Exit For
                     Param.DefParamVal(n) = ReadData
 
                 Case Else
@@ -422,12 +429,12 @@ Public Class NardaTHM
     End Function
 
     Public Function SetContinuousSweep() As Integer Implements ISpectrumAnalyzer.SetContinuousSweep
-        Dim Set_Cmd As String = ":INIT:IMM:CONT ON"
+        Dim Set_Cmd As String = ":INIT:CONT ON"
         Return SendCmd(Set_Cmd)
     End Function
 
     Public Function SetSingleSweep() As Integer Implements ISpectrumAnalyzer.SetSingleSweep
-        Dim Set_Cmd As String = ":INIT:IMM:CONT OFF"
+        Dim Set_Cmd As String = ":INIT:CONT OFF"
         Return SendCmd(Set_Cmd)
     End Function
 
@@ -504,7 +511,10 @@ Public Class NardaTHM
         Dim ad As Double
         Dim outb() As Double
 
-        Read(Buff, 0)
+        Ret = Read(Buff, 0)
+        If Ret <> VisaNS.VI_SUCCESS Then
+            Return Nothing
+        End If
         ad = 1.0
         ' The scale factor depends on IdnModel, which changes only when a live Open reads *IDN?;
         ' otherwise the "THM1176-LF" default applies.
