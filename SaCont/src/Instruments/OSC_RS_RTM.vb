@@ -240,19 +240,19 @@ Namespace Instruments
 						If ret = 0 Then Param.DefParamVal(i) = ans
 					Case "CH1 Scale"
 						If ret = 0 Then QueryCmd("CHAN" & ch & ":SCAL?", ans)
-						Dim VperDivV As Double = CDbl(ans)
+						Dim VperDivV As Double = If(ret = 0, CDbl(ans), 0)
 						If ret = 0 Then Param.DefParamVal(i) = UnitEx.AddSubUnit(VperDivV, "")
 					Case "CH1 Position"
 						If ret = 0 Then QueryCmd("CHAN" & ch & ":POS?", ans)
-						Dim div As Double = CDbl(ans)
+						Dim div As Double = If(ret = 0, CDbl(ans), 0)
 						If ret = 0 Then Param.DefParamVal(i) = div.ToString("F1")
 					Case "Hori Scale"
 						If ret = 0 Then QueryCmd("TIM:SCAL?", ans)
-						Dim scal As Double = CDbl(ans)
+						Dim scal As Double = If(ret = 0, CDbl(ans), 0)
 						If ret = 0 Then Param.DefParamVal(i) = UnitEx.AddSubUnit(scal, "")
 					Case "Hori Position"
 						If ret = 0 Then QueryCmd("TIM:POS?", ans)
-						Dim pos As Double = CDbl(ans)
+						Dim pos As Double = If(ret = 0, CDbl(ans), 0)
 						If ret = 0 Then Param.DefParamVal(i) = UnitEx.AddSubUnit(pos, "")
 					Case "Trig Source"
 						If ret = 0 Then QueryCmd("TRIG:A:SOUR?", ans)
@@ -269,7 +269,7 @@ Namespace Instruments
 						Else
 							If ret = 0 Then QueryCmd("TRIG:A:LEV" & "1" & ":VAL?", ans)
 						End If
-						Dim lev As Double = CDbl(ans)
+						Dim lev As Double = If(ret = 0, CDbl(ans), 0)
 						If ret = 0 Then Param.DefParamVal(i) = UnitEx.AddSubUnit(lev, "")
 					Case "Trig Coupling"
 						If ret = 0 Then QueryCmd("TRIG:EXT:COUP?", ans)
@@ -304,12 +304,12 @@ Namespace Instruments
 			If LiveMode = False Then Complete = True : Return 0
 			CheckSweepComplete = QueryCmd("*ESR?", ans, 2000)
 			If CheckSweepComplete = 0 Then
-				' *ESR? returns the event status register as a number. Complete is True only when
-				' the value is exactly 1, the Operation Complete bit alone. Any value of 4 or more
+				' *ESR? returns the event status register as a number. Complete is True when
+				' the Operation Complete bit (1) is set. Any value of 4 or more
 				' has a bit from 2 upward set, so one entry is read from the error queue. Example:
-				' 33 (32 + 1) leaves Complete False.
+				' 33 (32 + 1) sets Complete True and reads one error entry.
 				est = ans
-				Complete = est = 1
+				Complete = (est And 1) = 1
 				If est >= 4 Then
 					QueryCmd("SYST:ERR?", ans)
 				End If
