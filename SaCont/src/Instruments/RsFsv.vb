@@ -136,7 +136,7 @@ Namespace Instruments
                 e = Write("*RST;*CLS;*OPC?")
             End If
             If e = InstError.NONE Then
-                Read(res)
+                e = Read(res)
             End If
             If e = InstError.NONE Then
                 ' Keeps the instrument screen updating while it is under remote control.
@@ -163,7 +163,7 @@ Namespace Instruments
             Param.TraceMode = Driver.SaParameter.TraceModeType.Clear_write
             Param.SweepCount = 1
             Param.TracePoints = 1183
-            Param.PreAmp = False
+            Param.PreAmp = "Off"
             Return InstError.NONE
         End Function
 
