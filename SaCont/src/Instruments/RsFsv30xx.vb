@@ -172,7 +172,7 @@ Public Class RsFsv30xx
             ' *OPC? answers only after *RST and *CLS have completed, so the following read waits
             ' out the reset.
             If ret = ReturnValue.Ok Then ret = Write("*RST;*CLS;*OPC?")
-            If ret = ReturnValue.Ok Then Read(ans, 0)
+            If ret = ReturnValue.Ok Then ret = Read(ans, 0)
             If ret = ReturnValue.Ok Then ret = Write("SYST:DISP:UPD ON")
             Return ret
         End Function
