@@ -89,6 +89,7 @@ Public Class BitmapEx
 
         Dim errCode As Integer = 0
         Dim bmp As System.Drawing.Bitmap = Nothing
+        Dim imgAttr As System.Drawing.Imaging.ImageAttributes = Nothing
         Dim g As System.Drawing.Graphics = Nothing
 
         Try
@@ -99,7 +100,7 @@ Public Class BitmapEx
             bmp = New System.Drawing.Bitmap(width, height)
             g = System.Drawing.Graphics.FromImage(bmp)
 
-            Dim imgAttr As New System.Drawing.Imaging.ImageAttributes
+            imgAttr = New System.Drawing.Imaging.ImageAttributes
 
             Dim cm As New System.Drawing.Imaging.ColorMatrix
 
@@ -133,6 +134,7 @@ Public Class BitmapEx
 
         DisposeGraphics(g)
         DisposeBitmap(bmp)
+        If Not IsNothing(imgAttr) Then imgAttr.Dispose()
 
         Return errCode
 
@@ -152,7 +154,9 @@ Public Class BitmapEx
             ' The pen is centred on the outline, so only about half of penwidth falls inside the
             ' bitmap. The right and bottom edges lie on width and height. The bitmap is drawn in
             ' place and the reference is not replaced.
-            g.DrawRectangle(New System.Drawing.Pen(brs, penwidth), 0, 0, width, height)
+            Using pen As New System.Drawing.Pen(brs, penwidth)
+                g.DrawRectangle(pen, 0, 0, width, height)
+            End Using
             g.Dispose()
 
         Catch ex As Exception
@@ -323,6 +327,7 @@ Public Class BitmapEx
             If dispError Then
                 MessageBox.Show(ex.Message, "[BitmapEx] Clip()")
             End If
+            DisposeBitmap(bmp)
         Finally
         End Try
         DisposeGraphics(g)
