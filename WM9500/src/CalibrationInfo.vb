@@ -372,10 +372,10 @@ Public Class CalibrationInfo
         ' save.
         If IsNothing(BackgroundImageValue) Then
             Dim bmp As New Bitmap(640, 480)
-            Dim g As Graphics = Graphics.FromImage(bmp)
-            g.FillRectangle(Brushes.White, 0, 0, bmp.Width, bmp.Height)
-            g.DrawString("No Image", New Font("MS UI Gothic", 20), Brushes.Red, 250, 200)
-            g.Dispose()
+            Using g As Graphics = Graphics.FromImage(bmp), fnt As New Font("MS UI Gothic", 20)
+                g.FillRectangle(Brushes.White, 0, 0, bmp.Width, bmp.Height)
+                g.DrawString("No Image", fnt, Brushes.Red, 250, 200)
+            End Using
             BackgroundImageValue = bmp
         End If
 
