@@ -111,7 +111,7 @@ Public Class CoordinatesTransformXY
     Qb.y = Math.Sqrt(Math.Pow(OPb.Magnitude, 2.0) - Math.Pow(Qb.x, 2.0))
     Qb.z = 0.0
     ' If Pb is on the line through Po and Pa, there is no Y direction.
-    If Qb.y = 0 Then Throw New Exception("CoordinateTransformation is impossible. (Qb.y = 0)")
+    If Not (Qb.y > 0) Then Throw New Exception("CoordinateTransformation is impossible. (Qb.y = 0)")
     ' The second column is the unit vector from Pb's foot on the X axis toward Pb.
     a12 = (Pb.x - a11 * Qb.x - b11) / Qb.y : a22 = (Pb.y - a21 * Qb.x - b21) / Qb.y : a32 = (Pb.z - a31 * Qb.x - b31) / Qb.y
     Dim vc As Vector_3D = Vector_3D.Cross(Oa, OPb)
