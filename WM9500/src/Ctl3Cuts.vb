@@ -202,10 +202,13 @@ Public Class Ctl3Cuts
             Dim bmpOver As Bitmap = MapCreater.CreateChart(Data, MapKind, "XZ", IndexY, IndexY, Me.TraceIndex1, Me.TraceIndex2, Me.GradBarValue, Me.DotPixel, Me.GridColor, Me.GridWidth, Nothing)
             BitmapEx.Transparent(bmpOver, CSng(NoiseOpacity), False)
             Me.OverPaint(bmpSrc, bmpOver, NoiseRect)
+            bmpOver.Dispose()
 
             ' The image holds no marker. The crosshair is painted over it in PictureBoxXZ_Paint,
             ' so moving the marker needs only a Refresh.
+            Dim oldImage As Image = Me.PictureBoxXZ.Image
             Me.PictureBoxXZ.Image = bmpSrc
+            If oldImage IsNot Nothing Then oldImage.Dispose()
             Me.PictureBoxXZ.Refresh()
         End If
     End Sub
@@ -251,8 +254,11 @@ Public Class Ctl3Cuts
             Dim bmpOver As Bitmap = MapCreater.CreateChart(Data, MapKind, "XY", IndexZ, IndexZ, Me.TraceIndex1, Me.TraceIndex2, Me.GradBarValue, Me.DotPixel, Me.GridColor, Me.GridWidth, Nothing)
             BitmapEx.Transparent(bmpOver, CSng(NoiseOpacity), False)
             Me.OverPaint(bmpSrc, bmpOver, NoiseRect)
+            bmpOver.Dispose()
 
+            Dim oldImage As Image = Me.PictureBoxXY.Image
             Me.PictureBoxXY.Image = bmpSrc
+            If oldImage IsNot Nothing Then oldImage.Dispose()
             Me.PictureBoxXY.Refresh()
         End If
     End Sub
@@ -296,8 +302,11 @@ Public Class Ctl3Cuts
             Dim bmpOver As Bitmap = MapCreater.CreateChart(Data, MapKind, "YZ", IndexX, IndexX, Me.TraceIndex1, Me.TraceIndex2, Me.GradBarValue, Me.DotPixel, Me.GridColor, Me.GridWidth, Nothing)
             BitmapEx.Transparent(bmpOver, CSng(NoiseOpacity), False)
             Me.OverPaint(bmpSrc, bmpOver, NoiseRect)
+            bmpOver.Dispose()
 
+            Dim oldImage As Image = Me.PictureBoxYZ.Image
             Me.PictureBoxYZ.Image = bmpSrc
+            If oldImage IsNot Nothing Then oldImage.Dispose()
             Me.PictureBoxYZ.Refresh()
         End If
     End Sub
@@ -309,6 +318,7 @@ Public Class Ctl3Cuts
         Dim pen As New Pen(Color.Red, 1)
         g.DrawLine(pen, 0, Pt.Y, w, Pt.Y)
         g.DrawLine(pen, Pt.X, 0, Pt.X, h)
+        pen.Dispose()
     End Sub
     Private Sub DrawMarkerXY(ByRef g As Graphics, IndexX As Integer, IndexY As Integer)
         Dim Pt As Point = Me.AreaNoToPixel("XY", IndexX, IndexY)
@@ -364,11 +374,11 @@ Public Class Ctl3Cuts
                 Y = sz.Height - Pt.Y - 1
         End Select
 
-        ' Int floors. Example: X = 150 on a 300-pixel width with 20 cells gives column 10. The
-        ' result is in range only for points inside the client area, and nothing here clamps it; a
-        ' left-button drag that leaves the box can give an index below 0 or at or above the count.
-        Dim PicCol As Integer = Int(X / sz.Width * CountH)
-        Dim PicRow As Integer = Int(Y / sz.Height * CountV)
+        ' Int floors. Example: X = 150 on a 300-pixel width with 20 cells gives column 10. Points
+        ' outside the client area, as in a left-button drag that leaves the box, are clamped to the
+        ' nearest cell.
+        Dim PicCol As Integer = Math.Max(0, Math.Min(CountH - 1, Int(X / sz.Width * CountH)))
+        Dim PicRow As Integer = Math.Max(0, Math.Min(CountV - 1, Int(Y / sz.Height * CountV)))
 
         Return New Point(PicCol, PicRow)
     End Function
@@ -609,6 +619,8 @@ Public Class Ctl3Cuts
             e.Graphics.DrawLine(pen, pt2, pt2 + pt3)
             e.Graphics.DrawLine(pen, pt2, pt2 + pt3f)
             e.Graphics.DrawString("Y", fnt, brs, pt2 + New Point(-5, 7))
+            fnt.Dispose()
+            pen.Dispose()
         End If
     End Sub
 
@@ -626,7 +638,7 @@ Public Class Ctl3Cuts
     Private ReadOnly GridColor As Color = Color.DarkGray
     Private ReadOnly GridWidth As Integer = 1
     ''' <summary>
-    ''' Set by SetArea and by clicks or drags. Neither path clamps the values to the data counts.
+    ''' Set by SetArea and by clicks or drags. SetArea does not clamp the values to the data counts.
     ''' </summary>
     Private IndexX As Integer = 0
     Private IndexY As Integer = 0
