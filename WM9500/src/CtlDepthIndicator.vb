@@ -61,7 +61,9 @@ Public Class CtlDepthIndicator
         Dim bmp As Bitmap = CType(MapCreater.CreateDepthChart(Data, TraceIndex1, TraceIndex2, GradBarValue, DotPixel, DispYdirction), Bitmap)
 
         '新しいビットマップを設定
+        Dim oldImage As Image = PictureBoxDepth.Image
         PictureBoxDepth.Image = bmp
+        If oldImage IsNot Nothing Then oldImage.Dispose()
         PictureBoxDepth.Refresh()
     End Sub
 
@@ -111,10 +113,11 @@ Public Class CtlDepthIndicator
         Dim displayedRect As Rectangle = GetDisplayedBitmapRect()
 
         ' Measured up from the bitmap's bottom edge. Example: height 100, CountY 10, a click 25 px
-        ' above the bottom gives 2.5, which Int truncates to 2. Clicks outside the bitmap give
-        ' indices outside 0..CountY-1.
+        ' above the bottom gives 2.5, which Int truncates to 2. The top pixel row and clicks outside
+        ' the bitmap are clamped to the nearest layer.
         Dim relativeY As Double = CDbl(displayedRect.Bottom - Pt.Y) / displayedRect.Height
         Dim areaIndex As Integer = CInt(Int(Data.CountY * relativeY))
+        areaIndex = Math.Max(0, Math.Min(Data.CountY - 1, areaIndex))
 
         If Not DispYdirction Then
             ' Mirrors the index so that index 0 sits at the top.
@@ -150,9 +153,10 @@ Public Class CtlDepthIndicator
     Private Sub DrawMarker(ByRef g As Graphics, ByVal IndexY As Integer)
         Dim Pos As Point = AreaNoToPixel(IndexY)
 
-        Dim pen As New Pen(Color.Green, 1)
-        g.DrawLine(pen, Pos.X - 10, Pos.Y, Pos.X + 10, Pos.Y)
-        g.DrawLine(pen, Pos.X, Pos.Y - 10, Pos.X, Pos.Y + 10)
+        Using pen As New Pen(Color.Green, 1)
+            g.DrawLine(pen, Pos.X - 10, Pos.Y, Pos.X + 10, Pos.Y)
+            g.DrawLine(pen, Pos.X, Pos.Y - 10, Pos.X, Pos.Y + 10)
+        End Using
     End Sub
 #End Region
 
