@@ -36,7 +36,7 @@ Public Class CtlElt400
     ''' <remarks></remarks>
     Private Sub InitControls()
         ' A failed assignment here is skipped and the remaining defaults are still applied.
-        ' SetParam has no such guard, so an out-of-range value there throws.
+        ' SetParam has no such guard; its numeric values are clamped to the control limits instead.
         On Error Resume Next
 
         'Detector設定
@@ -107,16 +107,16 @@ Public Class CtlElt400
         ComboTesterMaxHold.Text = prm.MaxHold.ToString
 
         'Max Hold Count設定
-        NumericTesterMaxHoldCount.Value = prm.MaxHoldCount
+        SetNumericValue(NumericTesterMaxHoldCount, prm.MaxHoldCount)
 
         'Max Hold Interval設定
-        NumericTesterMaxHoldInterval.Value = prm.MaxHoldInterval
+        SetNumericValue(NumericTesterMaxHoldInterval, prm.MaxHoldInterval)
 
         'Range設定
         ComboTesterRange.SelectedIndex = prm.Range
 
         'Wait Time設定
-        NumericTesterWaitSec.Value = prm.WaitSec
+        SetNumericValue(NumericTesterWaitSec, prm.WaitSec)
 
     End Sub
 
