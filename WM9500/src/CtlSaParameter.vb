@@ -46,10 +46,11 @@ Public Class CtlSaParameter
 
         ' InitializeComponent() 呼び出しの後で初期化を追加します。
         PlugSa = saPlugin
+        If Not ActiveMode Then ButtonSendSaParam.Enabled = False
         InitControls(SaParam, ActiveMode)
-        ' The buttons are disabled only after InitControls. Handlers gated on
-        ' ButtonSendSaParam.Enabled (NraSetUnit, CbAntType_SelectedIndexChanged) can still run
-        ' while the layout is being built.
+        ' The send button is disabled before InitControls, so handlers gated on
+        ' ButtonSendSaParam.Enabled (NraSetUnit, CbAntType_SelectedIndexChanged) make no instrument
+        ' query while the layout is being built. The other buttons are disabled afterwards.
         If Not ActiveMode Then
             btnFreqCheck.Enabled = False '2021/08/13
             btnGetParam.Enabled = False
@@ -1194,7 +1195,7 @@ Public Class CtlSaParameter
                 ' current row, in column |Colm|. Only Colm = 1 adds a title label.
                 If item.Colm >= 1 Then k += 1
                 If item.Colm = 1 Then
-                    Me.Controls.Add(TitleLabel(ii, item.Name))
+                    Me.Controls.Add(TitleLabel(k, item.Name))
                 End If
                 Select Case item.Type
                     Case "L", "LV"
@@ -1226,6 +1227,7 @@ Public Class CtlSaParameter
                 ButtonSendSaParam.Enabled = False
                 ButtonInitialize.Visible = False
                 ButtonInitialize.Enabled = False
+                Me.ResumeLayout() '20230626
             Else
                 Me.ResumeLayout() '20230626
             End If
@@ -1550,7 +1552,7 @@ Public Class CtlSaParameter
                 Dim c As Integer = Math.Abs(item.Colm)
                 If item.Colm >= 1 Then k += 1
                 If item.Colm = 1 Then
-                    Me.Controls.Add(TitleLabel(ii, item.Name))
+                    Me.Controls.Add(TitleLabel(k, item.Name))
                 End If
                 Select Case item.Type
                     Case "L", "LV"
