@@ -289,9 +289,10 @@ Public Class CtlStdMap
     Private Sub DrawMarkerXZ(ByRef g As Graphics, ByVal IndexX As Integer, ByVal IndexZ As Integer)
 
         Dim p As Point = AreaNoToPixel(IndexX, IndexZ)
-        Dim Pen As New Pen(Color.Green, 1)
-        g.DrawLine(Pen, p.X - 10, p.Y, p.X + 10, p.Y)
-        g.DrawLine(Pen, p.X, p.Y - 10, p.X, p.Y + 10)
+        Using Pen As New Pen(Color.Green, 1)
+            g.DrawLine(Pen, p.X - 10, p.Y, p.X + 10, p.Y)
+            g.DrawLine(Pen, p.X, p.Y - 10, p.X, p.Y + 10)
+        End Using
 
     End Sub
 
@@ -301,6 +302,7 @@ Public Class CtlStdMap
     Private Sub PictureBoxXZ_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PictureBoxXZ.MouseUp
 
         Dim NewIndex As Point = PixelToAreaNo(e.Location)
+        If (NewIndex.X < 0 OrElse NewIndex.X >= Data.CountX OrElse NewIndex.Y < 0 OrElse NewIndex.Y >= Data.CountZ) Then Exit Sub
         IndexX = NewIndex.X
         IndexZ = NewIndex.Y
         ' In peak mode, Y follows the layer with the highest level at the chosen cell.
@@ -318,6 +320,8 @@ Public Class CtlStdMap
         If (e.Button <> Windows.Forms.MouseButtons.Left) Then Exit Sub
 
         Dim NewIndex As Point = PixelToAreaNo(e.Location)
+
+        If (NewIndex.X < 0 OrElse NewIndex.X >= Data.CountX OrElse NewIndex.Y < 0 OrElse NewIndex.Y >= Data.CountZ) Then Exit Sub
 
         ' The event is raised only when the drag enters another cell. Point.Y holds the Z index.
         If (NewIndex.X = IndexX And NewIndex.Y = IndexZ) Then Exit Sub
