@@ -253,8 +253,8 @@ Public Class DataGridViewEx
                 Exit Sub
             End If
             ' The available width is the grid width minus the vertical scroll bar, the row
-            ' headers and a 2 px border.
-            Dim width As Integer = GetWidthWithoutScrollBar() - gridObj.RowHeadersWidth - 2
+            ' headers when shown and a 2 px border.
+            Dim width As Integer = GetWidthWithoutScrollBar() - 2
 
             'リサイズ前のカラム幅の配列を取得する
             Dim col(ColCount - 1) As Double
@@ -271,11 +271,12 @@ Public Class DataGridViewEx
             'リサイズ後のカラム幅を決定
             For i As Integer = 0 To ColCount - 1
                 ' Each visible column keeps its share of the available width. Example: widths
-                ' 100 and 300 with 200 px available become 50 and 150. If no column is
-                ' visible, sum is 0, the division gives NaN and CInt throws; the handler below
-                ' reports it.
-                col(i) = (col(i) / sum) * width
-                gridObj.Columns(i).Width = CInt(col(i))
+                ' 100 and 300 with 200 px available become 50 and 150. Hidden columns keep
+                ' their width, so when no column is visible nothing changes.
+                If gridObj.Columns(i).Visible Then
+                    col(i) = (col(i) / sum) * width
+                    gridObj.Columns(i).Width = CInt(col(i))
+                End If
             Next
         Catch ex As Exception
             ShowError("DataGridViewEx", "ResizeColumnWidth()に失敗しました。", ex.Message)
@@ -295,7 +296,7 @@ Public Class DataGridViewEx
                     gridObj(col, row).Value = data
                 ElseIf cellType Is GetType(System.Boolean) Then
                     If data.CompareTo("") = 0 Then
-                        data = "0"
+                        data = "False"
                     End If
                     ' Boolean.Parse accepts only "True" or "False", ignoring case and
                     ' surrounding spaces. Any other text throws, and the handler reports it.
@@ -797,7 +798,7 @@ Public Class DataGridViewEx
             Dim col As Integer = GetColIndex(colName)
             If col >= 0 Then
                 gridObj.Columns.Item(col).ReadOnly = Not editable
-                gridObj.Columns.Item(col).DefaultCellStyle.BackColor = Color.WhiteSmoke
+                gridObj.Columns.Item(col).DefaultCellStyle.BackColor = If(editable, Color.Empty, Color.WhiteSmoke)
             Else
                 Dim str As String = String.Format("指定の列(Col:{0})がグリッド内に見つかりませんでした。", colName)
                 ShowError("Warning", str, "")
@@ -881,7 +882,7 @@ Public Class DataGridViewEx
         width -= GetVerticalScrollBarWidth()
 
         '行ヘッダー幅を求める
-        If Not gridObj.RowHeadersVisible Then
+        If gridObj.RowHeadersVisible Then
             width -= gridObj.RowHeadersWidth
         End If
 
@@ -1347,9 +1348,9 @@ Public Class DataGridViewEx
             ElseIf lowerType.Equals("image") Then
                 'イメージ列追加
                 AddImageColumn(colName, width, editable)
-                If resize Then
-                    ResizeWidth()
-                End If
+            End If
+            If resize Then
+                ResizeWidth()
             End If
         End If
     End Sub
@@ -1436,12 +1437,13 @@ Public Class DataGridViewEx
             ' A row is returned when every compared cell matches. It is also returned when the
             ' scan stops at a cell holding Nothing before any mismatch, because nn stays True
             ' in that case. Only a real mismatch makes nn False.
-            For Each c As Integer In cols
+            For i As Integer = 0 To cols.Length - 1
+                Dim c As Integer = cols(i)
                 If c <> -1 Then                 '指定の列名が見つからなかった場合おかしなことになります（-1が帰ってきます）
                     Dim Data As String = gridObj.Item(c, row).Value
                     If IsNothing(Data) Then
                         hit = False
-                    ElseIf Data.CompareTo(colDatas(c)) <> 0 Then
+                    ElseIf Data.CompareTo(colDatas(i)) <> 0 Then
                         hit = False
                         nn = False
                     End If
