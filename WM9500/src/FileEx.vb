@@ -225,7 +225,7 @@ Public Class FileEx
         Dim lstSubFolders As New List(Of String)
 
         Try
-            Dim subFoldersAll = System.IO.Directory.GetDirectories(PathName, "*", SearchOption.AllDirectories)
+            Dim subFoldersAll = GetAllFolders(PathName)
             ' Depth is the difference in the number of "\"-separated parts. For example, "C:\data"
             ' has 2 parts and "C:\data\a\b" has 4, so that folder is returned for Rank 2. A
             ' trailing "\" on PathName adds an empty part and shifts every depth by one.
@@ -241,6 +241,21 @@ Public Class FileEx
         End Try
         ' When listing fails, the result is an empty array, not Nothing.
         Return lstSubFolders.ToArray
+    End Function
+
+    Private Shared Function GetAllFolders(ByVal PathName As String) As List(Of String)
+        Dim lst As New List(Of String)
+        Dim subs As String() = {}
+        Try
+            subs = System.IO.Directory.GetDirectories(PathName, "*", SearchOption.TopDirectoryOnly)
+        Catch ex As Exception
+
+        End Try
+        For Each s As String In subs
+            lst.Add(s)
+            lst.AddRange(GetAllFolders(s))
+        Next
+        Return lst
     End Function
 
     Public Shared Function GetFoldersTopOnly(ByVal PathName As String) As String()
