@@ -278,7 +278,7 @@ Public Class Form3Ddisp
         Me.RenderScene()
         MyBase.OnPaint(e)
     End Sub
-    Private Sub directControl_SizeChanged(sender As Object, e As EventArgs)
+    Private Sub directControl_SizeChanged(sender As Object, e As EventArgs) Handles directControl_0.SizeChanged
         If Not needsReSize Then
             needsReSize = True
             Me.RenderScene()
@@ -508,7 +508,7 @@ Public Class Form3Ddisp
     End Sub
     Private Sub InitDispAreaControls()
         '---hs_x_s,hs_x_e
-        Dim itv As Integer = Int(200 / Xmax)
+        Dim itv As Integer = Math.Max(1, Int(200 / Xmax))
         ' The range itv..Xmax*itv+itv-1 makes Int(Value / itv) - 1 in SetInstanceDate land on
         ' 0..Xmax-1. For Xmax = 10 the range is 20..219.
         hs_x_s.Maximum = Xmax * itv + itv - 1
@@ -522,7 +522,7 @@ Public Class Form3Ddisp
         hs_x_e.Minimum = itv
         hs_x_e.Value = hs_x_e.Maximum
         '---hs_y_s,hs_y_e
-        itv = Int(200 / Ymax)
+        itv = Math.Max(1, Int(200 / Ymax))
         hs_y_s.Maximum = Ymax * itv + itv - 1
         hs_y_s.LargeChange = itv
         hs_y_s.SmallChange = itv
@@ -534,7 +534,7 @@ Public Class Form3Ddisp
         hs_y_e.Minimum = itv
         hs_y_e.Value = hs_y_e.Maximum
         '---hs_z_s,hs_z_e
-        itv = Int(200 / Zmax)
+        itv = Math.Max(1, Int(200 / Zmax))
         hs_z_s.Maximum = Zmax * itv + itv - 1
         hs_z_s.LargeChange = itv
         hs_z_s.SmallChange = itv
@@ -673,6 +673,8 @@ Public Class Form3Ddisp
             t2d.Format = DirectX.Graphics.Format.D32_Float     '64bit = D32_Float_S8X24_UInt
             t2d.SampleDescription = New DirectX.Graphics.SampleDescription() With {.Count = 1, .Quality = 0}
             t2d.BindingOptions = BindingOptions.DepthStencil
+            If depthStencilView IsNot Nothing Then depthStencilView.Dispose()
+            If depthStencil IsNot Nothing Then depthStencil.Dispose()
             depthStencil = device.CreateTexture2D(t2d)
             ' depthStencilView
             Dim sdvd As New DepthStencilViewDescription()
@@ -859,6 +861,7 @@ Public Class Form3Ddisp
             ibd.MiscellaneousResourceOptions = MiscellaneousResourceOptions.None
             Dim iInitData As New SubresourceData()
             iInitData.SystemMemory = ptrInstances
+            If instanceBuffer IsNot Nothing Then instanceBuffer.Dispose()
             instanceBuffer = device.CreateBuffer(ibd, {iInitData})
 
             ' Set instance buffer
@@ -1055,10 +1058,12 @@ Public Class Form3Ddisp
     ' Matrix
     Public Shared Function MatrixLookAtLH(eye As Vector3F, at As Vector3F, up As Vector3F) As Matrix4x4F
         ' Left-handed view: r2 is forward, r0 right and r1 the true up, and the last row moves the
-        ' eye to the origin. r0 has zero length when the view direction is parallel to up.
+        ' eye to the origin. When the view direction is parallel to up, r0 is built from a
+        ' permutation of up instead.
         Dim r2 As Vector3F = at - eye
         r2.NormalizeInPlace()
         Dim r0 As Vector3F = Vector3F.Cross(up, r2)
+        If Vector3F.Dot(r0, r0) = 0 Then r0 = Vector3F.Cross(New Vector3F(up.Z, up.X, up.Y), r2)
         Dim r1 As Vector3F = Vector3F.Cross(r2, r0)
         r0.NormalizeInPlace()
         r1.NormalizeInPlace()
@@ -1153,7 +1158,8 @@ Public Class Form3Ddisp
             Throw New ArgumentException("Image file successfully loaded, but it has no image frames.")
         End If
 
-        Dim imgSource As BitmapSource = decoder.GetFrame(0).ToBitmapSource()
+        Dim frame = decoder.GetFrame(0)
+        Dim imgSource As BitmapSource = frame.ToBitmapSource()
         ' Create texture
         Dim td As New Texture2DDescription()
         td.Width = imgSource.Size.Width
@@ -1173,10 +1179,19 @@ Public Class Form3Ddisp
         converter.Initialize(imgSource,
                              PixelFormats.Prgba32Bpp, BitmapDitherType.None, BitmapPaletteType.Custom)
         Dim bits As Byte() = converter.CopyPixels()
+        converter.Dispose()
+        imgSource.Dispose()
+        frame.Dispose()
+        decoder.Dispose()
+        factory.Dispose()
 
         ' Write texture
         Dim mappedTex2D As MappedTexture2D = tex.Map(0, Map.WriteDiscard, MapOptions.None)
-        Runtime.InteropServices.Marshal.Copy(bits, 0, mappedTex2D.Data, bits.Length)
+        Dim rowBytes As Integer = CInt(td.Width) * 4
+        For row As Integer = 0 To CInt(td.Height) - 1
+            Runtime.InteropServices.Marshal.Copy(bits, row * rowBytes,
+                        IntPtr.Add(mappedTex2D.Data, row * CInt(mappedTex2D.RowPitch)), rowBytes)
+        Next
         tex.Unmap(0)
 
         ' Create the shader-resource view
@@ -1188,6 +1203,7 @@ Public Class Form3Ddisp
             .MostDetailedMip = 0}
 
         Dim textureRV As ShaderResourceView = device.CreateShaderResourceView(tex, srvDesc)
+        tex.Dispose()
         Return textureRV
     End Function
 

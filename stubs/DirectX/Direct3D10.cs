@@ -105,7 +105,7 @@ namespace Microsoft.WindowsAPICodePack.DirectX.Direct3D10
     }
 
     public class RenderTargetView : IDisposable { public Texture2D Resource { get; internal set; } public void Dispose() { } }
-    public class DepthStencilView { public Texture2D Resource { get; internal set; } }
+    public class DepthStencilView : IDisposable { public Texture2D Resource { get; internal set; } public void Dispose() { } }
     public class ShaderResourceView { public Texture2D Resource { get; internal set; } }
     public class RasterizerState { }
     public class InputLayout { }

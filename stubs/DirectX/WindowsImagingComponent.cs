@@ -20,11 +20,12 @@ namespace Microsoft.WindowsAPICodePack.DirectX.WindowsImagingComponent
 
     public struct BitmapSize { public uint Width, Height; }
 
-    public class BitmapSource
+    public class BitmapSource : IDisposable
     {
         internal readonly Bitmap Image;
         internal BitmapSource(Bitmap image) { Image = image; }
         public BitmapSize Size { get { return new BitmapSize { Width = (uint)Image.Width, Height = (uint)Image.Height }; } }
+        public void Dispose() { }
     }
 
     public class BitmapFrameDecode : BitmapSource
@@ -34,7 +35,7 @@ namespace Microsoft.WindowsAPICodePack.DirectX.WindowsImagingComponent
     }
 
     // One frame per image (the first frame of a multi-frame file).
-    public class BitmapDecoder
+    public class BitmapDecoder : IDisposable
     {
         readonly Bitmap image;
         internal BitmapDecoder(Stream s) { using (var b = new Bitmap(s)) image = new Bitmap(b); }
@@ -44,9 +45,10 @@ namespace Microsoft.WindowsAPICodePack.DirectX.WindowsImagingComponent
             if (frameIndex != 0) throw new ArgumentOutOfRangeException("frameIndex");
             return new BitmapFrameDecode(image);
         }
+        public void Dispose() { image.Dispose(); }
     }
 
-    public class FormatConverter
+    public class FormatConverter : IDisposable
     {
         BitmapSource source;
         public void Initialize(BitmapSource source, Guid destinationFormat, BitmapDitherType dither, BitmapPaletteType paletteTranslate)
@@ -75,9 +77,10 @@ namespace Microsoft.WindowsAPICodePack.DirectX.WindowsImagingComponent
             b.UnlockBits(d);
             return rgba;
         }
+        public void Dispose() { }
     }
 
-    public class ImagingFactory
+    public class ImagingFactory : IDisposable
     {
         public static ImagingFactory Create() { return new ImagingFactory(); }
         public BitmapDecoder CreateDecoderFromFileName(string filename, DesiredAccess desiredAccess, DecodeMetadataCacheOption metadataOptions)
@@ -86,5 +89,6 @@ namespace Microsoft.WindowsAPICodePack.DirectX.WindowsImagingComponent
         }
         public BitmapDecoder CreateDecoderFromStream(Stream stream, DecodeMetadataCacheOption metadataOptions) { return new BitmapDecoder(stream); }
         public FormatConverter CreateFormatConverter() { return new FormatConverter(); }
+        public void Dispose() { }
     }
 }
