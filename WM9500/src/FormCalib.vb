@@ -532,6 +532,9 @@ Partial Public Class FormCalib
                 tempBmp = New Bitmap(tempPictureBox.Image)
                 Me.SetBackgroundImage(tempBmp)
                 ' The raw copy is what Reset restores after a trim.
+                If BackgroundImageRaw IsNot Nothing Then
+                    BackgroundImageRaw.Dispose()
+                End If
                 BackgroundImageRaw = CalBackgroundImage.Clone
                 tempBmp.Dispose()
             End If
@@ -566,9 +569,16 @@ Partial Public Class FormCalib
             Try
                 Dim tempBmp As Bitmap
                 tempBmp = CType(Bitmap.FromFile(filePath), Bitmap)
+                Dim srcBmp As Bitmap = tempBmp
                 ' Loaded files get the same 800..1280 scaling as trimmed images.
                 FormCalib.AdaptBmpSize(tempBmp)
+                If srcBmp IsNot tempBmp Then
+                    srcBmp.Dispose()
+                End If
                 Me.SetBackgroundImage(tempBmp)
+                If BackgroundImageRaw IsNot Nothing Then
+                    BackgroundImageRaw.Dispose()
+                End If
                 BackgroundImageRaw = CalBackgroundImage.Clone
                 tempBmp.Dispose()
                 ' A new image invalidates the old positions, so the markers move to the corner
@@ -1653,14 +1663,19 @@ Partial Public Class FormCalib
         If 3 <= Me.MouseClickMode Then
             Me.MouseClickMode = 0
             Dim trimmedBmp = Me.TrimBitMap(Me.CalBackgroundImage, Me.TrimRect)
+            Dim srcBmp As Bitmap = trimmedBmp
             ' The trimmed area is rescaled into the 800..1280 range, so its pixel size differs
             ' from TrimRect.
             AdaptBmpSize(trimmedBmp)
+            If srcBmp IsNot trimmedBmp Then
+                srcBmp.Dispose()
+            End If
             Me.SetBackgroundImage(trimmedBmp)
             trimmedBmp.Dispose()
             ' Old marker positions refer to the untrimmed image, so the markers are reset to the
             ' corner defaults.
             Me.SafeMarkersPosition()
+            IsImageReloaded = True
             Me.PictureImage.Refresh()
             Me.PictureImage.ContextMenuStrip = Me.ContextMenuStripTrimA
             Me.ToolStripMenuItemResetBackgroundImage.Enabled = True
@@ -1714,7 +1729,11 @@ Partial Public Class FormCalib
             Dim h As Integer = PictureImage.ClientSize.Height
             Dim bmp As Bitmap = New Bitmap(w, h)
             Tools.DrawDirectionMark(bmp)
+            Dim oldImage As Image = PictureOverlay.Image
             PictureOverlay.Image = bmp
+            If oldImage IsNot Nothing Then
+                oldImage.Dispose()
+            End If
         End If
     End Sub
 
@@ -2052,6 +2071,7 @@ Partial Public Class FormCalib
     ''' Menu File->Save LiveImage
     ''' </summary>
     Private Sub MenuSaveLiveImage_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MenuSaveLiveImage.Click
+        Dim IsCaptureStopped As Boolean = False
         Try
             '  take a picture
             Dim SaveBitmap As Bitmap = Nothing
@@ -2060,6 +2080,7 @@ Partial Public Class FormCalib
             Me.PlugWebCam.Snap2(SaveBitmap)
             Windows.Forms.Cursor.Current = Cursors.WaitCursor
             Me.PlugWebCam.CaptureStop()
+            IsCaptureStopped = True
             Windows.Forms.Cursor.Current = Cursors.Default
             Dim ImageSaveDialog As New SaveFileDialog With {
                 .Filter = "Bitmap (*.bmp)|*.bmp|JPEG (*.jpg)|*.jpg|PNG (*.png)|*.png",
@@ -2083,9 +2104,13 @@ Partial Public Class FormCalib
             ImageSaveDialog.Dispose()
             SaveBitmap.Dispose()
             ' Camera start
+            IsCaptureStopped = False
             Me.PlugWebCam.CaptureStart(Me.PictureCamera)
         Catch ex As Exception
             MsgBox(My.Resources.ResourceCommon.FormCalib23, vbInformation)
+            If True = IsCaptureStopped Then
+                Me.PlugWebCam.CaptureStart(Me.PictureCamera)
+            End If
         End Try
 
     End Sub
@@ -2133,6 +2158,7 @@ Partial Public Class FormCalib
                 ' IsCaptured.
                 Me.BtnCapture.PerformClick()
             End If
+            sub_form.Dispose()
 
         End Try
     End Sub
