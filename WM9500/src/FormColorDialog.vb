@@ -43,7 +43,7 @@ Public Class FormColorDialog
             Dim MyGr As Graphics = Graphics.FromImage(Bmp)
             Dim MyBr As New SolidBrush(Colors(idx))
             MyGr.FillRectangle(MyBr, 0, 0, MyBmpSize, MyBmpSize)
-            MyGr.DrawRectangle(Pens.DarkGray, 0, 0, MyBmpSize, MyBmpSize)
+            MyGr.DrawRectangle(Pens.DarkGray, 0, 0, MyBmpSize - 1, MyBmpSize - 1)
             MyGr.Dispose()
             MyBr.Dispose()
             ImgList.Images.Add(Bmp)
