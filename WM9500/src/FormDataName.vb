@@ -58,7 +58,7 @@ Public Class FormDataName
 
         End If
         If (msg = "") Then
-            strDataFolder = Path.Combine(ParentFolder, TextBoxDataName.Text)
+            strDataFolder = Path.Combine(ParentFolder, strDataName)
             ' When _CheckOverwrite is False, an existing folder is accepted.
             If (CheckOverwrite = True AndAlso Directory.Exists(strDataFolder)) Then
                 msg = My.Resources.ResourceCommon.MsgFormDataName2
