@@ -74,8 +74,8 @@ Public Class FormDataTool
         ' DrawItemStateによる処理を優先
         If (e.Index >= 0) Then
             ' A negative index means there is no item to draw, so only the background is painted.
-            Dim sf As New StringFormat() With {.LineAlignment = StringAlignment.Center, .Alignment = StringAlignment.Center}
-            Dim foreBrush As Brush = New SolidBrush(combo.ForeColor) ' 通常の文字色
+            Using sf As New StringFormat() With {.LineAlignment = StringAlignment.Center, .Alignment = StringAlignment.Center}, normalBrush As New SolidBrush(combo.ForeColor)
+            Dim foreBrush As Brush = normalBrush ' 通常の文字色
             ' Selected items use the highlight text colour so they stay readable on the highlight
             ' background.
             If ((e.State And DrawItemState.Selected) = DrawItemState.Selected) Then
@@ -85,6 +85,7 @@ Public Class FormDataTool
 
             ' テキストを描画
             e.Graphics.DrawString(combo.Items(e.Index).ToString(), combo.Font, foreBrush, e.Bounds, sf)
+            End Using
         End If
 
     End Sub
@@ -111,6 +112,10 @@ Public Class FormDataTool
         ' before anything is touched.
         If (Not (CheckResultDataFolder(FromData))) Then
             MessageBox.Show(My.Resources.ResourceFormMain.Msg01)
+            Return
+        End If
+        If (cbMode.SelectedIndex <> 2 AndAlso String.IsNullOrEmpty(ToDir)) Then
+            MessageBox.Show("Choose a target folder.")
             Return
         End If
         Dim msg As String = ""
@@ -149,7 +154,7 @@ Public Class FormDataTool
     ''' </summary>
     Private Function FolderBrowserDialogShow(ByRef DefForder As String) As String
         Dim ret As String = ""
-        Dim FolderBrowserDialog1 As New FolderBrowserDialog
+        Using FolderBrowserDialog1 As New FolderBrowserDialog
         ' 上部に表示する説明テキストを指定する
         FolderBrowserDialog1.Description = "Choose your save files path."
         If (Directory.Exists(DefForder)) Then
@@ -178,6 +183,7 @@ Public Class FormDataTool
         Else
             ret = ""
         End If
+        End Using
         Return ret
     End Function
     ''' <summary>
