@@ -40,9 +40,9 @@ Public Class FormExtendMap
         Dim FormInfo = New FormInfo(Me)
         FormInfo.WritePosition()
         Me.Visible = False
-        ' Cancelling the close and hiding keeps the instance and its map state alive. The position
-        ' is saved on every close.
-        e.Cancel = True
+        ' Cancelling a close by the user or by Close and hiding keeps the instance and its map
+        ' state alive; an exit or shutdown closes it. The position is saved on every close.
+        e.Cancel = (e.CloseReason = CloseReason.UserClosing)
     End Sub
 
     Private Sub FormExtendMap_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
@@ -193,8 +193,8 @@ Public Class FormExtendMap
         ' Called only through DrawMap, which has already rejected missing data, zero size and
         ' hidden state. Example: client 884x581 with CountX 20 and CountZ 10 gives GrNum = min(44,
         ' 58) = 44, so the image is 880x440.
-        Gr1 = CInt(ClientSize.Width / Data.CountX)
-        Gr2 = CInt(ClientSize.Height / Data.CountZ)
+        Gr1 = Math.Max(1, ClientSize.Width \ Data.CountX)
+        Gr2 = Math.Max(1, ClientSize.Height \ Data.CountZ)
         GrNum = Math.Min(Gr1, Gr2)
 
         W = GrNum * Data.CountX
