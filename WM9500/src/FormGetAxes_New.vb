@@ -130,11 +130,12 @@ Public Class FormGetAxes_New
 		AxisZ = Pos.Zmm						' 軸Zの座標
 
 		If Not PlugStereoCam.LiveMode Then										'↓ダミー
-			' In simulation mode the text typed in the boxes overrides Pos. Values shown by
-			' SetData keep only three decimals.
-			AxisX = TextBox_X.Text												' 軸Xテキスト	'変更22/3/26
-			AxisY = TextBox_Y.Text												' 軸Yテキスト	'変更22/3/26
-			AxisZ = TextBox_Z.Text												' 軸Zテキスト	'変更22/3/26
+			' In simulation mode a number typed in a box overrides Pos; an empty or non-numeric
+			' box keeps Pos. Values shown by SetData keep only three decimals.
+			Dim Val As Double
+			If Double.TryParse(TextBox_X.Text, Val) Then AxisX = Val			' 軸Xテキスト	'変更22/3/26
+			If Double.TryParse(TextBox_Y.Text, Val) Then AxisY = Val			' 軸Yテキスト	'変更22/3/26
+			If Double.TryParse(TextBox_Z.Text, Val) Then AxisZ = Val			' 軸Zテキスト	'変更22/3/26
 			AxisX = Math.Round(AxisX, 5)										' X座標	小数点以下5桁
 			AxisY = Math.Round(AxisY, 5)										' Y座標	小数点以下5桁
 			AxisZ = Math.Round(AxisZ, 5)										' Z座標	小数点以下5桁
