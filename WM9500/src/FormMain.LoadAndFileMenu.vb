@@ -54,7 +54,7 @@ Partial Public Class FormMain
                 strVidPid = objItem.Dependent
                 If strVidPid.Contains(VID_DEV) Then
                     If PID_DEV = "" OrElse strVidPid.Contains(PID_DEV) Then
-                        If SerialNo = "" OrElse strVidPid.Contains(SerialNo) Then
+                        If SerialNo = "" OrElse strVidPid.ToUpper.Contains(SerialNo.ToUpper) Then
                             CntDevs += 1    '該当デバイスが見つかった
                             Dim pattern As String = """"
                             ' Dependent is a WMI object path. Removing the quotes and keeping the
@@ -545,7 +545,7 @@ Partial Public Class FormMain
                 FileEx.CopyFolder(PathOfMeasData, DestName, False) ''コピー
             End If
             ' Both result files are copied to .bak before they are rewritten, and the copies are
-            ' deleted at the end. After an exception the .bak files remain.
+            ' deleted at the end. After a failure the .bak files remain.
             Dim ResList As String() = {"AllTrace.csv", "Result.csv"}
             For i As Integer = 0 To ResList.Count - 1
                 Dim ResFileName As String = Path.Combine(DestName, ResList(i))
@@ -555,7 +555,10 @@ Partial Public Class FormMain
                 End If
             Next
 
-            ReSaveData(DestName)
+            If ReSaveData(DestName) <> 0 Then
+                MsgBox("It failed to save data.", MsgBoxStyle.Exclamation)
+                Return
+            End If
             FormR.SaveAs(DestName)
             ' Set last, so the current path changes only when every step above succeeded.
             SetPathForMeasData(DestName)    ''   最後に設定
