@@ -214,18 +214,18 @@ Partial Public Class FormMain
             MsgBox(ResourceFormMain.MsgOpenRestartData3, MsgBoxStyle.Information)
             Return
         End If
-        CalInfo.CopyFrom(CalibInfoOpen)
 
         'SysInfoを読み込む
         Dim ReadSysInfoFilePath As String = Path.Combine(FolderCal, "SystemInfo.cnf")
         Dim ReadSysInfo = New SystemInfo()
         ReadSysInfo.ReadFile(ReadSysInfoFilePath)
-        ' Data from another tester model is refused. By this point CalInfo has already been
-        ' replaced.
+        ' Data from another tester model is refused. CalInfo is replaced only after this
+        ' check.
         If ReadSysInfo.TesterModel <> SysInfo.TesterModel Then
             MsgBox(ResourceFormMain.MsgOpenRestartData4, MsgBoxStyle.Information)
             Return
         End If
+        CalInfo.CopyFrom(CalibInfoOpen)
 
         Dim CondFilePath As String = Path.Combine(DataFolder, "ConditionInfo.csv")
         If Not File.Exists(CondFilePath) Then
@@ -488,7 +488,7 @@ Partial Public Class FormMain
             TestDisplayFixIndex = Index
         End If
         DrawTestResult()
-        If PlugStereoCam.LiveMode = False Then
+        If PlugStereoCam.LiveMode = False AndAlso Index >= 0 Then
             Dim PosY As Double
             ' The position is the centre of the selected cell, e.g. index 2 with step 10 gives
             ' AxisY + 25.
