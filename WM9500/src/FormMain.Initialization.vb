@@ -308,6 +308,8 @@ Partial Public Class FormMain
                         Splash.AddLog("Completed.", True)
                     Else
                         Splash.AddLog("◆Open Error!!", True)
+                        MsgStr = MsgStr & vbCrLf & Msg
+                        ErrHandle = -1
                     End If
 
                     '----------------------------------------
@@ -554,7 +556,7 @@ Partial Public Class FormMain
                 Try
 
                     ' Keys are unlocked and the form is hidden before the wait dialog runs. Any
-                    ' exception here is swallowed, so PlugTs.Close may be skipped without a trace.
+                    ' exception here is logged, and PlugTs.Close is still attempted.
                     PlugTs.KeyLock(False)
                     Me.Visible = False
                     Dim fp As New FormProgress
@@ -565,7 +567,12 @@ Partial Public Class FormMain
                     PlugTs.Close()
 
                 Catch ex As Exception
-
+                    Logging.LogError(ex)
+                    Try
+                        PlugTs.Close()
+                    Catch ex2 As Exception
+                        Logging.LogError(ex2)
+                    End Try
                 End Try
         End Select
 
