@@ -268,9 +268,7 @@ Partial Public Class FormMain
         End Select
         ' On failure the conditions are not saved and the controls stay unlocked.
         If (ret <> 0) Then
-            Me.StatusLabelMsg.Text = My.Resources.ResourceFormMain.MsgStatus4
-            MsgBox(My.Resources.ResourceFormMain.MsgStatus4, MsgBoxStyle.Exclamation)
-            Return  'この関数から抜ける
+            Throw New Exception(My.Resources.ResourceFormMain.MsgStatus4)  'この関数から抜ける
         End If
         ' A new survey rebuilds the conditions from the screen, seeded with the analyzer's default
         ' parameters when it has them.
