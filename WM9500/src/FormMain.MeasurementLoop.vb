@@ -701,7 +701,7 @@ Partial Public Class FormMain
 
                 Select Case MsgBox(ResourceFormMain.Msg05 & vbCrLf _
                     & "Error Code: " & RetValue.ToString & vbCrLf & vbCrLf & ResourceFormMain.Msg06, _
-                                    MsgBoxStyle.AbortRetryIgnore + MsgBoxStyle.Critical + MsgBoxStyle.Question)
+                                    MsgBoxStyle.AbortRetryIgnore + MsgBoxStyle.Critical)
 
                     Case MsgBoxResult.Abort
 
@@ -775,7 +775,7 @@ Partial Public Class FormMain
         ' トレースの最大値または最小値が取得できなかった場合 ( = -999.0) 、
         ' 描画処理と Check*** の処理を行わない
 
-        If TraceMin < -999 Or TraceMax < -999 Then
+        If TraceMin <= -999 Or TraceMax <= -999 Then
             Exit Sub
         End If
 
@@ -839,6 +839,9 @@ Partial Public Class FormMain
 
 
         If AppInfo.DispYdirction = False Then
+            bmBoxBlue.Dispose()
+            bmBoxGreen.Dispose()
+            bmBoxOrange.Dispose()
             bmBoxBlue = My.Resources.BoxBlue2
             bmBoxGreen = My.Resources.BoxGreen2
             bmBoxOrange = My.Resources.BoxOrange2
@@ -944,6 +947,10 @@ Partial Public Class FormMain
 
         g.Dispose()
         bt.Dispose()
+        bmBoxBlue.Dispose()
+        bmBoxGreen.Dispose()
+        bmBoxOrange.Dispose()
+        bmCamera.Dispose()
 
     End Sub
 
