@@ -192,7 +192,9 @@ Partial Public Class FormMain
         p.Dispose()
         g.Dispose()
 
+        Dim oldImage As Image = PictureMarker.Image
         PictureMarker.Image = bmp
+        If oldImage IsNot Nothing Then oldImage.Dispose()
     End Sub
 
 
@@ -305,9 +307,8 @@ Partial Public Class FormMain
         If IsNothing(TraceTest) = False Then
             If TypeOf TraceTest Is TraceWindowNardaEHP50F Then
 
-                ' The tester peak is converted to Integer before the comparison, and CType rounds
-                ' half to even, so 12.5 becomes 12 and 13.5 becomes 14.
-                Dim TsTrace As Integer = CType(TraceTest, TraceWindowNardaEHP50F).GetPeakValue(NowData)
+                ' The tester peak is kept as a Double for the comparison with the stored peak.
+                Dim TsTrace As Double = CType(TraceTest, TraceWindowNardaEHP50F).GetPeakValue(NowData)
                 NowPeakLevel = TsTrace
             End If
             If TypeOf TraceTest Is TraceWindowSa Then
@@ -853,7 +854,7 @@ Partial Public Class FormMain
 
         ' The dialog edits a copy, so Cancel leaves MeasureCtrlInfo unchanged.
         mcInfo.CopyFrom(MeasureCtrlInfo)
-        Dim mcfrm As New FormMeasureControl(mcInfo) With {.StartPosition = FormStartPosition.CenterParent}
+        Using mcfrm As New FormMeasureControl(mcInfo) With {.StartPosition = FormStartPosition.CenterParent}
 
         If mcfrm.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
             MeasureCtrlInfo.CopyFrom(mcInfo)
@@ -865,6 +866,7 @@ Partial Public Class FormMain
 
             End If
         End If
+        End Using
     End Sub
 
     Public Function SpecLineRead(Path As String) As List(Of System.Drawing.PointF)
