@@ -14,9 +14,9 @@ Partial Public Class FormMain
         Try
             Dim SysInfoStr() As String = IO.File.ReadAllLines(SystemInfoR, System.Text.Encoding.Default)
             Dim idx As Integer = Array.FindIndex(SysInfoStr, Function(str As String) (str.IndexOf("TesterModel") = 0))
-            ' FindIndex returns -1 when no line starts with TesterModel. That case, and a match at
-            ' index 0 or 1, both leave the result as None.
-            If idx > 1 Then
+            ' FindIndex returns -1 when no line starts with TesterModel, which leaves the result
+            ' as None.
+            If idx >= 0 Then
                 ' Takes the text after the first comma. A line with no comma throws here; the
                 ' error is shown and then rethrown.
                 Dim tmp As String = SysInfoStr(idx).Split(","c)(1).Trim()
@@ -68,8 +68,8 @@ Partial Public Class FormMain
     ''' <summary>
     ''' Two tiers of checks. A hard mismatch shows a message and raises at once. A soft mismatch
     ''' only sets msg, and the user is asked Yes/No at the end, where No raises. Each soft check
-    ''' assigns msg rather than appending to it, so the prompt shows only the last mismatch text
-    ''' found, plus DiffDataErr8.
+    ''' appends its text to msg, so the prompt shows every mismatch text found, plus
+    ''' DiffDataErr8.
     ''' </summary>
     Private Sub CheckDiffData(ByVal Data0 As AreaData, ByVal Data1 As AreaData)
         Dim Cond0 As ConditionInfo = Data0.CondInfo
@@ -143,14 +143,14 @@ Partial Public Class FormMain
         If Cond0.Area.AreaStartX <> Cond1.Area.AreaStartX OrElse _
            Cond0.Area.AreaStartY <> Cond1.Area.AreaStartY OrElse _
            Cond0.Area.AreaStartZ <> Cond1.Area.AreaStartZ Then
-            msg = My.Resources.ResourceFormMain.DiffDataErr4 & vbCrLf
+            msg &= My.Resources.ResourceFormMain.DiffDataErr4 & vbCrLf
         End If
 
-        ' Assigning msg here replaces the position message when both position and step differ.
+        ' Appending here keeps the position message when both position and step differ.
         If Cond0.Area.MeasStepX <> Cond1.Area.MeasStepX OrElse _
            Cond0.Area.MeasStepY <> Cond1.Area.MeasStepY OrElse _
            Cond0.Area.MeasStepZ <> Cond1.Area.MeasStepZ Then
-            msg = My.Resources.ResourceFormMain.DiffDataErr5 & vbCrLf
+            msg &= My.Resources.ResourceFormMain.DiffDataErr5 & vbCrLf
         End If
 
         Select Case InstUnit.Kind
@@ -170,14 +170,15 @@ Partial Public Class FormMain
                     Cond0.SaParam.TraceMode <> Cond1.SaParam.TraceMode OrElse _
                     Cond0.SaParam.VbwAuto <> Cond1.SaParam.VbwAuto OrElse _
                     Cond0.SaParam.VbwHz <> Cond1.SaParam.VbwHz Then
-                    msg = My.Resources.ResourceFormMain.DiffDataErr6 & vbCrLf
+                    msg &= My.Resources.ResourceFormMain.DiffDataErr6 & vbCrLf
                 End If
             Case InstUnit.iKind.THM1176
                 ' Starts at index 1. If the list has fewer than 2 entries, the loop body never
                 ' runs.
                 For i As Integer = 1 To Cond0.SaParam.DefParam.Length - 1
                     If Cond0.SaParam.DefParamVal(i) <> Cond1.SaParam.DefParamVal(i) Then
-                        msg = "THM1176の設定条件が異なっています"
+                        msg &= "THM1176の設定条件が異なっています"
+                        Exit For
                     End If
                 Next
             Case InstUnit.iKind.ELT400
@@ -186,7 +187,8 @@ Partial Public Class FormMain
                 ' runs.
                 For i As Integer = 2 To Cond0.SaParam.DefParam.Length - 1
                     If Cond0.SaParam.DefParamVal(i) <> Cond1.SaParam.DefParamVal(i) Then
-                        msg = My.Resources.ResourceFormMain.DiffDataErr7 & vbCrLf
+                        msg &= My.Resources.ResourceFormMain.DiffDataErr7 & vbCrLf
+                        Exit For
                     End If
                 Next
             Case InstUnit.iKind.ELTw7904
@@ -194,7 +196,7 @@ Partial Public Class FormMain
                 Cond0.TesterParam.LowCutFreq <> Cond1.TesterParam.LowCutFreq OrElse _
                 Cond0.TesterParam.OperatingMode <> Cond1.TesterParam.OperatingMode OrElse _
                 Cond0.TesterParam.Range <> Cond1.TesterParam.Range Then
-                    msg = My.Resources.ResourceFormMain.DiffDataErr7 & vbCrLf
+                    msg &= My.Resources.ResourceFormMain.DiffDataErr7 & vbCrLf
                 End If
         End Select
         If msg <> "" Then
@@ -250,7 +252,7 @@ Partial Public Class FormMain
 
     ''' <summary>
     ''' Overwrites existing copies. An empty PathOfMeasData copies nothing. The first failing copy
-    ''' stops the remaining ones, and the error is not reported.
+    ''' stops the remaining ones, and the error is shown in a message box.
     ''' </summary>
     Private Sub CopyDiffFiles(ByRef DiffFolder As String)
         If PathOfMeasData = "" Then Return
@@ -267,7 +269,10 @@ Partial Public Class FormMain
                 File.Copy(SrcFile, DstFile, True)
             Next
         Catch ex As Exception
-
+            MsgBox("Error " & vbCrLf & _
+                   "   sub  : " & "CopyDiffFiles" & vbCrLf & _
+                   "   Folder : " & DiffFolder & vbCrLf & _
+                   "   error: " & ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
 
@@ -580,7 +585,7 @@ Partial Public Class FormMain
 
     Private Sub BtnExAreaSet_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
                 Handles btnExAreaSet.Click
-        Dim f As New FormAreaSetEx()
+        Using f As New FormAreaSetEx()
         f.PlugStereoCam = PlugStereoCam
         f.PlugDio = PlugDio
 
@@ -620,6 +625,7 @@ Partial Public Class FormMain
             CondInfo.Area.CopyFrom(f.GetData())
             DispNoiseCond()
         End If
+        End Using
         'ステータス表示
         SetBtnExAreaSetText()
     End Sub

@@ -147,7 +147,6 @@ Public Class SystemInfo
         Dim SW As StreamWriter = Nothing
         Try
             SW = New StreamWriter(FileFullName, False, System.Text.Encoding.Default)
-            ' TesterModel must start a line after at least two others (FormMain.DiffGetDevType).
             SW.WriteLine("# SystemInfo")
             SW.WriteLine("[Hardware]")
             SW.WriteLine("{0}, {1}, {2}", "SensorModel", SensorModel, "")
