@@ -46,7 +46,12 @@ Public Class FormRejectionRange
     Private Sub ButtonOkay_Click(sender As Object, e As EventArgs) Handles ButtonOkay.Click
         GetInfo()
         Sort()
-        Write()
+        Try
+            Write()
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return
+        End Try
         DialogResult = DialogResult.OK
         Close()
     End Sub
@@ -125,10 +130,11 @@ Public Class FormRejectionRange
                     sbData.Add(line)
                 End With
             Next
-            ' Read must use the same encoding. Any failure is ignored and the file is left as it
-            ' was.
+            ' Read must use the same encoding. Any failure is passed to the caller and the file is
+            ' left as it was.
             IO.File.WriteAllLines(IO.Path.Combine(ApplicationInfo.SystemFolder, FName), sbData.ToArray, System.Text.Encoding.Default)
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -142,7 +148,7 @@ Public Class FormRejectionRange
             ' reading, leaving that entry and later ones at their default values.
             ReDim InfoValue(lines.Length - 2)
             For i As Integer = 1 To lines.Length - 1 'haeder 0 skip
-                Dim lnCsv() As String = lines(i).Split(","c)
+                Dim lnCsv() As String = lines(i).Split(New Char() {","c}, 4)
                 With InfoValue(i - 1)
                     .Valid = CBool(lnCsv(0))
                     .StartFreq = CDbl(lnCsv(1))
