@@ -65,7 +65,7 @@ Public Class FormSetOffset
             .RestoreDirectory = True
         }
         If od.ShowDialog() = DialogResult.OK Then
-            lProjectFile.Text = System.IO.Path.GetFileName(od.FileName)
+            lProjectFile.Text = od.FileName
         End If
     End Sub
 
@@ -127,11 +127,12 @@ Public Class FormSetOffset
                 Dim senserOffsetZ As Single = -CSng(nudOffsmmZ.Value / 1000)
                 PSC.SetOffset(rigitbodyOffsetList, senserOffsetY, senserOffsetZ, SaveFilename)
                 lResMsg.Text = "Save " & Path.GetFileName(SaveFilename) & " - Complete!"
-                ' Reload the current project so the plugin goes back to it after the save.
-                PSC.LoadProject(NowTpp_)
             Catch ex As Exception
                 Logging.LogError(ex)
                 MsgBox(ex.Message)
+            Finally
+                ' Reload the current project so the plugin goes back to it after the save.
+                PSC.LoadProject(NowTpp_)
             End Try
         End If
     End Sub
@@ -152,7 +153,7 @@ Public Class FormSetOffset
                 Next
             End If
 
-            If MakerPlateList.Count >= 0 Then
+            If MakerPlateList.Count > 0 Then
                 cbMakerPlate.Items.Clear()
                 For Each d As String In MakerPlateList
                     Dim nm As String = d.Split(","c)(0).Trim
