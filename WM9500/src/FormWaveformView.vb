@@ -28,8 +28,8 @@ Public Class FormWaveformView
     End Sub
 
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
-        ' Stopped on entry and restarted at the end, so the 50 ms wait runs from the end of this
-        ' tick's driver calls to the next tick.
+        ' Stopped on entry and restarted at the end only when the driver calls succeeded, so the
+        ' 50 ms wait runs from the end of this tick's driver calls to the next tick.
         Timer1.Stop()
 
         Dim ret As Integer = 0
@@ -69,8 +69,10 @@ Public Class FormWaveformView
             End If
         End If
 
-        Timer1.Interval = 50
-        Timer1.Start()
+        If ret = 0 Then
+            Timer1.Interval = 50
+            Timer1.Start()
+        End If
 
         If ret <> 0 Then
             CheckBox1.Checked = False
