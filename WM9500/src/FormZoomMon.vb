@@ -331,6 +331,8 @@ Public Class FormZoomMon
         g.DrawLine(pen, New PointF(0.0F, y2), New PointF(OverlayImage.Width, y2))
 
         g.Dispose()
+        PenR.Dispose()
+        PenB.Dispose()
         Return OverlayImage
     End Function
 
@@ -433,7 +435,9 @@ Public Class FormZoomMon
                 t = (PbOverRay.ClientSize.Height - (_PrevImage.Height * sc)) / 2
             End If
 
+            Dim oldImage As Image = PbOverRay.Image
             PbOverRay.Image = New Bitmap(PbOverRay.ClientSize.Width, PbOverRay.ClientSize.Height)
+            If oldImage IsNot Nothing Then oldImage.Dispose()
             Dim g As Graphics = Graphics.FromImage(PbOverRay.Image)
 
             '透過率を設定する
@@ -450,6 +454,8 @@ Public Class FormZoomMon
             attr.SetColorMatrix(matrix) ' attr に、作成した ColorMatrix を関連付ける
 
             g.DrawImage(_PrevImage, New Rectangle(l, t, w, h), 0, 0, _PrevImage.Width, _PrevImage.Height, GraphicsUnit.Pixel, attr)
+            g.Dispose()
+            attr.Dispose()
             PbOverRay.Refresh()
         End If
     End Sub
