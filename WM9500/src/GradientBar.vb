@@ -318,7 +318,7 @@ Public Class GradientBar
 
 		If (pStopValue <> pStartValue) Then
 			If LogScale Then
-				If Value > 0 Then
+				If Value > 0 AndAlso pStopValueLog <> pStartValueLog Then
 					Dim tmp As Double = Math.Log10(Value)
 					' With start 1 and stop 1000, the log bounds are 0 and 3, so value 10 gives
 					' level 33.
@@ -377,9 +377,12 @@ Public Class GradientBar
 			Dim g As Graphics = Graphics.FromImage(TmpBitmap)
 			g.DrawImage(bm, 0, 0, Me.Width, Me.Height)
 			g.DrawRectangle(Pens.Gainsboro, 0, 0, Me.Width, Me.Height)
+			g.Dispose()
 
 			' The picture box gets its own copy, so the temporary bitmap can be disposed at once.
+			Dim oldImage As Image = pictureObj.Image
 			pictureObj.Image = DirectCast(TmpBitmap.Clone(), Image)
+			If oldImage IsNot Nothing Then oldImage.Dispose()
 			TmpBitmap.Dispose()
 		End If
 	End Sub
@@ -390,6 +393,7 @@ Public Class GradientBar
 		' left to StartColor at the bottom or right.
 		If Not IsNothing(pictureObj) Then
 			' Make the color blend
+			If bm IsNot Nothing Then bm.Dispose()
 			bm = Nothing
 			bm = New Bitmap(Me.Width, Me.Height)
 			Dim g As Graphics = Graphics.FromImage(bm)
@@ -424,6 +428,7 @@ Public Class GradientBar
 			If Not IsNothing(lgBrush) Then
 				lgBrush.Dispose()
 			End If
+			g.Dispose()
 		End If
 	End Sub
 
