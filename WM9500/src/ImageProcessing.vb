@@ -326,8 +326,8 @@ Public Class ImageProcessing
 
 		' With no v² term, only one solution is produced.
 		If triple = 0 Then
-			xa = d / b
-			ya = ((b * e) - (d * g)) / ((b * h) + (d * f))
+			ya = ((b * e) - (d * g)) / twice
+			xa = (d - (c * ya)) / ((a * ya) + b)
 			xb = -1000
 			yb = -1000
 			Return True
@@ -373,8 +373,8 @@ Public Class ImageProcessing
 		Dim ImageWidth As Integer = Me.ImageWidth
 		Dim ImageHeight As Integer = Me.ImageHeight
 
-		Dim _x1 As Integer = CInt(x1 + 0.5)
-		Dim _y1 As Integer = CInt(y1 + 0.5)
+		Dim _x1 As Integer = CInt(Math.Floor(x1 + 0.5))
+		Dim _y1 As Integer = CInt(Math.Floor(y1 + 0.5))
 
 		' Coordinates off the image return False and leave col untouched.
 		If _x1 < 0 Or _x1 >= ImageWidth Then Return False
