@@ -139,9 +139,8 @@ Public Class Logging
     StopFlg = StopFlg Or CUInt(2 ^ bn)
   End Sub
   Public Shared Sub LogStart(ByVal bn As Integer)
-    ' Xor toggles the bit, so this must pair with a LogStop on the same bn; an unpaired call sets
-    ' the bit and stops logging.
-    StopFlg = StopFlg Xor CUInt(2 ^ bn)
+    ' Clears the bit for bn; other bits stay, and clearing a bit that is not set changes nothing.
+    StopFlg = StopFlg And Not CUInt(2 ^ bn)
   End Sub
 
   '改行記号をエスケープシーケンスに置き換え
