@@ -129,6 +129,7 @@ Public Class MapCreater
                         Dim Col As Color = Grad.GetColor(PeakVal)
                         Dim mybrush As New SolidBrush(Col)
                         grp.FillRectangle(mybrush, xCnt * DotPixel, (Cnt2 - 1 - zCnt) * DotPixel, DotPixel, DotPixel)
+                        mybrush.Dispose()
 
                     End If
                     ' In MapKind -1 only no-data cells are cleared, so the existing image stays
@@ -138,6 +139,7 @@ Public Class MapCreater
                         Dim Col As Color = Color.FromArgb(0, 0, 0, 0)
                         Dim mybrush As New SolidBrush(Col)
                         grp.FillRectangle(mybrush, xCnt * DotPixel, (Cnt2 - 1 - zCnt) * DotPixel, DotPixel, DotPixel)
+                        mybrush.Dispose()
 
                     End If
                 End If
@@ -315,6 +317,7 @@ Public Class MapCreater
                 Yyc = y * DotPixel
             End If
             grp.FillRectangle(mybrush, 0 + points, Yyc + points, DotPixel - (points * 2), DotPixel - (points * 2))
+            mybrush.Dispose()
 
         Next
 
