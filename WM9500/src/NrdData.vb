@@ -32,7 +32,7 @@ Public Class NrdData
         If IsNothing(TraceStrValue) Then Return
         If TraceStrValue.Length < 270000 Then Return
         Dim StrAryTrace As String() = TraceStrValue.ToString.Split(",")
-        If StrAryTrace.Length < Points * 4 - 1 Then Return
+        If StrAryTrace.Length < Points * 4 + 3 Then Return
         Dim co As Integer = 1000000
         Dim dDiv As Integer = 1000
 
@@ -71,6 +71,7 @@ Public Class NrdData
             Ary(2) = CDbl(StrAryTrace(2))
             AllTraceValue = New List(Of Double)()
             AllTraceValue.AddRange(Ary)
+            IndexPeakValue = -1
         End If
 
     End Sub
@@ -208,13 +209,13 @@ Public Class NrdData
     End Property
 
     ''' <summary>
-    ''' The first result is cached and returned on later calls for any Axis; SetData does not clear
-    ''' it. Axis(i) selects trace i as in TraceAxis. Equal maxima keep the earlier axis and the
+    ''' The first result is cached and returned on later calls for any Axis; a new parse by SetData
+    ''' clears it. Axis(i) selects trace i as in TraceAxis. Equal maxima keep the earlier axis and the
     ''' first index.
     ''' </summary>
     Public ReadOnly Property IndexPeak(Optional Axis() As Boolean = Nothing) As Integer
         Get
-            If IndexPeakValue = -1 Then
+            If IndexPeakValue = -1 AndAlso AllTraceValue IsNot Nothing Then
                 Dim TrtceAxis As List(Of Double)
                 Dim MaxV As Double = -999
                 Dim Max As Double = -999
@@ -248,6 +249,7 @@ Public Class NrdData
     Public ReadOnly Property Max(Optional Axis() As Boolean = Nothing) As Double
         Get
             Dim Mx As Double = -999
+            If AllTraceValue Is Nothing Then Return Mx
             If Axis Is Nothing Then
                 Dim TrtceAxis As List(Of Double) = Me.TraceAxis(3)
                 If TrtceAxis Is Nothing Then
@@ -284,6 +286,8 @@ Public Class NrdData
             If AllTraceValue IsNot Nothing Then
                 If StopIndex >= StartIndex Then
                     If StartIndex < 0 Then StartIndex = 0
+                    If StartIndex > Points - 1 Then StartIndex = Points - 1
+                    If StopIndex < 0 Then StopIndex = 0
                     If StopIndex > Points - 1 Then StopIndex = Points - 1
                     Dim count As Integer = StopIndex - StartIndex + 1
                     If Axis Is Nothing Then
