@@ -291,6 +291,7 @@ Public Class PDFOut
         Ln.SetLineDash(Styl, 0)
         Ln.LineTo(PointX(XEmm), PointY(YEmm))
         Ln.Stroke()
+        Ln.SetLineDash(0)
     End Sub
 
     Public Sub DrawLineV(Xmm As Single, Ymm As Single, Hmm As Single, LineColor As Color, Optional LineWidth As Single = 1)
