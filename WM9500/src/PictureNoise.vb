@@ -264,11 +264,14 @@ Public Class PictureNoise
             ' A zero client width or height makes the Bitmap constructor throw.
             Dim Width As Integer = PictureNoiseValue.ClientSize.Width
             Dim Height As Integer = PictureNoiseValue.ClientSize.Height
+            If Width <= 0 OrElse Height <= 0 Then Exit Sub
 
             Dim bmp As New Bitmap(Width, Height)
             Tools.DrawDirectionMark(bmp)
 
+            Dim oldImage As Image = PictureCursorValue.Image
             PictureCursorValue.Image = bmp
+            If IsNothing(oldImage) = False Then oldImage.Dispose()
         End If
     End Sub
 
