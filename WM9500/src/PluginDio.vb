@@ -35,9 +35,10 @@ Public Class PluginDio
     '             プラグインが見つかると ModelIndex にインデックス番号がセットされる
     ' *********************************************************************************
     Private Sub FindModel(ByVal Model As String)
+        ModelIndex = (-1)
         For p As Integer = 0 To Plugins.Length - 1
-            ' This Exit For leaves the outer loop, so no entry after a Nothing is examined.
-            If (Plugins(p) Is Nothing) Then Exit For                    ' Missing Assemblyがあった場合に NULL が入っている
+            ' A Nothing entry is skipped and the search goes on with the next plugin.
+            If (Plugins(p) Is Nothing) Then Continue For                ' Missing Assemblyがあった場合に NULL が入っている
             For m As Integer = 0 To Plugins(p).ModelCount - 1      ' プラグインがサポートする型毎にループ
                 ' Option Compare Text makes this model name comparison case-insensitive.
                 If Model = Plugins(p).ModelNameList(m) Then            ' 型が指定されたものでなかった場合は次へ
@@ -109,6 +110,7 @@ Public Class PluginDio
             For Each _ex As System.Exception In ex.LoaderExceptions
                 Logging.Write(_ex.GetType.Name & " - " & _ex.Message, Logging.Level.Errs)
             Next
+            rc = -1
         End Try
         Return rc
     End Function
