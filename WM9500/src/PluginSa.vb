@@ -19,6 +19,7 @@ Public Class PluginSa
         FindModel(Model)
     End Sub
     Private Sub FindModel(ByVal Model As String)
+        ModelIndex = -1
         For i As Integer = 0 To Plugins.Length - 1
             For j As Integer = 0 To Plugins(i).ModelCount - 1
                 ' Option Compare Text makes this match case-insensitive. Exit For leaves only the
@@ -238,7 +239,7 @@ Public Class PluginSa
         If (Rc = 0) Then
             Rc = Open(Model, VisaResource, Live, Logging.LogLevel, MsgStr)
         End If
-        IsOpen_ = (Rc <> 0)
+        IsOpen_ = (Rc = 0) AndAlso Live
         Return Rc
     End Function
     ''' <summary>
