@@ -41,6 +41,7 @@ Public Class PluginStereoCamera
     '             プラグインが見つかると ModelIndex にインデックス番号がセットされる
     ' *********************************************************************************
     Private Sub FindModel(ByVal Model As String)
+        ModelIndex = (-1)
         For p As Integer = 0 To Plugins.Length - 1
             For m As Integer = 0 To Plugins(p).ModelCount - 1   ' プラグインがサポートする型毎にループ
                 ' Option Compare Text makes this model name comparison case-insensitive.
@@ -217,7 +218,7 @@ Public Class PluginStereoCamera
                         Logging.Write("StereoCamera.LoadProject : Error rc=" & rc.ToString, Logging.Level.Errs)
                     End If
                 End If
-                If rc = 0 Then
+                If rc = 0 AndAlso IsNothing(CamObj) = False Then
                     _IsProjLoaded = True
                 End If
             End If
@@ -239,7 +240,7 @@ Public Class PluginStereoCamera
             Dim BallNo As Integer = IIf(ball = CalibrationInfo.BallNumType.One, 1, 0)
             Try
                 rc = CamObj.Measure(BallNo, x, y, z)
-                If rc > 0 Then
+                If rc <> 0 Then
                     Logging.Write("StereoCamera.Measure : Error rc=" & rc.ToString, Logging.Level.Errs)
                 End If
             Catch ex As Exception
