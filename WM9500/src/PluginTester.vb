@@ -250,7 +250,7 @@ Public Class PluginTester
                 Return (-1)
             End Try
             Logging.Write("ELT-400+7904A : " + RStr, Logging.Level.Msg)
-            If (RStr.ToUpper().IndexOf("ERR")) > 0 Then
+            If (RStr.ToUpper().IndexOf("ERR")) >= 0 Then
                 Return (-1)
             End If
             Dim Dev() As String
@@ -304,7 +304,10 @@ Public Class PluginTester
             Next
 
             Dim OptionSw = False
-            ' At least one config line must have matched before this point. Only the first
+            If ModeItem.Count = 0 Then
+                Return (-3)
+            End If
+            ' When no config line matched, -3 is returned above. Only the first
             ' matching mode decides the year, and when its name holds several years, the later
             ' check in this order wins.
             If ModeItem(0).Contains("1998") Then
