@@ -49,7 +49,8 @@ Public Class PluginTesterInfo
                         foundPlugins.Add(New PluginTesterInfo(dll, t.FullName))
                     End If
                 Next
-            Catch
+            Catch ex As Exception
+                Logging.LogError(ex)
             End Try
         Next dll
 
