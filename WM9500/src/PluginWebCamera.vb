@@ -35,6 +35,7 @@ Public Class PluginWebCamera
     '             プラグインが見つかると ModelIndex にインデックス番号がセットされる
     ' *********************************************************************************
     Private Sub FindModel(ByVal Model As String)
+        ModelIndex = (-1)
         For p As Integer = 0 To Plugins.Length - 1
             For m As Integer = 0 To Plugins(p).ModelCount - 1   ' プラグインがサポートする型毎にループ
                 ' Option Compare Text makes this model name comparison case-insensitive.
