@@ -130,8 +130,8 @@ Public Class TagInfo
 
     ''' <summary>
     ''' Comment must not be Nothing, or Replace throws. Each line ends with an empty third field
-    ''' because Read skips lines with fewer than three comma-separated parts. Read keeps only the
-    ''' text before the first comma in a value. The closing blank line ends the section for Read.
+    ''' because Read skips lines with fewer than three comma-separated parts. Read takes the last
+    ''' part as the third field, so commas in a value are kept. The closing blank line ends the section for Read.
     ''' </summary>
     Public Sub Write(Strm As System.IO.StreamWriter)
         Strm.WriteLine("[Tag]")
@@ -188,8 +188,8 @@ Public Class TagInfo
                 If Ss.GetUpperBound(0) < 2 Then ok = False
                 If ok Then
                     Dim Variable As String = Ss(0).Trim
-                    Dim Value As String = Ss(1).Trim
-                    Dim Comment As String = Ss(2).Trim
+                    Dim Value As String = String.Join(",", Ss, 1, Ss.Length - 2).Trim
+                    Dim Comment As String = Ss(Ss.Length - 1).Trim
                     If CurrentSection.CompareTo("Tag") = 0 Then
                         ' Option Compare Text makes these key matches ignore case. Trim removes
                         ' the padding that Write adds.
