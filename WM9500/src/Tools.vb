@@ -350,6 +350,7 @@ Public Class TraceData
             ' The list is cleared before conversion, so a value CDbl cannot parse leaves the trace
             ' empty. Parsing uses the current culture.
             ListTraceValue.Clear()
+            Axis_ = ""
             ListTraceValue.AddRange(Array.ConvertAll(lines, Function(str) CDbl(str)))
         Catch ex As Exception
             Logging.LogError(ex)
