@@ -91,7 +91,7 @@ Public Class TraceWindowNardaEHP50F
 
                 'Update
                 If xLogScale = True Then xDispStart = xStop / 100
-                DispAxisInfo()
+                ReDraw()
                 ResetCursors()
             End If
 
@@ -288,7 +288,7 @@ Public Class TraceWindowNardaEHP50F
             End If
             If ctrl Is PanelHorLayout Then
                 For Each child As Control In ctrl.Controls
-                    If Not TypeOf ctrl Is TextBox Then ctrl.BackColor = Color.Transparent
+                    If Not TypeOf child Is TextBox Then child.BackColor = Color.Transparent
                     If TypeOf child Is Label Then
                         child.ForeColor = Color.LightBlue
                         CType(child, Label).BorderStyle = BorderStyle.None
@@ -576,7 +576,7 @@ Public Class TraceWindowNardaEHP50F
                 ' The cursor snaps to the nearest bin. The level shown is the largest of the
                 ' enabled axes at that bin.
                 Dim index As Integer = CInt(XValueToIndexValue(xValue))
-                If (index >= 0) And (index < xDataPoints) Then
+                If (index >= 0) And (index < xDataPoints) AndAlso TraceDataValue IsNot Nothing Then
                     Dim CheckBoxEnabled() As Boolean = {CheckBoxX.Checked, CheckBoxY.Checked, CheckBoxZ.Checked, CheckBoxTotal.Checked}
 
                     Dim axisLevelMax As Double = Double.MinValue
