@@ -228,9 +228,9 @@ Public Class TraceWindowNrd
     End Property
 
     ''' <summary>
-    ''' This class never assigns ZoneIndex1 or ZoneIndex2. The peak search in DrawTrace and every
-    ''' ZoneChanged event use whatever value these properties last held, while dragging or typing
-    ''' only changes ZoneStartFreq and ZoneStopFreq.
+    ''' This class never assigns ZoneIndex1 or ZoneIndex2. Every ZoneChanged event uses whatever
+    ''' value these properties last held, while dragging or typing only changes ZoneStartFreq and
+    ''' ZoneStopFreq.
     ''' </summary>
     Public Property ZoneIndex1 As Integer Implements ITraceWindow.ZoneIndex1
     Public Property ZoneIndex2 As Integer Implements ITraceWindow.ZoneIndex2
@@ -322,7 +322,9 @@ Public Class TraceWindowNrd
         Hc = PictureGrid.ClientSize.Height
         bm = New Bitmap(Wc, Hc)
         g = Graphics.FromImage(bm)
+        Dim oldImg As Image = PictureGrid.Image
         PictureGrid.Image = Nothing
+        If oldImg IsNot Nothing Then oldImg.Dispose()
         Dim pnWaku, pnGridDot, pnGrid As Pen
         pnWaku = New Pen(Me.ColorWaku, 2)
         pnWaku.DashStyle = Drawing2D.DashStyle.Solid
@@ -457,7 +459,9 @@ Public Class TraceWindowNrd
         LabelMarker.Refresh()
     End Sub
     Public Sub DrawTrace(Optional ByVal DispPeak As Boolean = True) Implements ITraceWindow.DrawTrace
+        Dim oldImg As Image = PictureTrace.Image
         PictureTrace.Image = Nothing
+        If oldImg IsNot Nothing Then oldImg.Dispose()
 
         If Not DispTrace.Contains(True) Then
             'すべてTRACEが非表示(X,Y,Z,S)の場合はここで終了
@@ -473,9 +477,9 @@ Public Class TraceWindowNrd
         Dim Y As Integer = -1
 
         If IsViewZoneValue Then
-            ' The peak is searched only over visible traces between ZoneIndex1 and ZoneIndex2. Y
-            ' comes back as -1 when nothing is found, and the marker is skipped.
-            Dim y2 As Double = GetPeak(ZoneIndex1, ZoneIndex2, Y)
+            ' The peak is searched only over visible traces between the indices of ZoneStartFreq
+            ' and ZoneStopFreq. Y comes back as -1 when nothing is found, and the marker is skipped.
+            Dim y2 As Double = GetPeak(FreqHztoIndX(ZoneStartFreq), FreqHztoIndX(ZoneStopFreq), Y)
             If (Y >= 0) And (Y < FreqList.Points) Then
                 Dim F As Double = IndXtoFreqHz(Y)
                 Dim Mes As String
@@ -605,7 +609,9 @@ Public Class TraceWindowNrd
     ''' Redrawn from the stored Hz values, so the band follows resizes.
     ''' </summary>
     Public Sub DrawZone() Implements ITraceWindow.DrawZone
+        Dim oldImg As Image = PictureZone.Image
         PictureZone.Image = Nothing
+        If oldImg IsNot Nothing Then oldImg.Dispose()
 
         UpdateZoneValueIndicator()
         If IsViewZoneValue Then
