@@ -836,7 +836,9 @@ Public Class TraceWindowSa
         Dim g As Graphics = Graphics.FromImage(PictTrace)
         ' The old trace image is released before drawing. If drawing throws, the catch leaves the
         ' trace area empty.
+        Dim OldTrace As Image = PictureTrace.Image
         PictureTrace.Image = Nothing
+        If OldTrace IsNot Nothing Then OldTrace.Dispose()
         Try
             If DispMarker AndAlso xIndex >= 0 And xIndex < TraceDataValue.Length Then
                 Dim Pen As New Pen(Color.Red, 1)
@@ -923,14 +925,14 @@ Public Class TraceWindowSa
                         readSh += 1
                     End If
                     ' A run is drawn only once a rejected point or the end of the data closes it.
-                    ' A single kept point gives a one-point DrawLines call.
+                    ' A single kept point is not drawn as a line.
                     If readSh > 0 And Not addFlg Then
                         Dim pF(readSh - 1) As PointF
                         ' The run just ended covers the readSh points before x. For example, with
                         ' points 0..2 kept and point 3 rejected, x = 3 and readSh = 3, so it
                         ' copies PointsF(0..2).
                         Array.Copy(PointsF, x - readSh, pF, 0, readSh)
-                        g.DrawLines(Pen9, pF)
+                        If readSh > 1 Then g.DrawLines(Pen9, pF)
                         readSh = 0
                     End If
                 Next
@@ -940,7 +942,8 @@ Public Class TraceWindowSa
             PictureTrace.Image = PictTrace
             PictureTrace.Refresh()
         Catch ex As Exception
-
+            g.Dispose()
+            If PictureTrace.Image IsNot PictTrace Then PictTrace.Dispose()
         End Try
     End Sub
 
@@ -954,7 +957,9 @@ Public Class TraceWindowSa
 
             Dim PictZone As Image = New Bitmap(W, H)
             Dim g As Graphics = Graphics.FromImage(PictZone)
+            Dim OldZone As Image = PictureZone.Image
             PictureZone.Image = Nothing
+            If OldZone IsNot Nothing Then OldZone.Dispose()
             Dim br As New SolidBrush(Color.FromArgb(128, Color.Blue))
             Dim xPos1 As Integer = XValueToPos(ZoneXValue1)
             Dim xPos2 As Integer = XValueToPos(ZoneXValue2)
@@ -1323,8 +1328,22 @@ Public Class TraceWindowSa
         LabelLevel1.Text = strDataTitle
     End Sub
 
-    Private Sub InitializeComponentNBM520()
+    Private Sub ClearPanelControls()
+        Dim OldControls(Panel.Controls.Count - 1) As Control
+        Panel.Controls.CopyTo(OldControls, 0)
+        Dim OldFont As Font = Nothing
+        For Each ctrl As Control In OldControls
+            If TypeOf (ctrl) Is Label Then OldFont = ctrl.Font
+        Next ctrl
         Panel.Controls.Clear()
+        For Each ctrl As Control In OldControls
+            ctrl.Dispose()
+        Next ctrl
+        If OldFont IsNot Nothing AndAlso OldFont IsNot Panel.Font Then OldFont.Dispose()
+    End Sub
+
+    Private Sub InitializeComponentNBM520()
+        ClearPanelControls()
         Dim TextFont As New Font("MS UI Gothic", 18, FontStyle.Bold, GraphicsUnit.Point, 128)
         LabelUnit = New Label
         PictureGrid = New PictureBox
@@ -1473,7 +1492,7 @@ Public Class TraceWindowSa
     End Sub
 
     Private Sub InitializeComponentOneData()
-        Panel.Controls.Clear()
+        ClearPanelControls()
         Dim TextFont As New Font("MS UI Gothic", 18, FontStyle.Bold, GraphicsUnit.Point, 128)
         LabelUnit = New Label
         PictureGrid = New PictureBox
