@@ -229,7 +229,7 @@ Public Class LogScaleX
             str(StrTmp) = LinE
         End If
         If memori IsNot Nothing Then
-            ReDim memori(str.Length)
+            ReDim memori(str.Length - 1)
             str.CopyTo(memori, 0)
         End If
         Return mem
