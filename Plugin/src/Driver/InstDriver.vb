@@ -389,11 +389,17 @@ Public Class InstDriver
             WriteErrorLog("Read", rc)
             If rc >= 0 Then
                 Dim headerLen As Integer = buf(1) - 48 + 2
-                For idx As Integer = 0 To count - 1
-                    Dim pos As Integer = idx * 4 + headerLen
-                    Dim bytes() As Byte = {buf(pos + order(0)), buf(pos + order(1)), buf(pos + order(2)), buf(pos + order(3))}
-                    ReadData(idx) = BitConverter.ToSingle(bytes, 0)
-                Next
+                If retCount < 2 OrElse headerLen < 2 OrElse headerLen > 8 Then
+                    rc = VI_ERROR_INV_LENGTH
+                    WriteErrorLog("Read", rc)
+                    ReadData = New Single() {}
+                Else
+                    For idx As Integer = 0 To count - 1
+                        Dim pos As Integer = idx * 4 + headerLen
+                        Dim bytes() As Byte = {buf(pos + order(0)), buf(pos + order(1)), buf(pos + order(2)), buf(pos + order(3))}
+                        ReadData(idx) = BitConverter.ToSingle(bytes, 0)
+                    Next
+                End If
             Else
                 ReadData = New Single() {}
             End If
