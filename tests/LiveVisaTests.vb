@@ -27,7 +27,34 @@ Public Class LiveVisaTests
             Assert.True(trace.Length = Rounds(i, 2), model & ": " & trace.Length & " points")
             Assert.True(Math.Abs(trace.Max() - Rounds(i, 3)) < If(Rounds(i, 3) > 0, Rounds(i, 3) / 1000, 0.2), model & ": peak " & trace.Max())
         Next
+        ' Setup applies what it is given: the driver's own defaults turn a preamp that is on off,
+        ' and a manual VBW of 3 MHz, which the BradaTec lists, is set as 3 MHz
+        Assert.Equal("Off", Applied("KeySight N9320B", Sub(q) q.PreAmp = "On", Nothing).PreAmp)
+        Assert.Equal(3000000, Applied("BradaTec NS-30A", Sub(q)
+                                                             q.VbwAuto = False
+                                                             q.VbwHz = 3000000
+                                                         End Sub).VbwHz)
     End Sub
+
+    ''' <summary>
+    ''' Open, then for each change Setup with the driver's defaults so changed (Nothing: as they are),
+    ''' then ReadParams; returns what was read back.
+    ''' </summary>
+    Private Shared Function Applied(model As String, ParamArray changes() As Action(Of SaParameter)) As SaParameter
+        Using sim As New StandIn("")
+            Dim sa As New WM9500.PluginSa, p As New SaParameter
+            Check(model, "Open", sa.Open(model, "TCPIP0::127.0.0.1::" & sim.Port & "::SOCKET", True, Plugin.Logging.Level.Silent))
+            p.SetDefaults()
+            For Each change As Action(Of SaParameter) In changes
+                sa.SetDefaults(p)
+                If change IsNot Nothing Then change(p)
+                Check(model, "Setup", sa.Setup(p))
+            Next
+            Check(model, "ReadParams", sa.ReadParams(p))
+            sa.Close()
+            Return p
+        End Using
+    End Function
 
     Private Shared Function LiveRound(model As String, points As Integer, asked As Integer) As Double()
         Using sim As New StandIn("--points " & points)
