@@ -146,7 +146,7 @@ Public Class Anritsu
         Param.TraceMode = Driver.SaParameter.TraceModeType.Normal
         Param.SweepCount = 1
         Param.TracePoints = 1001
-        Param.PreAmp = False
+        Param.PreAmp = "Off"
 
         ' Only the MS2830A gets a frequency range. For other models FreqStartHz and FreqStopHz
         ' keep whatever Param held.

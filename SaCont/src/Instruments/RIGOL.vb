@@ -162,7 +162,7 @@ Public Class RIGOL
         Param.TraceMode = SaParameter.TraceModeType.Write
         Param.SweepCount = 1
         Param.TracePoints = 1001
-        Param.PreAmp = False
+        Param.PreAmp = "Off"
 
         Return 0
     End Function

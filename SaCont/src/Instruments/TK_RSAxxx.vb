@@ -193,7 +193,7 @@ Public Class TK_RSAxxx
 
             .TracePoints = 801
 
-            .PreAmp = False
+            .PreAmp = "Off"
 
             ' Models not listed here keep the caller's start and stop frequencies.
             Select Case ModelName
