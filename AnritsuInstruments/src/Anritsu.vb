@@ -411,14 +411,14 @@ Public Class Anritsu
         Complete = False
 
         ' Reading *ESR? clears the event status register, so each poll uses up the OPC bit. Once a
-        ' poll sees "1", the next one reads "0" again, so callers must stop polling at the first
+        ' poll sees it set, the next one reads "0" again, so callers must stop polling at the first
         ' True.
         If err = 0 Then err = Write("*ESE 1;*ESR?")
         If err = 0 Then err = Read(sResp)
 
-        ' Only the exact reply "1" counts. The register value is a sum of bits, so OPC together
-        ' with any other event bit (for example 33) reads as not complete.
-        If sResp.Trim.ToUpper = "1" Then Complete = True
+        ' The register value is a sum of bits. The OPC bit (1) counts, also together with any
+        ' other event bit (for example 33).
+        If (CInt(Val(sResp)) And 1) = 1 Then Complete = True
         ' Outside live mode the sweep is reported complete even when the write or read failed.
         If Not LiveMode Then Complete = True
         Return err
