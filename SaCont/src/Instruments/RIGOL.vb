@@ -140,7 +140,7 @@ Public Class RIGOL
         ' *OPC? makes the analyzer answer only after *RST and *CLS have finished, so reading the
         ' reply waits for the reset to complete.
         If (Status = 0) Then Status = Write("*RST;*CLS;*OPC?")
-        If (Status = 0) Then Read(ErrMsg, 0)
+        If (Status = 0) Then Status = Read(ErrMsg, 0)
         Return Status
     End Function
 

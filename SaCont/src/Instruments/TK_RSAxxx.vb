@@ -165,7 +165,7 @@ Public Class TK_RSAxxx
             res = Write("*RST;*CLS;*OPC?")
         End If
         If res = RETURN_SUCCESS Then
-            Read(s, 0)
+            res = Read(s, 0)
         End If
 
         Return res
