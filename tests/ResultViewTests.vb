@@ -201,6 +201,11 @@ Public Class ResultViewTests
         Dim Chart As Rectangle = Invoke(Depth, "GetDisplayedBitmapRect") ' the lowest plane is at the chart's foot
         Invoke(Depth, "PictureBoxDepth_MouseClick", Pic, New MouseEventArgs(MouseButtons.Left, 1, Chart.X + 2, Chart.Bottom - 2, 0))
         Assert.Equal({2, 0, 1}, Shown(R))
+        Invoke(Depth, "PictureBoxDepth_MouseClick", Pic, New MouseEventArgs(MouseButtons.Left, 1, Chart.X + 2, Chart.Top, 0)) ' the top row is the highest plane
+        Assert.Equal({2, 1, 1}, Shown(R))
+        Dim XZ As Control = Member(Cuts, "PictureBoxXZ") ' a drag that leaves the section past its bottom-left corner stays on the corner cell
+        Invoke(Cuts, "PictureBoxXZ_MouseMove", XZ, New MouseEventArgs(MouseButtons.Left, 0, -5, XZ.ClientSize.Height + 5, 0))
+        Assert.Equal({0, 1, 0}, Shown(R))
         Leave(Main)
     End Sub
 
