@@ -29,7 +29,9 @@ Public Class LiveVisaTests
         Next
         ' Setup applies what it is given: the driver's own defaults turn a preamp that is on off,
         ' and a manual VBW of 3 MHz, which the BradaTec lists, is set as 3 MHz
-        Assert.Equal("Off", Applied("KeySight N9320B", Sub(q) q.PreAmp = "On", Nothing).PreAmp)
+        For Each model As String In {"KeySight N9320B", "FSV", "Anritsu MS2661B", "Anritsu MS2830A", "Tektronix RSA306B", "RSA3045"}
+            Assert.True(Applied(model, Sub(q) q.PreAmp = "On", Nothing).PreAmp = "Off", model & ": the preamp is not Off after the defaults")
+        Next
         Assert.Equal(3000000, Applied("BradaTec NS-30A", Sub(q)
                                                              q.VbwAuto = False
                                                              q.VbwHz = 3000000
@@ -42,7 +44,7 @@ Public Class LiveVisaTests
     ''' </summary>
     Private Shared Function Applied(model As String, ParamArray changes() As Action(Of SaParameter)) As SaParameter
         Using sim As New StandIn("")
-            Dim sa As New WM9500.PluginSa, p As New SaParameter
+            Dim sa As New WM9500.PluginSa, p As New SaParameter With {.SaModelName = model}
             Check(model, "Open", sa.Open(model, "TCPIP0::127.0.0.1::" & sim.Port & "::SOCKET", True, Plugin.Logging.Level.Silent))
             p.SetDefaults()
             For Each change As Action(Of SaParameter) In changes
