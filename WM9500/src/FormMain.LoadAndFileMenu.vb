@@ -407,11 +407,11 @@ Partial Public Class FormMain
             Dim Abort As Boolean = False
             Dim DNames As New FormDataName(ParentFolder, DefSave, True)
             If DNames.ShowDialog = DialogResult.OK Then
-                ReSaveData(pepOld)
+                rVal = ReSaveData(pepOld)
                 FormR.SaveAs(pepOld)
                 Directory.CreateDirectory(ParentFolder)
                 FullTarget = DNames.DataFolderPath
-                rVal = MoveData(pepOld, FullTarget)
+                If rVal = 0 Then rVal = MoveData(pepOld, FullTarget)
                 '' 個別保存測定は削除
                 If File.Exists(Path.Combine(FullTarget, "AllTrace.csv")) Then
                     Dim ss As String() = Directory.GetFiles(FullTarget)
