@@ -171,13 +171,23 @@ Public Class MeasureTests
         File.Delete(Path.Combine(Folder, "Result.csv")) : File.Delete(Path.Combine(Folder, "AllTrace.csv"))
         Main.Dispose()
         Open()
-        Script(Function()
-                   For Each F As Form In Application.OpenForms
-                       Dim Tree = F.Controls.OfType(Of TreeView).FirstOrDefault
-                       If Tree IsNot Nothing Then Tree.GetType.GetProperty("SelectedPath", Flags).SetValue(Tree, Folder)
-                   Next
-                   Return Answer("OK")
-               End Function)
+        Dim Choose As Func(Of Boolean) = Function()
+                                             For Each F As Form In Application.OpenForms
+                                                 Dim Tree = F.Controls.OfType(Of TreeView).FirstOrDefault
+                                                 If Tree IsNot Nothing Then Tree.GetType.GetProperty("SelectedPath", Flags).SetValue(Tree, Folder)
+                                             Next
+                                             Return Answer("OK")
+                                         End Function
+        ' Data of another tester model is refused, and the calibration stays as it was.
+        Dim SysFile = Path.Combine(Folder, "System", "SystemInfo.cnf"), CalFile = Path.Combine(Folder, "System", "Cal.csv")
+        Dim SysText = File.ReadAllText(SysFile), CalText = File.ReadAllText(CalFile), Ttp As String = MainMember("CalInfo").TTPFilePath
+        File.WriteAllText(SysFile, Regex.Replace(SysText, "^TesterModel, [^,]*", "TesterModel, Anritsu MS2830A", RegexOptions.Multiline))
+        File.WriteAllText(CalFile, CalText.Replace("TTPFilePath, ", "TTPFilePath, Other"))
+        Script(Choose, Choose)
+        MainMember("MenuOpenRestartData").PerformClick()
+        Assert.Equal(Ttp, MainMember("CalInfo").TTPFilePath)
+        File.WriteAllText(SysFile, SysText) : File.WriteAllText(CalFile, CalText)
+        Script(Choose)
         MainMember("MenuOpenRestartData").PerformClick()
         Assert.Equal(Peak, CType(MainMember("MeasData"), AreaData).GetTrace(0, 0, 0).ListTrace.Max, 3)
         Assert.True(MainMember("ButtonRestart").Enabled AndAlso Not MainMember("ButtonStart").Enabled)

@@ -254,5 +254,16 @@ Public Class SetupScreenTests
                                                          End Sub))
         Assert.Equal({"False", "True, 100000000, 200000000, FM", "False, 300000000, 250000000, reversed"},
                      File.ReadAllLines(Path.Combine(ApplicationInfo.SystemFolder, "RejectionRange.csv")))
+        ' a note with a comma in it is read back whole
+        Dim Note As String = ""
+        Run("menuNRInfoEdit", Dlg(Of FormRejectionRange)(Sub(F)
+                                                             Member(Of DataGridView)(F, "dgNrInfo").Rows(0).Cells(4).Value = "FM, broadcast"
+                                                             Member(Of Button)(F, "ButtonOkay").PerformClick()
+                                                         End Sub))
+        Run("menuNRInfoEdit", Dlg(Of FormRejectionRange)(Sub(F)
+                                                             Note = CStr(Member(Of DataGridView)(F, "dgNrInfo").Rows(0).Cells(4).Value)
+                                                             Member(Of Button)(F, "ButtonCancel").PerformClick()
+                                                         End Sub))
+        Assert.Equal("FM, broadcast", Note)
     End Sub
 End Class
