@@ -44,7 +44,8 @@ Public Class PluginTester
 
         ' Exit For leaves only the inner loop, so when several plugins list the same model, the
         ' last one wins. Names compare case-insensitively under Option Compare Text. ModelIndex
-        ' changes only on a match and is not reset between calls.
+        ' is reset first, so it stays -1 when no plugin lists the model.
+        ModelIndex = -1
         For i As Integer = 0 To Plugins.Length - 1
             For id As Integer = 0 To Plugins(i).ModelCount - 1
                 If Model = Plugins(i).ModelNameList(id) Then
