@@ -295,7 +295,7 @@ Public Class PluginStereoCamera
             Try
                 ' da1 to da3 reach DirectAngle only through dSet, and only when rc is 0.
                 rc = CamObj.Measure6(x, y, z, da1, da2, da3)
-                If rc > 0 Then
+                If rc <> 0 Then
                     Logging.Write("StereoCamera.Measure6 : Error rc=" & rc.ToString, Logging.Level.Errs)
                 End If
                 If rc = 0 Then
