@@ -45,7 +45,8 @@ Public Class PluginSaInfo
                         foundPlugins.Add(New PluginSaInfo(dll, t.FullName))
                     End If
                 Next
-            Catch
+            Catch ex As Exception
+                Logging.LogError(ex)
             End Try
         Next dll
 

@@ -182,7 +182,8 @@ Public Class PluginWebCameraInfo
                         foundPlugins.Add(New PluginWebCameraInfo(dll, t.FullName))
                     End If
                 Next
-            Catch
+            Catch ex As Exception
+                Logging.LogError(ex)
             End Try
         Next dll
 
@@ -248,7 +249,8 @@ Public Class PluginStereoCameraInfo
                         foundPlugins.Add(New PluginStereoCameraInfo(dll, t.FullName))
                     End If
                 Next
-            Catch
+            Catch ex As Exception
+                Logging.LogError(ex)
             End Try
         Next dll
 
