@@ -37,6 +37,10 @@ Public Class PluginDriversTests
             Next
         Next
         Assert.True(Failed.Count = 0, String.Join(vbLf, Failed))
+        ' a model that no plugin lists is refused, also after a listed one was opened
+        Dim Again As New PluginSa
+        Assert.Equal(0, Again.Open(Infos(0).CreateInstance().ModelNameList(0), "TCPIP0::127.0.0.1::5025::SOCKET", False, Plugin.Logging.Level.Silent))
+        Assert.Equal(-1, Again.Open("No Such Analyser", "TCPIP0::127.0.0.1::5025::SOCKET", False, Plugin.Logging.Level.Silent))
     End Sub
 
     ''' <summary>

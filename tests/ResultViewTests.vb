@@ -161,6 +161,13 @@ Public Class ResultViewTests
         Assert.Equal(Tr.ToArray(), CType(Member(R, "TraceResult"), ITraceWindow).TraceData)
         Dim Grad As GradientBar = Member(R, "GradientRes")
         Assert.InRange(Grad.StopValue - Strongest(Data), -5, 5) ' the top label is the maximum rounded
+        ' a rejection range over the upper half that leaves the last point alone: the rest is still drawn
+        Dim Prm = CType(Member(R, "TraceResult"), ITraceWindow).SaParam, Stp As Double = (Prm.FreqStopHz - Prm.FreqStartHz) / (Prm.TracePoints - 1)
+        Dim Rti As New RejectTraceInfo With {.RjRngArray = {New RejectTraceInfo.RejectRng With {.Valid = True, .StartFreq = (Prm.FreqStartHz + Prm.FreqStopHz) / 2, .StopFreq = Prm.FreqStopHz - Stp / 2}}}
+        R.SetRejectInfo(Rti)
+        Dim Drawn As Bitmap = CType(Member(Member(R, "TraceResult"), "PictureTrace"), PictureBox).Image
+        Assert.NotNull(Drawn)
+        Assert.Contains(Color.Yellow.ToArgb, From x In Enumerable.Range(0, Drawn.Width) From y In Enumerable.Range(0, Drawn.Height) Select Drawn.GetPixel(x, y).ToArgb)
         Leave(Main)
     End Sub
 
