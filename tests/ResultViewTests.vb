@@ -191,6 +191,11 @@ Public Class ResultViewTests
         Dim Ext As FormExtendMap = Member(R, "ExtMap")
         Assert.True(Ext.Visible)
         Assert.NotNull(Ext.BackgroundImage)
+        ' Double-click shows the grid alone, fitted to the window: cells just under 41 px wide
+        ' are cut to 40, so the grid stays inside.
+        Ext.ClientSize = New Size(R.Rd.CountX * 41 - 1, R.Rd.CountZ * 60)
+        Invoke(Ext, "FormExtendMap_DoubleClick", Ext, EventArgs.Empty)
+        Assert.True(Ext.BackgroundImage.Width <= Ext.ClientSize.Width)
         Ext.Close()
         Leave(Main)
     End Sub

@@ -91,14 +91,15 @@ Public Class SetupScreenTests
 
     ''' <summary>
     ''' Calibration with the live web camera (its stand-in) and the non-live probe: the two marker
-    ''' points, the camera image through Zoom and Capture, the ground plane from three points; on
-    ''' close the program saves Cal.csv and the image and takes the new calibration.
+    ''' points, the camera image through Zoom and Capture, the ground plane from three points (the
+    ''' first by OK on the empty boxes, which keeps the captured point 0, 0, 0); on close the
+    ''' program saves Cal.csv and the image and takes the new calibration.
     ''' </summary>
     <Fact>
     Public Sub CalibrationSavesMarkersGroundPlaneAndCameraImage()
         Dim Cam = Camera.Start(ConfigurationManager.AppSettings("WebCameraAddress"))
         Dim Image As String = Path.Combine(ApplicationInfo.SystemFolder, "BackgroundImage.jpg")
-        Dim Said As New List(Of String)
+        Dim Said As New List(Of String), Crash As String = ""
         Try
             Assert.Equal(0, CType(Member(Main, "PlugWebCam"), PluginWebCamera).Open("Logicool C920", New Size(640, 480), True, Plugin.Logging.Level.Msg))
             Run("ButtonCalib",
@@ -112,12 +113,19 @@ Public Class SetupScreenTests
                                                  Member(Of RadioButton)(F, "RadioSetXZplane").Checked = True
                                                  Member(Of Button)(F, "ButtonOkay").PerformClick()
                                              End Sub),
-                Axes(0, 0, 0), Axes(100, 0, 0), Axes(0, 0, 100),
+                Dlg(Of FormGetAxes_New)(Sub(F)
+                                            Try
+                                                Member(Of Button)(F, "ButtonOkay").PerformClick()
+                                            Catch ex As Exception
+                                                Crash = ex.Message : Axes(0, 0, 0)(F)() ' noted, and the point typed so that the run goes on
+                                            End Try
+                                        End Sub), Axes(100, 0, 0), Axes(0, 0, 100),
                 Dlg(Of FormCalib)(Sub(F) Member(Of Button)(F, "ButtonClose").PerformClick()),
                 Box(DialogResult.Yes, Said))
         Finally
             Cam.Stop()
         End Try
+        Assert.Equal("", Crash)
         Dim Cal As New CalibrationInfo
         Assert.Equal(0, Cal.Read())
         Assert.Equal({320.0, 210.0}, {Cal(2).AxisX, Cal(2).AxisZ})
