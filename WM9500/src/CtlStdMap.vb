@@ -355,8 +355,8 @@ Public Class CtlStdMap
     Private Function PeakIndexY(ByVal NX As Integer, ByVal NZ As Integer) As Integer
 
         Dim IndexY As Integer = -1
-        ' If no layer exceeds -999, or CountY is zero, the result is -1.
-        Dim PeakLevel As Double = -999
+        ' If no layer exceeds InvalidLevel, or CountY is zero, the result is -1.
+        Dim PeakLevel As Double = AreaData.InvalidLevel
         For i As Integer = 0 To Data.CountY - 1
             Dim tmp = Data.PeakLevel(NX, i, NZ, TraceIndex1, TraceIndex2)
             If (tmp > PeakLevel) Then

@@ -858,8 +858,8 @@ Public Class FormResult
         LabelResPos.Refresh()
         Dim PeakLevel As Double = Data.PeakLevel(NX, NY, NZ, TraceResult.ZoneIndex1, TraceResult.ZoneIndex2)
 
-        ' -999 marks a point without a level.
-        If PeakLevel = -999 Then
+        ' InvalidLevel marks a point without a level.
+        If PeakLevel = AreaData.InvalidLevel Then
             LabelResLevel.Text = ""
         Else
             Dim str As String = ComboResUnit.Text

@@ -104,13 +104,13 @@ Public Class MapCreater
 
         For zCnt As Integer = -1 To Cnt2
             For xCnt As Integer = -1 To Cnt1
-                Dim PeakVal As Double = -999
+                Dim PeakVal As Double = AreaData.InvalidLevel
 
                 If xCnt >= 0 And xCnt < Cnt1 And zCnt >= 0 And zCnt < Cnt2 Then
-                    ' Takes the peak over the inclusive layer range. -999 means no data and
+                    ' Takes the peak over the inclusive layer range. InvalidLevel means no data and
                     ' remains if the range is empty.
                     For layer As Integer = LayerIndex1 To LayerIndex2
-                        Dim Level As Double = -999
+                        Dim Level As Double = AreaData.InvalidLevel
                         Select Case Plane
                             Case "XZ"
                                 Level = Data.PeakLevel(xCnt, layer, zCnt, TraceIndex1, TraceIndex2)
@@ -125,7 +125,7 @@ Public Class MapCreater
                         If Level > PeakVal Then PeakVal = Level
                     Next
 
-                    If MapKind = 0 AndAlso PeakVal <> -999 Then
+                    If MapKind = 0 AndAlso PeakVal <> AreaData.InvalidLevel Then
                         Dim Col As Color = Grad.GetColor(PeakVal)
                         Dim mybrush As New SolidBrush(Col)
                         grp.FillRectangle(mybrush, xCnt * DotPixel, (Cnt2 - 1 - zCnt) * DotPixel, DotPixel, DotPixel)
@@ -134,7 +134,7 @@ Public Class MapCreater
                     End If
                     ' In MapKind -1 only no-data cells are cleared, so the existing image stays
                     ' visible everywhere else.
-                    If MapKind = -1 AndAlso PeakVal = -999 Then
+                    If MapKind = -1 AndAlso PeakVal = AreaData.InvalidLevel Then
 
                         Dim Col As Color = Color.FromArgb(0, 0, 0, 0)
                         Dim mybrush As New SolidBrush(Col)
@@ -293,7 +293,7 @@ Public Class MapCreater
         Dim grp As Graphics = Graphics.FromImage(bmp)
 
         For y As Integer = 0 To Cnt3 - 1
-            Dim PeakVal As Double = -999
+            Dim PeakVal As Double = AreaData.InvalidLevel
 
 
             For z As Integer = 0 To Cnt2 - 1
@@ -304,7 +304,7 @@ Public Class MapCreater
             Next
 
             Dim Col As Color = Color.Black
-            If PeakVal <> -999 Then
+            If PeakVal <> AreaData.InvalidLevel Then
                 Col = Grad.GetColor(PeakVal)
             End If
 
