@@ -245,13 +245,7 @@ Public Class FileEx
 
     Private Shared Function GetAllFolders(ByVal PathName As String) As List(Of String)
         Dim lst As New List(Of String)
-        Dim subs As String() = {}
-        Try
-            subs = System.IO.Directory.GetDirectories(PathName, "*", SearchOption.TopDirectoryOnly)
-        Catch ex As Exception
-
-        End Try
-        For Each s As String In subs
+        For Each s As String In GetFoldersTopOnly(PathName)
             lst.Add(s)
             lst.AddRange(GetAllFolders(s))
         Next
