@@ -569,12 +569,8 @@ Partial Public Class FormCalib
             Try
                 Dim tempBmp As Bitmap
                 tempBmp = CType(Bitmap.FromFile(filePath), Bitmap)
-                Dim srcBmp As Bitmap = tempBmp
                 ' Loaded files get the same 800..1280 scaling as trimmed images.
                 FormCalib.AdaptBmpSize(tempBmp)
-                If srcBmp IsNot tempBmp Then
-                    srcBmp.Dispose()
-                End If
                 Me.SetBackgroundImage(tempBmp)
                 If BackgroundImageRaw IsNot Nothing Then
                     BackgroundImageRaw.Dispose()
@@ -1526,7 +1522,8 @@ Partial Public Class FormCalib
     ''' <param name="bmp">target image:bmp</param>
     Public Shared Sub AdaptBmpSize(ByRef bmp As Bitmap)
         ' Scales so the longer side lies within 800..1280 and keeps the aspect ratio. Examples:
-        ' 1920x1080 becomes 1280x720, 640x480 becomes 800x600, and 1000x700 is left as is.
+        ' 1920x1080 becomes 1280x720, 640x480 becomes 800x600, and 1000x700 is left as is. A
+        ' bitmap that is replaced is disposed.
         Dim L_max As Integer = 1280     'max size
         Dim L_min As Integer = 800      'minimum size
         Dim Length As Integer = Math.Max(bmp.Width, bmp.Height)
@@ -1550,6 +1547,7 @@ Partial Public Class FormCalib
         Dim g As Graphics = Graphics.FromImage(trimmed)
         g.DrawImage(srcBitmap, dstRect, srcRect, GraphicsUnit.Pixel)                 ' drawing
         g.Dispose()
+        srcBitmap.Dispose()
         bmp = trimmed
 
     End Sub
@@ -1663,13 +1661,9 @@ Partial Public Class FormCalib
         If 3 <= Me.MouseClickMode Then
             Me.MouseClickMode = 0
             Dim trimmedBmp = Me.TrimBitMap(Me.CalBackgroundImage, Me.TrimRect)
-            Dim srcBmp As Bitmap = trimmedBmp
             ' The trimmed area is rescaled into the 800..1280 range, so its pixel size differs
             ' from TrimRect.
             AdaptBmpSize(trimmedBmp)
-            If srcBmp IsNot trimmedBmp Then
-                srcBmp.Dispose()
-            End If
             Me.SetBackgroundImage(trimmedBmp)
             trimmedBmp.Dispose()
             ' Old marker positions refer to the untrimmed image, so the markers are reset to the
@@ -1729,11 +1723,7 @@ Partial Public Class FormCalib
             Dim h As Integer = PictureImage.ClientSize.Height
             Dim bmp As Bitmap = New Bitmap(w, h)
             Tools.DrawDirectionMark(bmp)
-            Dim oldImage As Image = PictureOverlay.Image
-            PictureOverlay.Image = bmp
-            If oldImage IsNot Nothing Then
-                oldImage.Dispose()
-            End If
+            BitmapEx.SetImage(PictureOverlay, bmp)
         End If
     End Sub
 

@@ -1025,9 +1025,7 @@ Public Class FormResult
         If dlg.FileName = "" = False Then
             Try
                 Dim BackImage As Bitmap = Bitmap.FromFile(dlg.FileName)
-                Dim srcBmp As Bitmap = BackImage
                 FormCalib.AdaptBmpSize(BackImage)
-                If srcBmp IsNot BackImage Then srcBmp.Dispose()
                 ' The replacement must have the same pixel size as the current background after
                 ' AdaptBmpSize, because the calibration positions are pixels of that image.
                 If Not BackImage.Width = Me.Data.CalInfo.BackgroundImage.Width Or
