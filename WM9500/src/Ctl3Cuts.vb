@@ -206,9 +206,7 @@ Public Class Ctl3Cuts
 
             ' The image holds no marker. The crosshair is painted over it in PictureBoxXZ_Paint,
             ' so moving the marker needs only a Refresh.
-            Dim oldImage As Image = Me.PictureBoxXZ.Image
-            Me.PictureBoxXZ.Image = bmpSrc
-            If oldImage IsNot Nothing Then oldImage.Dispose()
+            BitmapEx.SetImage(Me.PictureBoxXZ, bmpSrc)
             Me.PictureBoxXZ.Refresh()
         End If
     End Sub
@@ -256,9 +254,7 @@ Public Class Ctl3Cuts
             Me.OverPaint(bmpSrc, bmpOver, NoiseRect)
             bmpOver.Dispose()
 
-            Dim oldImage As Image = Me.PictureBoxXY.Image
-            Me.PictureBoxXY.Image = bmpSrc
-            If oldImage IsNot Nothing Then oldImage.Dispose()
+            BitmapEx.SetImage(Me.PictureBoxXY, bmpSrc)
             Me.PictureBoxXY.Refresh()
         End If
     End Sub
@@ -304,9 +300,7 @@ Public Class Ctl3Cuts
             Me.OverPaint(bmpSrc, bmpOver, NoiseRect)
             bmpOver.Dispose()
 
-            Dim oldImage As Image = Me.PictureBoxYZ.Image
-            Me.PictureBoxYZ.Image = bmpSrc
-            If oldImage IsNot Nothing Then oldImage.Dispose()
+            BitmapEx.SetImage(Me.PictureBoxYZ, bmpSrc)
             Me.PictureBoxYZ.Refresh()
         End If
     End Sub

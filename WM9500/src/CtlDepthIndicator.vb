@@ -61,9 +61,7 @@ Public Class CtlDepthIndicator
         Dim bmp As Bitmap = CType(MapCreater.CreateDepthChart(Data, TraceIndex1, TraceIndex2, GradBarValue, DotPixel, DispYdirction), Bitmap)
 
         '新しいビットマップを設定
-        Dim oldImage As Image = PictureBoxDepth.Image
-        PictureBoxDepth.Image = bmp
-        If oldImage IsNot Nothing Then oldImage.Dispose()
+        BitmapEx.SetImage(PictureBoxDepth, bmp)
         PictureBoxDepth.Refresh()
     End Sub
 

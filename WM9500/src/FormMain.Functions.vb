@@ -192,9 +192,7 @@ Partial Public Class FormMain
         p.Dispose()
         g.Dispose()
 
-        Dim oldImage As Image = PictureMarker.Image
-        PictureMarker.Image = bmp
-        If oldImage IsNot Nothing Then oldImage.Dispose()
+        BitmapEx.SetImage(PictureMarker, bmp)
     End Sub
 
 

@@ -435,9 +435,7 @@ Public Class FormZoomMon
                 t = (PbOverRay.ClientSize.Height - (_PrevImage.Height * sc)) / 2
             End If
 
-            Dim oldImage As Image = PbOverRay.Image
-            PbOverRay.Image = New Bitmap(PbOverRay.ClientSize.Width, PbOverRay.ClientSize.Height)
-            If oldImage IsNot Nothing Then oldImage.Dispose()
+            BitmapEx.SetImage(PbOverRay, New Bitmap(PbOverRay.ClientSize.Width, PbOverRay.ClientSize.Height))
             Dim g As Graphics = Graphics.FromImage(PbOverRay.Image)
 
             '透過率を設定する

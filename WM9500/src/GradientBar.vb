@@ -380,9 +380,7 @@ Public Class GradientBar
 			g.Dispose()
 
 			' The picture box gets its own copy, so the temporary bitmap can be disposed at once.
-			Dim oldImage As Image = pictureObj.Image
-			pictureObj.Image = DirectCast(TmpBitmap.Clone(), Image)
-			If oldImage IsNot Nothing Then oldImage.Dispose()
+			BitmapEx.SetImage(pictureObj, DirectCast(TmpBitmap.Clone(), Image))
 			TmpBitmap.Dispose()
 		End If
 	End Sub

@@ -269,9 +269,7 @@ Public Class PictureNoise
             Dim bmp As New Bitmap(Width, Height)
             Tools.DrawDirectionMark(bmp)
 
-            Dim oldImage As Image = PictureCursorValue.Image
-            PictureCursorValue.Image = bmp
-            If IsNothing(oldImage) = False Then oldImage.Dispose()
+            BitmapEx.SetImage(PictureCursorValue, bmp)
         End If
     End Sub
 

@@ -368,9 +368,7 @@ Public Class TraceWindowNardaEHP50F
         Dim newImage As Image = New Bitmap(w, h)
         Dim g As Graphics = Graphics.FromImage(newImage)
 
-        Dim oldImg As Image = PictureGrid.Image
-        PictureGrid.Image = Nothing
-        If oldImg IsNot Nothing Then oldImg.Dispose()
+        BitmapEx.SetImage(PictureGrid, Nothing)
 
         Dim pgrid1 As New Pen(Color.LightGray, 1.0F)
         pgrid1.DashStyle = Drawing2D.DashStyle.Solid
@@ -441,9 +439,7 @@ Public Class TraceWindowNardaEHP50F
             Dim w As Integer = PictureTrace.ClientSize.Width
             Dim h As Integer = PictureTrace.ClientSize.Height
             Dim newImage As Image = New Bitmap(w, h)
-            Dim oldImg As Image = PictureTrace.Image
-            PictureTrace.Image = Nothing
-            If oldImg IsNot Nothing Then oldImg.Dispose()
+            BitmapEx.SetImage(PictureTrace, Nothing)
 
             ' The peak marker and cursor are drawn first so the trace lines lie over them. The
             ' second DrawMeasuredValues call draws no marker and only refreshes the peak
@@ -636,9 +632,7 @@ Public Class TraceWindowNardaEHP50F
             ' nothing, and the zone would not show as a clear window.
             g.CompositingMode = Drawing2D.CompositingMode.SourceCopy
 
-            Dim oldImg As Image = PictureZone.Image
-            PictureZone.Image = Nothing
-            If oldImg IsNot Nothing Then oldImg.Dispose()
+            BitmapEx.SetImage(PictureZone, Nothing)
 
             ' Alpha 100 of 255 tints the area outside the zone.
             Dim brush As New SolidBrush(Color.FromArgb(100, Color.AliceBlue))

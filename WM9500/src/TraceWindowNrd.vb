@@ -322,9 +322,7 @@ Public Class TraceWindowNrd
         Hc = PictureGrid.ClientSize.Height
         bm = New Bitmap(Wc, Hc)
         g = Graphics.FromImage(bm)
-        Dim oldImg As Image = PictureGrid.Image
-        PictureGrid.Image = Nothing
-        If oldImg IsNot Nothing Then oldImg.Dispose()
+        BitmapEx.SetImage(PictureGrid, Nothing)
         Dim pnWaku, pnGridDot, pnGrid As Pen
         pnWaku = New Pen(Me.ColorWaku, 2)
         pnWaku.DashStyle = Drawing2D.DashStyle.Solid
@@ -459,9 +457,7 @@ Public Class TraceWindowNrd
         LabelMarker.Refresh()
     End Sub
     Public Sub DrawTrace(Optional ByVal DispPeak As Boolean = True) Implements ITraceWindow.DrawTrace
-        Dim oldImg As Image = PictureTrace.Image
-        PictureTrace.Image = Nothing
-        If oldImg IsNot Nothing Then oldImg.Dispose()
+        BitmapEx.SetImage(PictureTrace, Nothing)
 
         If Not DispTrace.Contains(True) Then
             'すべてTRACEが非表示(X,Y,Z,S)の場合はここで終了
@@ -609,9 +605,7 @@ Public Class TraceWindowNrd
     ''' Redrawn from the stored Hz values, so the band follows resizes.
     ''' </summary>
     Public Sub DrawZone() Implements ITraceWindow.DrawZone
-        Dim oldImg As Image = PictureZone.Image
-        PictureZone.Image = Nothing
-        If oldImg IsNot Nothing Then oldImg.Dispose()
+        BitmapEx.SetImage(PictureZone, Nothing)
 
         UpdateZoneValueIndicator()
         If IsViewZoneValue Then

@@ -836,9 +836,7 @@ Public Class TraceWindowSa
         Dim g As Graphics = Graphics.FromImage(PictTrace)
         ' The old trace image is released before drawing. If drawing throws, the catch leaves the
         ' trace area empty.
-        Dim OldTrace As Image = PictureTrace.Image
-        PictureTrace.Image = Nothing
-        If OldTrace IsNot Nothing Then OldTrace.Dispose()
+        BitmapEx.SetImage(PictureTrace, Nothing)
         Try
             If DispMarker AndAlso xIndex >= 0 And xIndex < TraceDataValue.Length Then
                 Dim Pen As New Pen(Color.Red, 1)
@@ -957,9 +955,7 @@ Public Class TraceWindowSa
 
             Dim PictZone As Image = New Bitmap(W, H)
             Dim g As Graphics = Graphics.FromImage(PictZone)
-            Dim OldZone As Image = PictureZone.Image
-            PictureZone.Image = Nothing
-            If OldZone IsNot Nothing Then OldZone.Dispose()
+            BitmapEx.SetImage(PictureZone, Nothing)
             Dim br As New SolidBrush(Color.FromArgb(128, Color.Blue))
             Dim xPos1 As Integer = XValueToPos(ZoneXValue1)
             Dim xPos2 As Integer = XValueToPos(ZoneXValue2)
