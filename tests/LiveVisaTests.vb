@@ -36,6 +36,23 @@ Public Class LiveVisaTests
                                                              q.VbwAuto = False
                                                              q.VbwHz = 3000000
                                                          End Sub).VbwHz)
+        ' What Setup changes in what it is given holds without a ReadParams after it: the R3132's
+        ' trace has the point count it sets, RIGOL's Write mode waits for its one sweep; and an
+        ' Anritsu reference level offset that is not 0 is switched on
+        Using sim As New StandIn("--points 501")
+            Assert.Equal(1001, Round("Advantest R3132", "TCPIP0::127.0.0.1::" & sim.Port & "::SOCKET", Sub(q) q.TracePoints = 800, 300, False, False).Length)
+        End Using
+        Using sim As New StandIn("")
+            Round("RSA3045", "TCPIP0::127.0.0.1::" & sim.Port & "::SOCKET", Sub(q) q.SweepCount = 3, 300, False, False)
+        End Using
+        Using sim As New StandIn("")
+            Round("Anritsu MS2830A", "TCPIP0::127.0.0.1::" & sim.Port & "::SOCKET", Sub(q) q.ReferenceLevelOffset = 5, 300, False)
+            Using c As New Net.Sockets.TcpClient("127.0.0.1", CInt(sim.Port)), r As New IO.StreamReader(c.GetStream())
+                Dim ask() As Byte = Text.Encoding.ASCII.GetBytes(":DISP:WIND:TRAC:Y:RLEV:OFFS:STAT?" & vbLf)
+                c.GetStream().Write(ask, 0, ask.Length)
+                Assert.Equal("ON", r.ReadLine())
+            End Using
+        End Using
     End Sub
 
     ''' <summary>
@@ -72,11 +89,11 @@ Public Class LiveVisaTests
     End Function
 
     ''' <summary>
-    ''' Open, the battery check, Initialize, Setup, ReadParams, (QueryError,) Sweep, CheckSweepComplete
+    ''' Open, the battery check, Initialize, Setup, (ReadParams,) (QueryError,) Sweep, CheckSweepComplete
     ''' polled up to polls times, GetTrace and Close through PluginSa, as the program calls them;
     ''' returns the trace.
     ''' </summary>
-    Friend Shared Function Round(model As String, resource As String, setParam As Action(Of SaParameter), polls As Integer, queryError As Boolean) As Double()
+    Friend Shared Function Round(model As String, resource As String, setParam As Action(Of SaParameter), polls As Integer, queryError As Boolean, Optional readBack As Boolean = True) As Double()
         Dim sa As New WM9500.PluginSa
         Check(model, "Open", sa.Open(model, resource, True, Plugin.Logging.Level.Silent))
         Assert.NotEqual("---", sa.GetBatteryStatus(True)) ' Start's battery check (the EHP-50F; the others answer "")
@@ -87,7 +104,7 @@ Public Class LiveVisaTests
         If setParam IsNot Nothing Then setParam(p)
         Check(model, "Initialize", sa.Initialize())
         Check(model, "Setup", sa.Setup(p))
-        Check(model, "ReadParams", sa.ReadParams(p))
+        If readBack Then Check(model, "ReadParams", sa.ReadParams(p))
         If queryError Then sa.QueryError()
         Check(model, "Sweep", sa.Sweep(p.TraceMode, p.SweepCount))
         Dim done As Boolean = False

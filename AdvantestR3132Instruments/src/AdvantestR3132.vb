@@ -239,6 +239,7 @@ Public Class AdvantestR3132
         If currentNumOfPoints = 1001 Then
             If (Param.TracePoints < 1001) Then Param.TracePoints = 501 Else Param.TracePoints = 1001
         End If
+        InstParams.TracePoints = Param.TracePoints
         If retCode = 0 Then retCode = SetSweepPoints(Param.TracePoints)
 
         ' With auto True the attDb argument is ignored, so 0 is only a placeholder. The
@@ -275,6 +276,7 @@ Public Class AdvantestR3132
             ' Hold and average modes get at least two sweeps when exactly 1 is requested. A
             ' count of 0, or any other count, is sent unchanged.
             If (Param.SweepCount = 1) Then Param.SweepCount = 2
+            InstParams.SweepCount = Param.SweepCount
             If retCode = 0 Then retCode = SetAverageCount(Param.SweepCount)
         End If
 

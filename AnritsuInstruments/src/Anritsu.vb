@@ -716,10 +716,12 @@ Public Class Anritsu
 
         If err = 0 Then err = Write(cmd)
 
-        ' A zero offset also switches the offset state off. A non-zero offset does not switch it
-        ' on here.
+        ' A zero offset also switches the offset state off, and a non-zero offset switches it on.
         If level = 0 Then
             cmd = String.Format(":DISP:WIND{0}:TRAC:Y:RLEV:OFFS:STAT OFF", traceNum)
+            If err = 0 Then err = Write(cmd)
+        Else
+            cmd = String.Format(":DISP:WIND{0}:TRAC:Y:RLEV:OFFS:STAT ON", traceNum)
             If err = 0 Then err = Write(cmd)
         End If
 

@@ -321,6 +321,7 @@ Public Class AnritsuMS2720T
             If ret_val = 0 Then ret_val = SetAverageCount(Param.SweepCount)
         ElseIf Param.TraceMode = Driver.SaParameter.TraceModeType.Write Then
             Param.SweepCount = 1
+            InstParams.SweepCount = 1
         End If
         ' SetSweepPoints sends nothing. GetSweepPoints always reports 551, the same value
         ' SetDefaults uses, so GetTrace sizes its buffer from InstParams.TracePoints.
@@ -359,32 +360,32 @@ Public Class AnritsuMS2720T
 
         Dim trace1 As Driver.SaParameter.TraceType
 
-        ' The return codes of the reads are not combined into ret_val. A failed read of RBW,
-        ' VBW, attenuation or average count leaves 0 in that field, while frequencies, levels
-        ' and offset keep the value they had.
-        GetLevelUnit(Param.YaxisUnit)
-        GetStartFrequency(Param.FreqStartHz)
-        GetStopFrequency(Param.FreqStopHz)
-        GetReferenceLevelOffset(Param.ReferenceLevelOffset, 1)
-        GetReferenceLevel(Param.ReferenceLevel, 1)
+        ' The first failed read ends the reads and its code is returned, and the cached state is
+        ' then left as it was. A failed read of RBW, VBW, attenuation or average count leaves 0
+        ' in that field, while frequencies, levels and offset keep the value they had.
+        If ret_val = 0 Then ret_val = GetLevelUnit(Param.YaxisUnit)
+        If ret_val = 0 Then ret_val = GetStartFrequency(Param.FreqStartHz)
+        If ret_val = 0 Then ret_val = GetStopFrequency(Param.FreqStopHz)
+        If ret_val = 0 Then ret_val = GetReferenceLevelOffset(Param.ReferenceLevelOffset, 1)
+        If ret_val = 0 Then ret_val = GetReferenceLevel(Param.ReferenceLevel, 1)
         Dim att As Double = Param.AttDb
-        GetAttenuator(att, Param.AttAuto)
+        If ret_val = 0 Then ret_val = GetAttenuator(att, Param.AttAuto)
         ' CInt rounds half to even, so 12.5 dB becomes 12 and 13.5 dB becomes 14.
         Param.AttDb = CInt(att)
         Dim rbw As Double = Param.RbwHz
-        GetRbw(rbw, Param.RbwAuto)
+        If ret_val = 0 Then ret_val = GetRbw(rbw, Param.RbwAuto)
         ' RBW and VBW are rounded to whole Hz. The largest listed value, 50 MHz, fits in an
         ' Integer.
         Param.RbwHz = CInt(rbw)
         Dim vbw As Double = Param.VbwHz
-        GetVbw(vbw, Param.VbwAuto)
+        If ret_val = 0 Then ret_val = GetVbw(vbw, Param.VbwAuto)
         Param.VbwHz = CInt(vbw)
 
-        GetDetector(Param.Detector)
+        If ret_val = 0 Then ret_val = GetDetector(Param.Detector)
         trace1 = Driver.SaParameter.TraceType.Normal
         ' Trace 1 is read. An unrecognised reply maps to Normal, which becomes Write mode
         ' below.
-        GetTraceType(trace1, 1)
+        If ret_val = 0 Then ret_val = GetTraceType(trace1, 1)
         Select Case trace1
             Case Plugin.Driver.SaParameter.TraceType.Normal
                 Param.TraceMode = Plugin.Driver.SaParameter.TraceModeType.Write
@@ -398,7 +399,7 @@ Public Class AnritsuMS2720T
 
         If Param.TraceMode = Plugin.Driver.SaParameter.TraceModeType.Average Then
             Dim count As Integer = Param.SweepCount
-            GetAverageCount(count)
+            If ret_val = 0 Then ret_val = GetAverageCount(count)
             Param.SweepCount = count
         ElseIf Param.TraceMode = Plugin.Driver.SaParameter.TraceModeType.Write Then
             ' In Write mode the count is always 1. In Max Hold and Min Hold the value already
@@ -406,18 +407,18 @@ Public Class AnritsuMS2720T
             Param.SweepCount = 1
         End If
 
-        GetInternalPreAmp(Param.PreAmp)
+        If ret_val = 0 Then ret_val = GetInternalPreAmp(Param.PreAmp)
 
         Dim tracePts As Integer = Param.TracePoints
-        GetSweepPoints(tracePts)
+        If ret_val = 0 Then ret_val = GetSweepPoints(tracePts)
         Param.TracePoints = tracePts
 
         Dim timeS As Double = Param.SweepTimeS
-        GetSweepTime(timeS, Param.SweepTimeAuto)
+        If ret_val = 0 Then ret_val = GetSweepTime(timeS, Param.SweepTimeAuto)
         Param.SweepTimeS = timeS
 
         ' The values just read become the cached state for later sweeps and trace reads.
-        InstParams.CopyFrom(Param)
+        If ret_val = 0 Then InstParams.CopyFrom(Param)
         Return ret_val
     End Function
 

@@ -251,6 +251,7 @@ Public Class BradaTec
         If Param.TraceMode <> SaParameter.TraceModeType.Normal Then
             ' Hold and average modes never run with a count of 1; a requested 1 is sent as 2.
             If Param.SweepCount = 1 Then Param.SweepCount = 2
+            InstParams.SweepCount = Param.SweepCount
             If Setup = 0 Then Setup = SetAverageCount(Param.SweepCount)
         End If
         ' This runs only if every checked step succeeded; after a failure the instrument is left
@@ -502,7 +503,7 @@ Public Class BradaTec
 
         Status = Write(ErrorReadFormat)
         If Status = 0 Then Status = Read(ErrMsg, 256)
-        If Status = 0 Then QueryError = ErrMsg
+        If Status = 0 Then QueryError = Val(ErrMsg)
 
     End Function
 

@@ -428,11 +428,12 @@ Public Class NardaNBM
         SendCmd("DEVICE_INFO?;", Risposta)
         If SendCmd("PROBE_INFO?;", Risposta) = 0 Then
             ' The reply is comma separated after the quotes are stripped. Field 0 is the probe
-            ' name and field 5 is the field letter. A reply with fewer than six fields throws.
+            ' name and field 5 is the field letter. A reply with fewer than six fields leaves the
+            ' field type as it was.
             Risposta = Risposta.Replace(Chr(34), "").Trim
             Dim InfoList() As String = Risposta.Split(",")
             ProbeName = InfoList(0).Trim
-            FieldType = InfoList(5).Trim & "-FIELD"
+            If InfoList.Length > 5 Then FieldType = InfoList(5).Trim & "-FIELD"
         End If
         ' The raw reply becomes ProbeType. The value "C" selects the percent-only unit handling in
         ' DefParam, Setup and ReadParams.
@@ -489,20 +490,22 @@ Public Class NardaNBM
             Return 0
         End If
         Try
-            MyBase.Write(Cmd)
+            Ritorno = MyBase.Write(Cmd)
         Catch ex As Exception
             MyBase.LogError(ex)
             MsgBox("Send Error: " & ex.Message)
             Return -1
         End Try
+        If Ritorno <> 0 Then Return Ritorno
 
         Try
-            MyBase.ReadTrm2(Risposta, 500)
+            Ritorno = MyBase.ReadTrm2(Risposta, 500)
         Catch ex As Exception
             MyBase.LogError(ex)
             MsgBox("Read Error: " & ex.Message)
             Return -1
         End Try
+        If Ritorno <> 0 Then Return Ritorno
         ' Carriage returns are removed so that callers can compare the reply directly, as with
         ' "0", and test it with IsNumeric.
         Risposta = Risposta.Replace(vbCr, "")

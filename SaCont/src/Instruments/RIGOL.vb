@@ -213,6 +213,7 @@ Public Class RIGOL
             ' In Write mode the count is forced to 1 before being sent, so one sweep completes the
             ' measurement.
             Param.SweepCount = 1
+            InstParams.SweepCount = 1
         End If
         If (Status = 0) Then Status = SetAverageCount(Param.SweepCount)
         If (Status = 0) Then Status = SetInternalPreAmp(Param.PreAmp)

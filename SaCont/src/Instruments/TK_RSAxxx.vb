@@ -238,7 +238,7 @@ Public Class TK_RSAxxx
             If res = RETURN_SUCCESS Then
                 res = Write("System:PRESet:DPX ZERospan")
             End If
-            Dim cmd = String.Format("CALCulate:BOBW:MARKer1:SET:CENTer", Param.FreqStartHz)
+            Dim cmd = String.Format("CALCulate:BOBW:MARKer1:SET:CENTer {0}HZ", Param.FreqStartHz)
             If res = RETURN_SUCCESS Then
                 res = Write(cmd)
             End If
@@ -295,6 +295,7 @@ Public Class TK_RSAxxx
         ' A plain Clear trace is always a single sweep.
         If Param.TraceMode = SaParameter.TraceModeType.Clear Then
             Param.SweepCount = 1
+            InstParams.SweepCount = 1
         End If
 
         If res = RETURN_SUCCESS Then
@@ -364,6 +365,7 @@ Public Class TK_RSAxxx
             res = SetDetector(InstParams.Detector)
         End If
 
+        SweepCount = 0
         StartSingleSweep()
 
         Return res

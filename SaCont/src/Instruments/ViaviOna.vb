@@ -229,7 +229,9 @@ Public Class ViaviOna
                     tr = SaParameter.TraceType.WriteThrough
             End Select
             SetTraceType(tr, 1)
-            If Not (Param.PreAmp = "Off" And Param.PreAmp = "Off") Then
+            Dim preAmp As String = ""
+            GetInternalPreAmp(preAmp)
+            If Not (preAmp = "Off" And Param.PreAmp = "Off") Then
                 SetInternalPreAmp(Param.PreAmp)
             End If
 
