@@ -206,6 +206,10 @@ Public Class DataFileTests
         ' The first sample is at the start frequency of the header, the last at its stop.
         Dim Lines = File.ReadAllLines(Directory.GetFiles(Path.Combine(Work, "TraceData")).First())
         Assert.Equal({CDbl(Lines(0).Split(","c)(1)), CDbl(Lines(1).Split(","c)(1))}, {CDbl(Lines(4).Split(","c)(0)), CDbl(Lines.Last().Split(","c)(0))})
+        ' an NBM export that cannot be written says so
+        Dim Nbm As New AreaData(Result().Rd)
+        Nbm.CondInfo.SaParam.SaModelName = "Narda NBM-520"
+        Assert.NotEqual(0, Nbm.ExportAllTracesCsv(Path.Combine(Work, "NoSuchFolder"), "V/m"))
         Main.Close()
     End Sub
 

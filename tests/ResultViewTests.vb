@@ -244,6 +244,10 @@ Public Class ResultViewTests
         Assert.Null(Data(P(0), P(1), P(2)))
         CType(Member(R, "cMenuMoveToMaxPtAllPlane"), ToolStripMenuItem).PerformClick()
         Assert.Equal(Strongest(Data), LevelShown(R))
+        ' a save that fails says so and keeps the deletion to be saved
+        Dim Saved As Integer
+        Answering(Sub() Saved = R.SaveAs(Path.Combine(Path.GetTempFileName(), "Folder"))) ' a folder inside a file
+        Assert.True(Saved <> 0 AndAlso CBool(Member(R, "flgDeleteDone")))
         Leave(Main)
     End Sub
 
@@ -347,6 +351,10 @@ Public Class ResultViewTests
         Invoke(Main, "GetTag", Tag)
         Assert.Equal({"DUT-2", "23.5"}, {Tag.Model, Tag.Temperature})
         Leave(Main)
+        ' a tag whose comment was never set is written whole
+        Dim F As String = Path.GetTempFileName()
+        Assert.Equal(0, New TagInfo().Write(F))
+        Assert.Contains("Himidity", File.ReadAllText(F))
     End Sub
 
     <Fact>

@@ -903,9 +903,8 @@ Public Class AreaData
             sw.Close()
             sw = Nothing
         Catch ex As Exception
-
+            actRet = Err.Number ' retrieves return value.
         End Try
-        ' This always returns 0, because exceptions above are caught and discarded.
         Return actRet
     End Function
 

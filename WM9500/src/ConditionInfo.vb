@@ -24,7 +24,7 @@ Public Class ConditionInfo
         Area = New AreaInfo
         TesterParam = New FieldTesterParameter
         Tag = New TagInfo
-        ' TagInfo.Write needs a non-Nothing Comment.
+        ' Every field starts as an empty string.
         Tag.Clear()
         Sensor = New SensorInfo
     End Sub

@@ -408,7 +408,7 @@ Partial Public Class FormMain
             Dim DNames As New FormDataName(ParentFolder, DefSave, True)
             If DNames.ShowDialog = DialogResult.OK Then
                 rVal = ReSaveData(pepOld)
-                FormR.SaveAs(pepOld)
+                If FormR.SaveAs(pepOld) <> 0 Then rVal = -1
                 Directory.CreateDirectory(ParentFolder)
                 FullTarget = DNames.DataFolderPath
                 If rVal = 0 Then rVal = MoveData(pepOld, FullTarget)
@@ -433,7 +433,7 @@ Partial Public Class FormMain
             End If
         Else
             rVal = ReSaveData(pepOld)
-            FormR.SaveAs(pepOld)
+            If FormR.SaveAs(pepOld) <> 0 Then rVal = -1
             FullTarget = pepOld
         End If
         '' viewerへ
@@ -559,7 +559,10 @@ Partial Public Class FormMain
                 MsgBox("It failed to save data.", MsgBoxStyle.Exclamation)
                 Return
             End If
-            FormR.SaveAs(DestName)
+            If FormR.SaveAs(DestName) <> 0 Then
+                MsgBox("It failed to save data.", MsgBoxStyle.Exclamation)
+                Return
+            End If
             ' Set last, so the current path changes only when every step above succeeded.
             SetPathForMeasData(DestName)    ''   最後に設定
             ' The upper bound 1 must match the two entries of ResList.

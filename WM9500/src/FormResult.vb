@@ -1760,6 +1760,7 @@ Public Class FormResult
         If mOptionCheck.OptionValid("3D") AndAlso Not f3Back Is Nothing Then
             f3Back.Close()
             f3Back.Dispose()
+            f3D = Nothing
         End If
         If Not StdMap Is Nothing Then
             StdMap.ReDraw()
@@ -1812,16 +1813,20 @@ Public Class FormResult
     End Sub
 
     ''' <summary>
-    ''' Write errors are swallowed, and the deletion flag is cleared either way.
+    ''' Returns 0 when both files are written, otherwise -1; the deletion flag is cleared only
+    ''' then.
     ''' </summary>
-    Public Sub SaveAs(ByVal DestName As String)
+    Public Function SaveAs(ByVal DestName As String) As Integer
+        Dim Ret As Integer = 0
         Try
-            Data.WriteResult(DestName)
-            Data.WriteAllTracesData(DestName)
+            If Data.WriteResult(DestName) <> 0 Then Ret = -1
+            If Data.WriteAllTracesData(DestName) <> 0 Then Ret = -1
         Catch ex As Exception
+            Ret = -1
         End Try
-        flgDeleteDone = False
-    End Sub
+        If Ret = 0 Then flgDeleteDone = False
+        Return Ret
+    End Function
 
     Private Sub CMenuMoveToMaxPtSelectedPlane_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cMenuMoveToMaxPtSelectedPlane.Click
         ' Reuses the depth handler, which moves the flat map to the maximum of the current plane.

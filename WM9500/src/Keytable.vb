@@ -16,6 +16,7 @@ Public Class KeyTable
   'ハッシュデータ
   Private ReadOnly hashFD As Hashtable = New Hashtable()
   Private Changed As Boolean = False
+  Private LoadFailed As Boolean = False
 
 
   Private Const cmt1 As String = "    ;"
@@ -88,8 +89,8 @@ Public Class KeyTable
   Public Sub Save()
     Try
       ' If the write throws, Changed stays set so a later Save tries again; the error is not
-      ' reported.
-      If (Changed) Then
+      ' reported. A file that exists but could not be loaded is never overwritten.
+      If (Changed) AndAlso Not LoadFailed Then
         File.WriteAllLines(KeyFile, strFD.ToArray(), System.Text.Encoding.Default)
       End If
       Changed = False
@@ -130,6 +131,7 @@ Public Class KeyTable
         End Try
       Next Line
     Catch ex As Exception
+      LoadFailed = File.Exists(KeyFile)
     End Try
   End Sub
 #End Region

@@ -129,7 +129,7 @@ Public Class TagInfo
     End Function
 
     ''' <summary>
-    ''' Comment must not be Nothing, or Replace throws. Each line ends with an empty third field
+    ''' A Comment that is Nothing is written empty. Each line ends with an empty third field
     ''' because Read skips lines with fewer than three comma-separated parts. Read takes the last
     ''' part as the third field, so commas in a value are kept. The closing blank line ends the section for Read.
     ''' </summary>
@@ -139,7 +139,7 @@ Public Class TagInfo
         Strm.WriteLine("{0}, {1}, {2}", "Lot             ", LotValue, "")
         Strm.WriteLine("{0}, {1}, {2}", "Serial          ", SerialValue, "")
         ' Read takes one line per entry, so line breaks in the comment are stored as "$(CrLf)".
-        Dim S As String = CommentValue.Replace(vbCrLf, "$(CrLf)")
+        Dim S As String = If(CommentValue, "").Replace(vbCrLf, "$(CrLf)")
         Strm.WriteLine("{0}, {1}, {2}", "Comment         ", S, "")
         Strm.WriteLine("{0}, {1}, {2}", "Date            ", TestDateValue, "")
         Strm.WriteLine("{0}, {1}, {2}", "Operator        ", TestOperatorValue, "")
