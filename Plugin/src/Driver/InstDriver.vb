@@ -308,6 +308,18 @@ Public Class InstDriver
         Return rc
     End Function
 
+    ''' <summary>
+    ''' The header length of an IEEE 488.2 definite-length block, "#" then one ASCII digit giving
+    ''' how many length digits follow: for "#41600…", buf(1) is "4" (52), so 52 - 48 + 2 = 6 header
+    ''' bytes and the first value starts at index 6. 0 when the reply is too short or the digit
+    ''' gives no header of 2 to 8 bytes.
+    ''' </summary>
+    Private Shared Function BlockHeaderLength(buf() As Byte, retCount As Integer) As Integer
+        Dim headerLen As Integer = buf(1) - 48 + 2
+        If retCount < 2 OrElse headerLen < 2 OrElse headerLen > 8 Then Return 0
+        Return headerLen
+    End Function
+
     Public Function Read(ByRef ReadData() As Integer, Optional ByVal endian As Integer = 2) As Integer
         Dim rc As Integer = 0
         Dim count As Integer = ReadData.Length
@@ -336,11 +348,8 @@ Public Class InstDriver
             rc = viRead(VisaSessionValue, buf, buf.Length, retCount)
             WriteErrorLog("Read", rc)
             If rc >= 0 Then
-                ' The reply is an IEEE 488.2 definite-length block, "#" then one ASCII digit
-                ' giving how many length digits follow. For "#41600…", buf(1) is "4" (52), so 52 -
-                ' 48 + 2 = 6 header bytes and the first value starts at index 6.
-                Dim headerLen As Integer = buf(1) - 48 + 2
-                If retCount < 2 OrElse headerLen < 2 OrElse headerLen > 8 Then
+                Dim headerLen As Integer = BlockHeaderLength(buf, retCount)
+                If headerLen = 0 Then
                     rc = VI_ERROR_INV_LENGTH
                     WriteErrorLog("Read", rc)
                     ReadData = New Integer() {}
@@ -388,8 +397,8 @@ Public Class InstDriver
             rc = viRead(VisaSessionValue, buf, buf.Length, retCount)
             WriteErrorLog("Read", rc)
             If rc >= 0 Then
-                Dim headerLen As Integer = buf(1) - 48 + 2
-                If retCount < 2 OrElse headerLen < 2 OrElse headerLen > 8 Then
+                Dim headerLen As Integer = BlockHeaderLength(buf, retCount)
+                If headerLen = 0 Then
                     rc = VI_ERROR_INV_LENGTH
                     WriteErrorLog("Read", rc)
                     ReadData = New Single() {}
