@@ -36,6 +36,9 @@ Public Class LiveVisaTests
                                                              q.VbwAuto = False
                                                              q.VbwHz = 3000000
                                                          End Sub).VbwHz)
+        ' the second model of each Anritsu driver gets its own default range too
+        Assert.Equal(9000, Applied("Anritsu MS2850A", {Nothing}).FreqStartHz)
+        Assert.Equal(7100000000, Applied("Anritsu MS2721B", {Nothing}).FreqStopHz)
         ' What Setup changes in what it is given holds without a ReadParams after it: the R3132's
         ' trace has the point count it sets, RIGOL's Write mode waits for its one sweep; and an
         ' Anritsu reference level offset that is not 0 is switched on

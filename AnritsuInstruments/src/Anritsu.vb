@@ -148,10 +148,9 @@ Public Class Anritsu
         Param.TracePoints = 1001
         Param.PreAmp = "Off"
 
-        ' Only the MS2830A gets a frequency range. For other models FreqStartHz and FreqStopHz
-        ' keep whatever Param held.
+        ' Both models get 9 kHz to 6 GHz, which lies within the range of each.
         Select Case ModelName
-            Case "Anritsu MS2830A"
+            Case "Anritsu MS2830A", "Anritsu MS2850A"
                 Param.FreqStartHz = 9 * KHz
                 Param.FreqStopHz = 6 * GHz
         End Select

@@ -231,12 +231,15 @@ Public Class AnritsuMS2720T
         ' 551 matches the fixed point count reported by GetSweepPoints.
         Param.TracePoints = 551
         Param.PreAmp = CStr(False)
-        ' Only the MS2720T gets a default range, 9000 Hz to 9,000,000,000 Hz, which fits in a
-        ' Long. For other models the frequency fields keep their previous values.
+        ' Each model gets a default range from 9000 Hz to a stop that fits in a Long: 9 GHz for
+        ' the MS2720T, 7.1 GHz for the MS2721B.
         Select Case ModelName
             Case "Anritsu MS2720T"
                 Param.FreqStartHz = CLng(9 * KHz)
                 Param.FreqStopHz = CLng(9 * GHz)
+            Case "Anritsu MS2721B"
+                Param.FreqStartHz = CLng(9 * KHz)
+                Param.FreqStopHz = CLng(7.1 * GHz)
         End Select
         Return 0
     End Function
